@@ -33,19 +33,19 @@ Partial Public Class ContentFormatter
          Dim DS As DataSet = Nothing
          Dim NLogAuf As Boolean = False
          Select Case G_LogSql
-            Case G_SqlMod.SqlNo ''G_SqlMod.SqlNo 0 /// kein Log
-            Case G_SqlMod.SqlAdd ''G_SqlMod.SqlAdd 30
+            Case cLogSqlNone ''G_SqlMod.SqlNo 0 /// kein Log
+            Case cLogSqlWrite ''G_SqlMod.SqlAdd 30
                If InStr(ASql.ToUpper, "INSERT") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "UPDATE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "DELETE") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlSelect ''G_SqlMod.SqlSelect 10
+            Case cLogSqlRead ''G_SqlMod.SqlSelect 10
                If InStr(ASql.ToUpper, "SELECT") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlSelAdd ''G_SqlMod.SqlSelAdd 50
+            Case cLogSqlRW ''G_SqlMod.SqlSelAdd 50
                If InStr(ASql.ToUpper, "INSERT") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "UPDATE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "DELETE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "SELECT") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlAll ''G_SqlMod.SqlAll 100
+            Case cLogSqlAll ''G_SqlMod.SqlAll 100
                NLogAuf = True
          End Select
 
@@ -90,19 +90,19 @@ Partial Public Class ContentFormatter
          Dim DS As DataSet
          Dim NLogAuf As Boolean = False
          Select Case G_LogSql
-            Case G_SqlMod.SqlNo      ''G_SqlMod.SqlNo 0 /// kein Log
-            Case G_SqlMod.SqlAdd     ''G_SqlMod.SqlAdd 30
+            Case cLogSqlNone      ''G_SqlMod.SqlNo 0 /// kein Log
+            Case cLogSqlWrite     ''G_SqlMod.SqlAdd 30
                If InStr(ASql.ToUpper, "INSERT") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "UPDATE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "DELETE") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlSelect  ''G_SqlMod.SqlSelect 10
+            Case cLogSqlRead  ''G_SqlMod.SqlSelect 10
                If InStr(ASql.ToUpper, "SELECT") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlSelAdd  ''G_SqlMod.SqlSelAdd 50
+            Case cLogSqlRW  ''G_SqlMod.SqlSelAdd 50
                If InStr(ASql.ToUpper, "INSERT") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "UPDATE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "DELETE") > 0 Then NLogAuf = True
                If InStr(ASql.ToUpper, "SELECT") > 0 Then NLogAuf = True
-            Case G_SqlMod.SqlAll     ''G_SqlMod.SqlAll 100
+            Case cLogSqlAll     ''G_SqlMod.SqlAll 100
                NLogAuf = True
          End Select
 
@@ -152,9 +152,9 @@ Partial Public Class ContentFormatter
             DS = ContentFormatter.GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, ClOrder)
          Else
             Select Case G_LogSql
-               Case G_SqlMod.SqlSelect  ''G_SqlMod.SqlSelect 10
+               Case cLogSqlRead  ''G_SqlMod.SqlSelect 10
                   NLogAuf = True
-               Case G_SqlMod.SqlAll     ''G_SqlMod.SqlAll 100
+               Case cLogSqlAll     ''G_SqlMod.SqlAll 100
                   NLogAuf = True
             End Select
 
@@ -199,7 +199,7 @@ Partial Public Class ContentFormatter
             ''' Liest die Daten aus der Datenbank
             DS = ContentFormatter.GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, ClOrder)
          Else
-            If G_LogSql = G_SqlMod.SqlAll Or G_LogSql = G_SqlMod.SqlSelect Then
+            If G_LogSql = cLogSqlAll Or G_LogSql = cLogSqlRead Then
                RaiseEvent OnLog("GetData", "SQL", "GetData  --- " & vbCr & Sql)
             End If
 
@@ -600,7 +600,7 @@ Partial Public Class ContentFormatter
                      Wert = Replace(Wert, "'", "")
                   End If
                   If IsDate(Wert) Then
-                     Wert = GetDate(Now2.SysFormat, CDate(Wert), G_SepDate, G_SepTime, True)
+                     Wert = GetDate(3, CDate(Wert), G_SepDate, G_SepTime, True)
                      If Sep.Length > 0 Then Wert = Sep & Wert & Sep
                   End If
                End If

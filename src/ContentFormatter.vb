@@ -300,7 +300,7 @@ Partial Public Class ContentFormatter
     '-------------------------------------------------------------------------------
     ' Execute SQL-COmmand - Old Version -  (in UP000, UP100, ....)
     '-------------------------------------------------------------------------------
-    Public Shared Function SQLDirect(ByVal ASql As String, ByVal ASender As String, ByRef ASqlCmd As Object, Optional ByVal AAddErrText As String = "", Optional ByVal AErrLogSuppress As Boolean = False) As String
+    Public Shared Function SQLDirect(ByVal ASql As String, ByVal ASender As String, Optional ByRef ASqlCmd As Object = Nothing, Optional ByVal AAddErrText As String = "", Optional ByVal AErrLogSuppress As Boolean = False) As String
         Dim retcode As String = ""
         Dim LocCmd As IDbCommand = Nothing
         Dim LocFreeCmd As Boolean = False

@@ -23,7 +23,7 @@ Partial Public Class TimeRecordData
         If G_Log >= 40 Then
             wProt = "PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString &
                 " Satzart = " & ASA
-            RaiseEvent OnLogEvent("ks001.T951Update_SA", "IztProt", wProt)
+            RaiseEvent OnLog("ks001.T951Update_SA", "IztProt", wProt)
         End If
 
         Dim wNow As String = DaltetecHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
@@ -56,7 +56,7 @@ Partial Public Class TimeRecordData
             ContentFormatter.SQLDirect(wSql, "T951Update_SA-kspr_T951_T952", Nothing, "", False)
 
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T951Update_SA", "IztErrLog", Now.ToString & "  --  Fehler bei Update " &
+            RaiseEvent OnLog("ks001.T951Update_SA", "IztErrLog", Now.ToString & "  --  Fehler bei Update " &
                                   "T951_Satzart = " & ASA & ">" & G_HostName & "< Tag >" & Now.ToString & "<" & vbCrLf &
                                   ex.Message & vbCrLf & wSql)
             wRc = False
@@ -99,7 +99,7 @@ Partial Public Class TimeRecordData
             If AT905 IsNot Nothing Then
                 wProt = wProt + " " + AT905
             End If
-            RaiseEvent OnLogEvent("ks001.T951Update_KstZA", "IztProt", wProt)
+            RaiseEvent OnLog("ks001.T951Update_KstZA", "IztProt", wProt)
         End If
 
         Dim wNow As String = DaltetecHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
@@ -139,7 +139,7 @@ Partial Public Class TimeRecordData
             ContentFormatter.SQLDirect(wSql, "T951Update_KstZA-kspr_T951_T952", Nothing, "", False)
 
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T951Update_KstZA", "IztErrLog", Now.ToString & "  --  Fehler in " &
+            RaiseEvent OnLog("ks001.T951Update_KstZA", "IztErrLog", Now.ToString & "  --  Fehler in " &
                                   wProt & "  " & G_HostName & "< Tag >" & Now.ToString & "<" & vbCrLf &
                                   ex.Message & vbCrLf & wSql)
             wRc = False
@@ -186,7 +186,7 @@ Partial Public Class TimeRecordData
         ' to 07:45.
         wSql = wSql & " and " & wField & " = '" & wTimeFrom & "'"
         If G_Log >= 40 Then
-            RaiseEvent OnLogEvent("ks001.TA51UpdateTS", "IztProt", "Zeit im Block ändern " & wField & " von " &
+            RaiseEvent OnLog("ks001.TA51UpdateTS", "IztProt", "Zeit im Block ändern " & wField & " von " &
                                   wTimeFrom & " nach " & wTimeTo)
         End If
         Try
@@ -196,7 +196,7 @@ Partial Public Class TimeRecordData
             sqlCmd.ExecuteNonQuery()
 
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.TA51UpdateTS", "IztErrLog", Now.ToString & "  --  Fehler bei Update " &
+            RaiseEvent OnLog("ks001.TA51UpdateTS", "IztErrLog", Now.ToString & "  --  Fehler bei Update " &
                                   "ks001.TA51UpdateTS = >" & wField & "< Tag >" & Now.ToString & "<" & vbCrLf &
                                   ex.Message & vbCrLf & wSql)
             wRc = False
@@ -339,7 +339,7 @@ Partial Public Class TimeRecordData
         ' This is checked only after the whole statement is built, so the log shows every value,
         ' including the one that failed.
         If Not wNumOk Then
-            RaiseEvent OnLogEvent("ks001.TA01Insert", "ErrLog",
+            RaiseEvent OnLog("ks001.TA01Insert", "ErrLog",
                                   "Ungültiger Zahlenwert" & vbCr & wSql)
             Return False
         End If
@@ -363,11 +363,11 @@ Partial Public Class TimeRecordData
                         'Satz bereits vorhanden: Nichts unternehmen. Satz wurde schon in Z-TA01 angelegt bzw. es wurden
                         '   keine Zeiten an See gebucht, die Verarbeitung muss aber trotzdem fortgeführt werden
                     Case Else
-                        RaiseEvent OnLogEvent("ks001.TA01Insert", "ErrLog",
+                        RaiseEvent OnLog("ks001.TA01Insert", "ErrLog",
                                               ex.Message & vbCr & wSql)
                 End Select
             Else
-                RaiseEvent OnLogEvent("ks001.TA01Insert", "ErrLog",
+                RaiseEvent OnLog("ks001.TA01Insert", "ErrLog",
                                       ex.Message & vbCr & wSql)
             End If
 

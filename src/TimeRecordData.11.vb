@@ -21,7 +21,7 @@ Partial Public Class TimeRecordData
 
         Dim S_Herk As String = ""
 
-        FT = SbsHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
+        FT = DaltetecHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
 
         SqlStr = ""
         SqlStr = "INSERT INTO TA05_FAK1 ("
@@ -181,10 +181,10 @@ Partial Public Class TimeRecordData
                     Case 2627         'doppelter Eintrag
 
                     Case Else
-                        RaiseEvent OnLogEvent("ks005.TA05Insert", "ErrLog", ex.Message & vbCr & SqlStr)
+                        RaiseEvent OnLog("ks005.TA05Insert", "ErrLog", ex.Message & vbCr & SqlStr)
                 End Select
             Else
-                RaiseEvent OnLogEvent("ks005.TA05Insert", "ErrLog", ex.Message & vbCr & SqlStr)
+                RaiseEvent OnLog("ks005.TA05Insert", "ErrLog", ex.Message & vbCr & SqlStr)
             End If
 
         End Try

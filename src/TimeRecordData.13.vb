@@ -167,10 +167,10 @@ Partial Public Class TimeRecordData
                 Select Case SqlEx.Number
                     Case 2627
                     Case Else
-                        RaiseEvent OnLogEvent("ks006.TA06Insert", "ErrLog", ex.Message & vbCr & lSqlStr)
+                        RaiseEvent OnLog("ks006.TA06Insert", "ErrLog", ex.Message & vbCr & lSqlStr)
                 End Select
             Else
-                RaiseEvent OnLogEvent("ks006.TA06Insert", "ErrLog", ex.Message & vbCr & lSqlStr)
+                RaiseEvent OnLog("ks006.TA06Insert", "ErrLog", ex.Message & vbCr & lSqlStr)
             End If
         End Try
 

@@ -131,7 +131,7 @@ Partial Public Class TimeRecordData
             ' to the caller.
             b = False
             SystemConfig.GCLV_Msg.Put(sSql, "_Msg1")
-            RaiseEvent OnErrorMsgEvent("ks001.TA07_Update_Zus", ex, "ks001.TA07_Update_Zus", "MSG00xx", sSql, "", Axmld_S903)
+            RaiseEvent OnErrorMsg("ks001.TA07_Update_Zus", ex, "ks001.TA07_Update_Zus", "MSG00xx", sSql, "", Axmld_S903)
         End Try
 
         If xSqlCMD Then
@@ -587,7 +587,7 @@ Partial Public Class TimeRecordData
             xSqlT939.ExecuteNonQuery()
         Catch ex As Exception
             ' The error goes to the error event, and the result is False.
-            RaiseEvent OnErrorMsgEvent("ks001.T939Insert", ex, "ks001.T939Insert", "MSG0078", sSql, "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T939Insert", ex, "ks001.T939Insert", "MSG0078", sSql, "", Nothing)
             b = False
         End Try
         If ASql_T939 Is Nothing Then
@@ -683,7 +683,7 @@ Partial Public Class TimeRecordData
             xSqlCmd.CommandText = sSql
             xSqlCmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
+            RaiseEvent OnLog("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
         xSqlCmd.Dispose()
@@ -710,7 +710,7 @@ Partial Public Class TimeRecordData
             xSqlCmd.CommandText = sSql
             xSqlCmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  RefID-Nr>" & ARefID.ToString & " Tag: " & ts & "  " & sSql)
+            RaiseEvent OnLog("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  RefID-Nr>" & ARefID.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
         xSqlCmd.Dispose()
@@ -740,7 +740,7 @@ Partial Public Class TimeRecordData
             xSqlCmd.CommandText = sSql
             xSqlCmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.TA50DeleteAutomatikCreatedx", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50DeleteAutomatikCreated - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
+            RaiseEvent OnLog("ks001.TA50DeleteAutomatikCreatedx", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50DeleteAutomatikCreated - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
         xSqlCmd.Dispose()

@@ -12,11 +12,6 @@ Partial Public Class TimeRecordData
         ACmd.Parameters.Add(p)
     End Sub
 
-    Private Shared Function SqlLiteral(AValue As String) As String
-        ' Doubles single quotes so the value can stand inside a quoted SQL literal; Nothing
-        ' becomes "". Example: it's becomes it''s.
-        Return If(AValue, "").Replace("'", "''")
-    End Function
 
 
     ''' <summary>

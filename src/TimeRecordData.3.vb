@@ -414,7 +414,7 @@ Partial Public Class TimeRecordData
             SQLCmd.CommandText = SQL
             SQLCmd.ExecuteNonQuery()
         Catch Ex As Exception
-            RaiseEvent OnLogEvent("ks001.T906Insert", "ErrLog", Now.ToString & "  --  Fehler bei Einfügen von T906_GruppeKst Gruppe/Kst>" & AGruppe & "/" & AKst & " " & SQL & " MSG:" & Ex.Message)
+            RaiseEvent OnLog("ks001.T906Insert", "ErrLog", Now.ToString & "  --  Fehler bei Einfügen von T906_GruppeKst Gruppe/Kst>" & AGruppe & "/" & AKst & " " & SQL & " MSG:" & Ex.Message)
             T906Insert = False
         End Try
         SQLCmd.Dispose()
@@ -439,7 +439,7 @@ Partial Public Class TimeRecordData
             SQLCmd.CommandText = SQL
             SQLCmd.ExecuteNonQuery()
         Catch Ex As Exception
-            RaiseEvent OnLogEvent("ks001.T906Delete", "ErrLog", Now.ToString & "  --  Fehler bei Löschen von T906_GruppeKst Nr>" & AGruppe & "  " & SQL & " MSG:" & Ex.Message)
+            RaiseEvent OnLog("ks001.T906Delete", "ErrLog", Now.ToString & "  --  Fehler bei Löschen von T906_GruppeKst Nr>" & AGruppe & "  " & SQL & " MSG:" & Ex.Message)
 
             T906Delete = False
         End Try

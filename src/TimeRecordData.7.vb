@@ -126,7 +126,7 @@ Partial Public Class TimeRecordData
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
             ' A failed insert is only logged, with the full statement text, and is not rethrown.
-            RaiseEvent OnLogEvent("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Insert  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
+            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Insert  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
             b = False
         End Try
         dbCmd.Dispose()
@@ -217,7 +217,7 @@ Partial Public Class TimeRecordData
             dbCmd.CommandText = dbName
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Update  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
+            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Update  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
             b = False
         End Try
         dbCmd.Dispose()
@@ -250,7 +250,7 @@ Partial Public Class TimeRecordData
         Catch ex As Exception
             Ret = False
             ' A failure returns False and raises M0028. Deleting no row still returns True.
-            RaiseEvent OnErrorMsgEvent("ks001.T944Del", ex, "ks001.T944Del", "M0028", "", "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T944Del", ex, "ks001.T944Del", "M0028", "", "", Nothing)
         End Try
         dbCmd.Dispose()
         Return Ret
@@ -307,7 +307,7 @@ Partial Public Class TimeRecordData
 
         Catch ex As Exception
             Ret = False
-            RaiseEvent OnErrorMsgEvent("ks001.T945Del", ex, "ks001.T945Del", "M0028", "", "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T945Del", ex, "ks001.T945Del", "M0028", "", "", Nothing)
         End Try
         dbCmd.Dispose()
         Return Ret
@@ -414,7 +414,7 @@ Partial Public Class TimeRecordData
             ' The failed statement is handed to the message store under "_Msg1" before the error
             ' event is raised.
             SystemConfig.GCLV_Msg.Put(dbName, "_Msg1")
-            RaiseEvent OnErrorMsgEvent("ks001.T949Insert", ex, "ks001.T949Insert", "MSG0029", "", "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T949Insert", ex, "ks001.T949Insert", "MSG0029", "", "", Nothing)
         End Try
 
         dbCmd.Dispose()
@@ -707,7 +707,7 @@ Partial Public Class TimeRecordData
             dbName &= " order by T951_DatumTS desc"
             ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, SqlCmd, Nothing, "", Nothing)
         Catch ex As Exception
-            RaiseEvent OnErrorMsgEvent("ks001.T951LastBuchungTag", ex, "ks001.T951LastBuchungTag", "", "", "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T951LastBuchungTag", ex, "ks001.T951LastBuchungTag", "", "", "", Nothing)
         End Try
 
         Try
@@ -719,7 +719,7 @@ Partial Public Class TimeRecordData
             Else
             End If
         Catch ex As Exception
-            RaiseEvent OnErrorMsgEvent("ks001.T951LasSA", ex, "ks001.T951LasSA", "", "", "", Nothing)
+            RaiseEvent OnErrorMsg("ks001.T951LasSA", ex, "ks001.T951LasSA", "", "", "", Nothing)
         End Try
         If dTable IsNot Nothing Then dTable.Dispose()
         If ds IsNot Nothing Then ds.Dispose()

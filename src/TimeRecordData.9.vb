@@ -1,10 +1,5 @@
 Partial Public Class TimeRecordData
 
-    ''' <summary>
-    ''' Errors caught here, or returned as text by SQLDirect, are reported only through this event.
-    ''' Without a handler, those failures go unseen.
-    ''' </summary>
-    Public Shared Event OnLogEvent As OnLogEventHandler
 
     ''' <summary>
     ''' Doubles single quotes so the text fits inside a '...' literal. Nothing becomes an empty
@@ -38,7 +33,7 @@ Partial Public Class TimeRecordData
         dayDate = ADatumTS
         dat_Day = GetDate(5, dayDate, G_SepDate, G_SepTime, False)
 
-        If T951BD1LastSa(APersNr, ATime, lastRow, ktBuchung.Alle, Nothing) Then
+        If T951BD1LastSa(APersNr, ATime, lastRow, ktBuchung.ktbLast, Nothing) Then
             ret = True
             lastDay = GetDate(5, lastRow("T951_DatumTs"), G_SepDate, G_SepTime, False)
             lastDate = CDate(lastDay)
@@ -54,8 +49,8 @@ Partial Public Class TimeRecordData
                         Case "K"
                             ASA = "G"
                             ' After K the next booking is G. Its cost centre is taken from a
-                            ' second search with ktBuchung.Kommen.
-                            If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.Kommen, Nothing) Then
+                            ' second search with ktBuchung.CostCenter.
+                            If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.CostCenter, Nothing) Then
                                 kst = CStr(prevRow("T951_Kst"))
                                 arbIst = CStr(prevRow("T951_ArbIst"))
                             End If
@@ -105,7 +100,7 @@ Partial Public Class TimeRecordData
                             Select Case lastRow("T951_Satzart")
                                 Case "K"
                                     ASA = "G"
-                                    If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.Kommen, Nothing) Then
+                                    If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.CostCenter, Nothing) Then
                                         kst = CStr(prevRow("T951_Kst"))
                                         arbIst = CStr(prevRow("T951_ArbIst"))
                                     End If
@@ -128,7 +123,7 @@ Partial Public Class TimeRecordData
                             Select Case lastRow("T951_Satzart")
                                 Case "K"
                                     ASA = "G"
-                                    If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.Kommen, Nothing) Then
+                                    If T951BD1LastSa(APersNr, ATime, prevRow, ktBuchung.CostCenter, Nothing) Then
                                         kst = CStr(prevRow("T951_Kst"))
                                         arbIst = CStr(prevRow("T951_ArbIst"))
                                     End If
@@ -325,7 +320,7 @@ Partial Public Class TimeRecordData
         sqlcmd = sqlcmd & ")"
         tmp = SQLDirect(sqlcmd, "T951Insert", ASql_T951)
         If tmp.Length > 0 Then
-            RaiseEvent OnLogEvent("ks001.T951Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
         End If
 
         ' This runs even when the insert reported an error.
@@ -344,7 +339,7 @@ Partial Public Class TimeRecordData
 
         tmp = SQLDirect(sqlcmd, "T951Insert-kspr_T951_MKG", ASql_T951)
         If tmp.Length > 0 Then
-            RaiseEvent OnLogEvent("ks001.T951Insert-kspr_T951_MKG - not found?", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951Insert-kspr_T951_MKG - not found?", "ErrLog", tmp & Chr(13) & sqlcmd)
         End If
 
         Return ret
@@ -399,7 +394,7 @@ Partial Public Class TimeRecordData
 
         tmp = SQLDirect(sqlcmd, "T951BD1Insert")
         If tmp.Length > 0 Then
-            RaiseEvent OnLogEvent("ks001.T951BD1Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951BD1Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
         End If
 
 
@@ -450,7 +445,7 @@ Partial Public Class TimeRecordData
 
         tmp = SQLDirect(sqlcmd, "T951BD1InsertN")
         If tmp.Length > 0 Then
-            RaiseEvent OnLogEvent("ks001.T951BD1InsertN", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951BD1InsertN", "ErrLog", tmp & Chr(13) & sqlcmd)
         End If
 
 
@@ -466,7 +461,7 @@ Partial Public Class TimeRecordData
         ' The start message is logged from level 40 upward; the trace lines below appear only at
         ' exactly 40 or 50.
         If G_Log >= 40 Then
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusTmp", "IztProt", "Status von " & AStatusUE & " auf " & AStatusTmp & " setzen ")
+            RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", "Status von " & AStatusUE & " auf " & AStatusTmp & " setzen ")
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
 
@@ -482,17 +477,17 @@ Partial Public Class TimeRecordData
 
         Try
             If G_Log = 40 Or G_Log = 50 Then
-                RaiseEvent OnLogEvent("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp ")
+                RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp ")
             End If
             sqlcmd = DBCon.CreateCommand
             sqlcmd.CommandText = sqlUpd
             sqlcmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusTmp", "IztProt", Now.ToString & "  --  Fehler bei Update T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
+            RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", Now.ToString & "  --  Fehler bei Update T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
         If G_Log = 40 Or G_Log = 50 Then
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp END ")
+            RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp END ")
         End If
         sqlcmd.Dispose()
         Return ret
@@ -511,7 +506,7 @@ Partial Public Class TimeRecordData
         Dim cNow As String
 
         If G_Log >= 40 Then
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusErrP", "IztProt", "Status von UE auf " & AStatusUE & " setzen ")
+            RaiseEvent OnLog("ks001.T951Update_StatusErrP", "IztProt", "Status von UE auf " & AStatusUE & " setzen ")
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
 
@@ -534,7 +529,7 @@ Partial Public Class TimeRecordData
             sqlcmd.CommandText = sqlUpd
             sqlcmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusErrP", "IztErrLog", Now.ToString & "  --  ks001.T951Update_StatusErrP - Fehler bei Update T940_Status = 'UX'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
+            RaiseEvent OnLog("ks001.T951Update_StatusErrP", "IztErrLog", Now.ToString & "  --  ks001.T951Update_StatusErrP - Fehler bei Update T940_Status = 'UX'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
         sqlcmd.Dispose()
@@ -568,7 +563,7 @@ Partial Public Class TimeRecordData
 
         Try
             If G_Log >= 40 Then
-                RaiseEvent OnLogEvent("ks001.T951Update_StatusDay", "IztProt", "Status für die Person " & APersnr.ToString & " an dem Tag " & dat_T951_Tagid & " auf " & AStatusTmp & " setzen ")
+                RaiseEvent OnLog("ks001.T951Update_StatusDay", "IztProt", "Status für die Person " & APersnr.ToString & " an dem Tag " & dat_T951_Tagid & " auf " & AStatusTmp & " setzen ")
             End If
 
             sqlUpd = "update T951_Buchungsdaten"
@@ -602,11 +597,11 @@ Partial Public Class TimeRecordData
             tmp = SQLDirect(sqlUpd, "T951Update_StatusDay", ASqlCmd)
 
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusDay", "IztErrLog", Now.ToString & "  --  Fehler bei Update Status Tag T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
+            RaiseEvent OnLog("ks001.T951Update_StatusDay", "IztErrLog", Now.ToString & "  --  Fehler bei Update Status Tag T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
         If tmp.Length > 0 Then
-            RaiseEvent OnLogEvent("ks001.T951Update_StatusDay", "IztErrLog", Now.ToString & "  --  Fehler bei Update Status Tag T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & tmp & vbNewLine & sqlUpd)
+            RaiseEvent OnLog("ks001.T951Update_StatusDay", "IztErrLog", Now.ToString & "  --  Fehler bei Update Status Tag T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & tmp & vbNewLine & sqlUpd)
             ret = False
         End If
 
@@ -622,7 +617,7 @@ Partial Public Class TimeRecordData
         Dim psp As String = GetDate(3, ADatumTS, G_SepDate, G_SepTime, True)
 
         If G_Log >= 40 Then
-            RaiseEvent OnLogEvent("ks001.T951Update_RueckNr", "IztProt", "PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString & " RueckNr = " & ARuecknr)
+            RaiseEvent OnLog("ks001.T951Update_RueckNr", "IztProt", "PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString & " RueckNr = " & ARuecknr)
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
 
@@ -650,7 +645,7 @@ Partial Public Class TimeRecordData
             sqlcmd.ExecuteNonQuery()
 
         Catch ex As Exception
-            RaiseEvent OnLogEvent("ks001_T951Update_RueckNr", "IztErrLog", Now.ToString & "  --  Fehler bei Update T951_RueckNr = " & ARuecknr & ">" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
+            RaiseEvent OnLog("ks001_T951Update_RueckNr", "IztErrLog", Now.ToString & "  --  Fehler bei Update T951_RueckNr = " & ARuecknr & ">" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
         If ASql_T951 Is Nothing Then
