@@ -4,9 +4,10 @@
 cd "$(dirname "$0")/.."
 bash db/setup.sh || exit 1
 export LANG=de_DE.UTF-8 DOTNET_CLI_UI_LANGUAGE=en MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
-dotnet test tests/GalroRio.Tests --blame-hang-timeout 120s 2>&1 | tee /tmp/galrorio-test.log
+log=$(mktemp)
+dotnet test tests/GalroRio.Tests --blame-hang-timeout 120s "$@" 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
-line=$(grep -E "(Passed|Failed)!" /tmp/galrorio-test.log | tail -1)
+line=$(grep -E "(Passed|Failed)!" "$log" | tail -1)
 passed=$(echo "$line" | sed -n 's/.*Passed: *\([0-9]*\).*/\1/p')
 failed=$(echo "$line" | sed -n 's/.*Failed: *\([0-9]*\).*/\1/p')
 echo "${passed:-0} passed, ${failed:-0} failed"

@@ -38,6 +38,10 @@ Namespace Advantage.Data.Provider
                     Select Case key
                         Case "datasource", "server", "host"
                             If val.Contains("\") Then val = val.Substring(0, val.IndexOf("\"c))
+                            If val.Contains(",") Then
+                                csb.Port = CInt(val.Substring(val.IndexOf(","c) + 1))
+                                val = val.Substring(0, val.IndexOf(","c))
+                            End If
                             If val.ToUpperInvariant() = "(LOCAL)" OrElse val = "" Then val = "localhost"
                             csb.Host = val
                         Case "initialcatalog", "database"
@@ -46,8 +50,6 @@ Namespace Advantage.Data.Provider
                             csb.Username = val
                         Case "password", "pwd"
                             csb.Password = val
-                        Case "port"
-                            csb.Port = CInt(val)
                     End Select
                 Next
                 Inner.ConnectionString = csb.ConnectionString
