@@ -26,6 +26,7 @@ Namespace Advantage.Data.Provider
             RewriteMasterData(s)
             RewriteBookings(s)
             RewriteOrders(s)
+            RewriteOrderBookings(s)
             RewriteMaintenance(s)
             APositional = False
             If s.Contains("?") Then s = Positional(s, APositional)
@@ -104,6 +105,8 @@ Namespace Advantage.Data.Provider
         Partial Private Shared Sub RewriteBookings(ByRef s As String)
         End Sub
         Partial Private Shared Sub RewriteOrders(ByRef s As String)
+        End Sub
+        Partial Private Shared Sub RewriteOrderBookings(ByRef s As String)
         End Sub
         Partial Private Shared Sub RewriteMaintenance(ByRef s As String)
         End Sub
