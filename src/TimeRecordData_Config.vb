@@ -311,6 +311,7 @@ Partial Public Class TimeRecordData
 
         lds = ContentFormatter.GetDataSql("XSQL", ASql, lobjTa, Nothing, lsError, Nothing)
         If lds IsNot Nothing Then
+            lsError = ""
             ldt = lds.Tables("XSQL")
             If ldt IsNot Nothing Then
                 ADataSource = ldt
@@ -506,7 +507,7 @@ Partial Public Class TimeRecordData
         Dim lsValue As String
         Dim lsChanged As String
         Dim lxnd As XmlNode
-        Dim sqlex As System.Data.SqlClient.SqlException
+        Dim sqlex As Object
         Dim lbMsg As Boolean = False
         Dim lsMsg As String = ""
         Dim liTry As Integer = 0
@@ -580,7 +581,7 @@ Partial Public Class TimeRecordData
                         End If
                     End If
                     If AMsg = 1 Then lbMsg = True
-                    If TypeOf ex Is SqlException Then
+                    If TypeOf ex Is SqlException OrElse TypeOf ex Is Advantage.Data.Provider.AdsException Then
                         sqlex = ex
                         lsError = sqlex.Message
                         Select Case sqlex.Number
