@@ -249,6 +249,9 @@ Public Class MaintenanceTests
         Exec("insert into FX03_Test values ('x', 1, 'A'), ('y', 1, 'B'), ('z', 2, 'A')")
         Assert.True(TimeRecordData.CreateTable(name, fields, keys, False))
         Assert.Equal("y,z", Scalar("select string_agg(FX03_Text, ',' order by FX03_Text) from FX03_Test"))
+        keys.Put("B", "FX03_Typ")
+        Assert.True(TimeRecordData.DeleteTable(name, keys))
+        Assert.Equal("z", Scalar("select string_agg(FX03_Text, ',' order by FX03_Text) from FX03_Test"))
     End Sub
 
     ' --- Key check, raw select, row fields, audit columns, hours status ------------------------------------
