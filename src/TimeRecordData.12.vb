@@ -286,7 +286,7 @@ Partial Public Class TimeRecordData
 
         LClv_TA05.Put(SystemConfig.G_Comp.Nr, "TA05_FIRMANR")
         LClv_TA05.Put("", "TA05_KD_AUFNR")
-        LClv_TA05.Put("", "TA05_AUF_ART")
+        LClv_TA05.Put("", "TA05_AUFART")
 
         LClv_TA05.Put("", "TA05_ARTIKELNR")
         LClv_TA05.Put("", "TA05_ARTIKELBEZ")

@@ -138,8 +138,8 @@ Partial Public Class TimeRecordData
         lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ISTZEIT")
         lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_PRKN1")
         lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_PRKN2")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_TVLT")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_TVLTGrp")
+        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TVLT") & "'"
+        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TVLTGrp") & "'"
         lSqlStr = lSqlStr & ",'AU'"
         lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE2"), ",", ".")
         lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE2ZB"), ",", ".")

@@ -190,8 +190,8 @@ Partial Public Class TimeRecordData
         ls_SQL = ls_SQL & ") VALUES ("
         ls_SQL = ls_SQL & "'" & SystemConfig.G_Comp.Nr & "' "
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_BELEGNR") + "'"
-        ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_ERPNR1")
-        ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_ERPNR2")
+        ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_ERPNR1") + "'"
+        ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_ERPNR2") + "'"
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_STARTTERM_PLAN") + "'"
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_ENDTERM_PLAN") + "'"
         ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_IST_PERSNR")
@@ -210,10 +210,10 @@ Partial Public Class TimeRecordData
         ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_ME_PLUS")
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_TRGRWECHSEL") + "'"
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_TRGRNR") + "'"
-        ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_TVLT")
-        ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_TVLTGrp")
+        ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_TVLT") + "'"
+        ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_TVLTGrp") + "'"
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_ZUSART") + "'"
-        ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_LOHNGRP")
+        ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_LOHNGRP") + "'"
         ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_PRKN1")
         ls_SQL = ls_SQL + "," + AClv.GetValue("TA06_PRKN2")
         ls_SQL = ls_SQL + ",'" + AClv.GetValue("TA06_MATBUCH") + "'"

@@ -23,7 +23,7 @@ Partial Public Class TimeRecordData
         ' The statement is built inside the Try, so a value that SqlNumberValue cannot parse is
         ' logged here and the function returns False instead of throwing.
         Try
-        SqlStmLoc = "Update TA06_FAD1 set "
+        SqlStmLoc = "Update TA06_FAD3 set "
         SqlStmLoc = SqlStmLoc & "TA06_ErpNr1 = '" & QuoteSqlValue(AClv.GetValue("TA06_ERPNR1")) & "'"
         SqlStmLoc = SqlStmLoc & ",TA06_ErpNr2 = '" & QuoteSqlValue(AClv.GetValue("TA06_ERPNR2")) & "'"
         SqlStmLoc = SqlStmLoc & ",TA06_StartTerm_Plan = '" & QuoteSqlValue(AClv.GetValue("TA06_STARTTERM_PLAN")) & "'"

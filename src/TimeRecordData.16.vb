@@ -40,7 +40,7 @@ Partial Public Class TimeRecordData
         '2021-11-18 geändert da StartTerminIst immer gesetzt wurde
         If lStartDatum.Length > 0 Then
             lSql &= ", TA06_StartTerm_Ist = '" & lStartDatum & "' "
-            lSql &= ", TA06_StartPersNr = " & APersNr.ToString
+            lSql &= ", TA06_StartPersNr = " & APersnr_Start.ToString
         Else
             lSql &= ", TA06_StartTerm_Ist = NULL"
             lSql &= ", TA06_StartPersNr = 0"
@@ -50,7 +50,7 @@ Partial Public Class TimeRecordData
         '2021-11-18 geändert da EndTerminIst immer gesetzt wurde
         If lEndDatum.Length > 0 Then
             lSql &= ", TA06_EndTerm_Ist = '" & lEndDatum & "' "
-            lSql &= ", TA06_EndPersNr = " & APersNr.ToString
+            lSql &= ", TA06_EndPersNr = " & APersNr_End.ToString
         Else
             lSql &= ", TA06_EndTerm_Ist = NULL"
             lSql &= ", TA06_EndPersNr = 0"
@@ -399,8 +399,8 @@ Partial Public Class TimeRecordData
         lCVx.Put("", "TA06_MEEINHEIT")
         lCVx.Put("0", "TA06_MEFAKTOR")
         lCVx.Put("0", "TA06_SOLL_ME")
-        lCVx.Put("0", "TA06_SOLL_ME_MINPRO")
-        lCVx.Put("0", "TA06_SOLL_ME_PLUS")
+        lCVx.Put("0", "TA06_ME_MINPRO")
+        lCVx.Put("0", "TA06_ME_PLUS")
         lCVx.Put("0", "TA06_IST_ME")
         lCVx.Put("0", "TA06_IST_ME_GUT")
         lCVx.Put("0", "TA06_IST_ME_AUS")
@@ -440,6 +440,9 @@ Partial Public Class TimeRecordData
         lCVx.Put("", "TA06_LOHNGRP")
         lCVx.Put("0", "TA06_TEZB")
         lCVx.Put("0", "TA06_TRZB")
+        lCVx.Put("0", "TA06_TE2")
+        lCVx.Put("0", "TA06_TE2ZB")
+        lCVx.Put("0", "TA06_TE2_SOLL")
         lCVx.Put("0", "TA06_PRKN1")
         lCVx.Put("0", "TA06_PRKN2")
         lCVx.Put("", "TA06_TVLT")
@@ -561,8 +564,8 @@ Partial Public Class TimeRecordData
         lCVx.Put("0", "TA06_TE2")
         lCVx.Put("0", "TA06_TE2ZB")
         lCVx.Put("0", "TA06_TE2_SOLL")
-        lCVx.Put("0", "TA06_SOLL_ME_MINPRO")
-        lCVx.Put("0", "TA06_SOLL_ME_PLUS")
+        lCVx.Put("0", "TA06_ME_MINPRO")
+        lCVx.Put("0", "TA06_ME_PLUS")
         lCVx.Put("", "TA06_TRGRWECHSEL")
         lCVx.Put("", "TA06_TRGRNR")
         lCVx.Put("", "TA06_TVLT")

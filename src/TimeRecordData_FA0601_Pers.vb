@@ -563,8 +563,7 @@ Partial Public Class TimeRecordData
         ts_SQL += " from TA06_FAD1 as a "
         ts_SQL += " inner join TA06_FAD2 as b on b.TA06_FirmaNr = a.TA06_FirmaNr and b.TA06_BelegNr = a.TA06_BelegNr "
         ts_SQL += " and b.TA06_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
-        ts_SQL += " and TA06_Platz_Ist = '" & AT905_Nr & "'"
-        ts_SQL += " and TA06_Auf_Stat = '" & AAufStat & "'"
+        ts_SQL += " and b.TA06_Platz_Ist = '" & AT905_Nr & "'"
         ' As in the other methods, the shared timestamp restricts the copy to rows just changed in
         ' TA06_FAD2.
         ts_SQL += " and b.TA06_Aenderung ='" & ts_endterm_ist & "'"
