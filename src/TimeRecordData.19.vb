@@ -526,9 +526,8 @@ Partial Public Class TimeRecordData
 
       Dim x_datetime As String
 
-      ' Format 20 is used here for the exact match on the start timestamp, while the other lookups
-      ' use format 3.
-      x_datetime = GetDate(20, ADatumTs, SysVar.G_SepDate, SysVar.G_SepTime, True)
+      ' Whole seconds, as every writer stores TA51_AnfangTS (format 3).
+      x_datetime = GetDate(3, ADatumTs, SysVar.G_SepDate, SysVar.G_SepTime, True)
 
       Sqlx = "Select Top 1 * from dbo.TA51_FAB1 where "
       Sqlx = Sqlx & "TA51_FirmaNr = '" & G_Comp.Nr & "' "
