@@ -286,6 +286,7 @@ Partial Public Class ContentFormatter
                sqlex = DirectCast(ex, SqlException)
                Fehler = sqlex.Number.ToString & ", " & ex.Message
             End If
+            If TypeOf ex Is AdsException Then Fehler = DirectCast(ex, AdsException).Number.ToString & ", " & ex.Message
 
             RaiseEvent OnError("UpdateData", ex, TName, "")
          End Try

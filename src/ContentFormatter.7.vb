@@ -354,8 +354,8 @@ Partial Public Class ContentFormatter
       MeMonth = DaltetecHelper.GetDate(12, MeDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
       MeDate = DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False)
     End If
-    ' The start date takes its month from the current date and its year from MeDate.
-    MeMonth = DaltetecHelper.GetDate(12, Now, SysVar.G_SepDate, SysVar.G_SepTime, False)
+    ' The start date is the first of MeDate's month.
+    MeMonth = DaltetecHelper.GetDate(12, MeDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
     MeYear = DaltetecHelper.GetDate(13, MeDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
     aDateFrom = CDate(DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False))
     aDateFrom = DaltetecHelper.GetDate(5, CDate(aDateFrom), SysVar.G_SepDate, SysVar.G_SepTime, True)

@@ -260,11 +260,10 @@ Partial Public Class ContentFormatter
         ' Add-Parameters for Fields (if in Collection)
         If Not AClFields Is Nothing Then
             For i = 1 To AClFields.Count
-                ' The name is "@p", then the 1-based position, then the field name, e.g. field
-                ' "Name" at position 2 gives "@p2Name". AClValues needs at least as many items as
-                ' AClFields.
-                CmdSql.Parameters.Add(New SqlClient.SqlParameter("@p" & i.ToString & AClFields.Item(i).ToString, SqlDbType.VarChar))
-                CmdSql.Parameters.Item("@p" & i.ToString & AClFields.Item(i).ToString).Value = AClValues.Item(i)
+                ' The name is "@p" and the field name, as the SQL text reads it, e.g. "@pName".
+                ' AClValues needs at least as many items as AClFields.
+                Dim p As IDbDataParameter = CmdSql.CreateParameter() : p.ParameterName = "@p" & AClFields.Item(i).ToString : CmdSql.Parameters.Add(p)
+                CmdSql.Parameters.Item("@p" & AClFields.Item(i).ToString).Value = AClValues.Item(i)
             Next
         End If
 
@@ -273,7 +272,7 @@ Partial Public Class ContentFormatter
             For i = 1 To AClWhereField.Count
                 ' A where field without a matching value gets no parameter.
                 If AClWhereVal.Count >= i Then
-                    CmdSql.Parameters.Add(New SqlClient.SqlParameter("@pw" & i.ToString & AClWhereField.Item(i).ToString, SqlDbType.VarChar))
+                    Dim pw As IDbDataParameter = CmdSql.CreateParameter() : pw.ParameterName = "@pw" & i.ToString & AClWhereField.Item(i).ToString : CmdSql.Parameters.Add(pw)
                     whexp1 = AClWhereVal(i).ToString
                     CmdSql.Parameters.Item("@pw" & i.ToString & AClWhereField.Item(i).ToString).Value = AClWhereVal.Item(i)
                 End If
@@ -305,7 +304,7 @@ Partial Public Class ContentFormatter
         Dim LocCmd As IDbCommand = Nothing
         Dim LocFreeCmd As Boolean = False
         Dim logSql As Boolean = False
-        Dim sqlex As SqlClient.SqlException
+        Dim sqlex As Object
         Dim RetryCount = 0
         Dim Executing As Boolean = False
 
@@ -417,7 +416,7 @@ Partial Public Class ContentFormatter
                         RaiseEvent OnError(ASender, ex, ASql, AAddErrText)
                     End If
 
-                    If TypeOf (ex) Is SqlClient.SqlException Then
+                    If TypeOf (ex) Is SqlClient.SqlException OrElse TypeOf (ex) Is AdsException Then
                         sqlex = ex
                         If sqlex.Number = 1204 Or sqlex.Number = 1205 Then
                             ' DeadLock
@@ -536,6 +535,8 @@ Partial Public Class ContentFormatter
                             CmdSql.Parameters.Add(New SqlClient.SqlParameter("@pw" & i.ToString & AClWhereField.Item(i).ToString, SqlDbType.VarChar))
                         Case "OLEDB"
                             CmdSql.Parameters.Add(New System.Data.OleDb.OleDbParameter("@pw" & i.ToString & AClWhereField.Item(i).ToString, OleDb.OleDbType.VarChar))
+                        Case "ADV"
+                            CmdSql.Parameters.Add(New AdsParameter("@pw" & i.ToString & AClWhereField.Item(i).ToString, DbType.String))
                     End Select
 
                     ' Where values are always passed as strings.

@@ -193,6 +193,8 @@ Public Class SystemConfig
             GCLV_Global.Put(SysVar.cPelnefenComp, "$SUWECOMP")
             GCLV_Global.Put("info@vendor.example", "$SUWEMAIL")
             GCLV_Global.Put("www.vendor.example", "$SUWEWEB")
+            GCL_Vars.Clear()
+            For Each c As CollectionVars In {GCLV_Global, GCLV_Msg, GCLV_Print, ApplicationSettings, HelpSettings} : GCL_Vars.Add(c, c.Name) : Next
 
         Catch ex As Exception
             AMsg += "Init Variable:" + ex.Message + vbNewLine

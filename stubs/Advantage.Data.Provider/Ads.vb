@@ -228,7 +228,7 @@ Namespace Advantage.Data.Provider
         End Sub
 
         Protected Overrides Function CreateDbParameter() As DbParameter
-            Return New NpgsqlParameter()
+            Return New AdsParameter()
         End Function
 
         ' Hands the translated text and the parameters to Npgsql. Text values go untyped, so that
@@ -270,6 +270,19 @@ Namespace Advantage.Data.Provider
                 Throw New AdsException(ex)
             End Try
         End Function
+    End Class
+
+    ' A parameter of a command, named as the SQL text reads it (@name).
+    Public Class AdsParameter
+        Inherits NpgsqlParameter
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal AName As String, ByVal AType As DbType)
+            ParameterName = AName
+            DbType = AType
+        End Sub
     End Class
 
     Public Class AdsDataAdapter
