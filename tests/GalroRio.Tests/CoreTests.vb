@@ -264,6 +264,10 @@ Public Class CoreTests
         Assert.Contains("Abel", ds.Tables("T910_Personalliste").Rows.Cast(Of DataRow).Select(Function(x) CStr(x("T910_Name"))))
         Assert.DoesNotContain("Ahrens", ds.Tables("T910_Personalliste").Rows.Cast(Of DataRow).Select(Function(x) CStr(x("T910_Name"))))
 
+        Exec("insert into T945_Gleitzeitkonto (T945_FirmaNr, T945_PersNr, T945_LAKonto, T945_Datum, T945_Lohnart, T945_Stunde) values ('01', 1001, 'FLEX', '10.03.2025', 'A1', 1.5)")
+        ds = ContentFormatter.GetData("T945_Gleitzeitkonto", "", "", Cl("01", "1001", "FLEX", "10.03.2025", "A1"), Nothing, da)
+        Assert.Equal(1.5D, CDec(ds.Tables("T945_Gleitzeitkonto").Rows.Cast(Of DataRow).Single()("T945_Stunde")))
+
         Dim t900 As Collection = Cl("T900_GlobalParam")
         Assert.Equal(1, ContentFormatter.ExecuteSql("INSERT", t900, Cl("T900_FirmaNr", "T900_FieldName", "T900_Value"), Cl("01", "A_Z", "z"), Nothing, Nothing, Nothing))
         Assert.Equal(1, ContentFormatter.ExecuteSql("INSERT", t900, Cl("T900_FirmaNr", "T900_FieldName", "T900_Value"), Cl("01", "A_A", "a"), Nothing, Nothing, Nothing))
