@@ -71,7 +71,8 @@ Partial Public Class TimeRecordData
     ''' <summary>
     ''' Each argument that is not Nothing adds one assignment, and Nothing leaves that column
     ''' unchanged. The time type is written first without a comma; the other columns follow it with
-    ''' a leading comma. The rest of the flow matches T951Update_SA.
+    ''' a leading comma, dropped when no time type stands before them. The rest of the flow matches
+    ''' T951Update_SA.
     ''' </summary>
     Public Shared Function T951Update_KstZA(APersNr As Long, ADatumTS As Date, ATagId As Date, AZA As Object, ATaetigkeit As Object, AKst As Object, AT905 As Object, ByRef ASql_T951 As IDbCommand) As Object
 
@@ -120,6 +121,7 @@ Partial Public Class TimeRecordData
         If ATaetigkeit IsNot Nothing Then
             wSql = wSql & " ,T951_Taetigkeit = '" & SqlText(ATaetigkeit) & "'"
         End If
+        wSql = Replace(wSql, " Set  ,", " Set ")
 
         wSql = wSql & " where "
         wSql = wSql & " T951_FirmaNR = '" & SystemConfig.G_Comp.Nr & "' "

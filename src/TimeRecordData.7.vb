@@ -532,6 +532,7 @@ Partial Public Class TimeRecordData
         Dim NewTagId As Date
         Dim NowTagId As Date = ATSAct
 
+        SysVar.G_TagIdNS = CInt(Val(T900GetValue(SysVar.cGPTagIdNS)))
         NowTxt = DaltetecHelper.GetDate(5, adr_t951last("T951_DatumTs"), SysVar.G_SepDate, SysVar.G_SepTime, True)
         ' Rebuilds the last booking's calendar date at midnight by cutting the date text at
         ' positions 1, 4 and 7. This holds only while format 5 yields two-digit fields at
@@ -609,6 +610,7 @@ Partial Public Class TimeRecordData
         Dim tsL As TimeSpan
         Dim NowTagId As Date
 
+        SysVar.G_TagIdNS = CInt(Val(T900GetValue(SysVar.cGPTagIdNS)))
         NowTagId = DaltetecHelper.GetDate(5, ATS, SysVar.G_SepDate, SysVar.G_SepTime, False)
         tsL = ATS.Subtract(NowTagId)
 
@@ -628,6 +630,7 @@ Partial Public Class TimeRecordData
         Dim ts As System.TimeSpan
         Dim tsA As System.TimeSpan
 
+        SysVar.G_TagIdNS = CInt(Val(T900GetValue(SysVar.cGPTagIdNS)))
         ts = ATS.Subtract(ALastTS)  'last Day
 
         NowTagId = DaltetecHelper.GetDate(5, ATS, SysVar.G_SepDate, SysVar.G_SepTime, False)
