@@ -328,7 +328,7 @@ Partial Public Class TimeRecordData
                 ' Characters 1-2 are the day and 4-5 the month, so both need two digits.
                 If InStr(Datum, ".") > 0 Then
                     ' Feiertag als festes Datum angegeben TT.MM
-                    Datum = DaltetecHelper.SetDate(Mid(Datum, 4, 2), Mid(Datum, 1, 2), AYear, SysVar.G_SepDate, SysVar.G_SepTime, False)
+                    Datum = DaltetecHelper.SetDate(Mid(Datum, 1, 2), Mid(Datum, 4, 2), AYear, SysVar.G_SepDate, SysVar.G_SepTime, False)
                 Else
                     ' Tag relativ zu Ostersonntag (float)
                     Tag = Datum

@@ -127,6 +127,7 @@ Partial Public Class TimeRecordData
                     R_T921 = New ShiftDefinition
                     R_T921.Nr = Drow("T921_Nr")
                     R_T921.TagesGruppe = Drow("T921_TagesGruppe")
+                    R_T921.Schicht = Drow("T921_Schicht")
                     R_T921.Bez = Drow("T921_Bez")
                     R_T921.BuArt = Drow("T921_BuArt")
                     R_T921.StartTime1 = Drow("T921_Beginn_01")
@@ -318,7 +319,7 @@ Partial Public Class TimeRecordData
             End If
         End If
         ' Wenn kein ZM gefunden - dann den Standard versuchen
-        If aZMDetail Is Nothing Then
+        If aZMDetail.Nr.Length = 0 Then
 
             ' Only empty parts are replaced: the model by AZM, the day group by "N". Parts taken
             ' from the combined code are kept.

@@ -377,7 +377,6 @@ Partial Public Class TimeRecordData
                                 GetText = CStr(dr("S903_Text"))
 
                             End If
-                            If SysVar.G_SHOWFIELDNAME Then GetText &= " | " & AId
 
                             dt.Dispose()
                             dt = Nothing
@@ -558,7 +557,6 @@ Partial Public Class TimeRecordData
                                 GetTextNew = CStr(dr("S903_Text"))
 
                             End If
-                            If SysVar.G_SHOWFIELDNAME Then GetTextNew &= " | " & AId
 
                             dt.Dispose()
                             dt = Nothing

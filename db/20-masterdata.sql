@@ -1,0 +1,454 @@
+-- Master data and configuration: texts, people, print settings, groups, holidays, time models,
+-- time types, wage types, calendars, periods, order masters, help texts, leave accounts, day groups.
+-- Each table: key columns first (order of ContentFormatter.4.vb GetWhereFields), then the other
+-- columns one by one, so that another file may create the same table first.
+SET client_min_messages TO warning;
+SET search_path TO dbo, public;
+
+-- Texts and aliases ------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS S903_Sprache (S903_ID varchar(100) NOT NULL, S903_Sprachkn varchar(10) NOT NULL, PRIMARY KEY (S903_ID, S903_Sprachkn));
+ALTER TABLE S903_Sprache ADD COLUMN IF NOT EXISTS S903_Text varchar(2000);
+ALTER TABLE S903_Sprache ADD COLUMN IF NOT EXISTS S903_TextTyp varchar(20);
+ALTER TABLE S903_Sprache ADD COLUMN IF NOT EXISTS S903_Anlage timestamp;
+ALTER TABLE S903_Sprache ADD COLUMN IF NOT EXISTS S903_Aenderung timestamp;
+ALTER TABLE S903_Sprache ADD COLUMN IF NOT EXISTS S903_User varchar(50);
+
+-- Customer's own wording of a text.
+CREATE TABLE IF NOT EXISTS S903_Sprache_k (S903_ID varchar(100) NOT NULL, S903_Sprachkn varchar(10) NOT NULL, PRIMARY KEY (S903_ID, S903_Sprachkn));
+ALTER TABLE S903_Sprache_k ADD COLUMN IF NOT EXISTS S903_TextTyp varchar(20);
+ALTER TABLE S903_Sprache_k ADD COLUMN IF NOT EXISTS S903_Text varchar(2000);
+
+-- All texts of a language, the customer's wording first.
+CREATE OR REPLACE FUNCTION kstf_S903(p_lang varchar)
+RETURNS TABLE (S903_ID varchar, S903_Text varchar) LANGUAGE sql AS $$
+  SELECT a.S903_ID, coalesce(k.S903_Text, a.S903_Text)
+  FROM S903_Sprache a LEFT JOIN S903_Sprache_k k ON k.S903_ID = a.S903_ID AND k.S903_Sprachkn = a.S903_Sprachkn
+  WHERE a.S903_Sprachkn = p_lang
+$$;
+
+-- One text of a type by its id, else by the alias.
+CREATE OR REPLACE FUNCTION kstf_S903GetText(p_lang varchar, p_typ varchar, p_id varchar, p_alias varchar)
+RETURNS TABLE (S903_ID varchar, S903_Text varchar) LANGUAGE sql AS $$
+  SELECT a.S903_ID, coalesce(k.S903_Text, a.S903_Text)
+  FROM S903_Sprache a LEFT JOIN S903_Sprache_k k ON k.S903_ID = a.S903_ID AND k.S903_Sprachkn = a.S903_Sprachkn
+  WHERE a.S903_Sprachkn = p_lang AND a.S903_TextTyp = p_typ
+    AND (a.S903_ID = p_id OR (p_alias <> '' AND a.S903_ID = p_alias))
+  ORDER BY (a.S903_ID = p_id) DESC
+  LIMIT 1
+$$;
+
+-- All texts of a language keyed by type and id (MId); the text is the third column.
+CREATE OR REPLACE FUNCTION kstf_S903GetTextAll(p_lang varchar)
+RETURNS TABLE (MId varchar, S903_ID varchar, S903_Text varchar) LANGUAGE sql AS $$
+  SELECT (coalesce(a.S903_TextTyp, '') || a.S903_ID)::varchar, a.S903_ID, coalesce(k.S903_Text, a.S903_Text)
+  FROM S903_Sprache a LEFT JOIN S903_Sprache_k k ON k.S903_ID = a.S903_ID AND k.S903_Sprachkn = a.S903_Sprachkn
+  WHERE a.S903_Sprachkn = p_lang
+$$;
+
+CREATE TABLE IF NOT EXISTS S983_AliasText (S983_Nr varchar(50) NOT NULL, PRIMARY KEY (S983_Nr));
+ALTER TABLE S983_AliasText ADD COLUMN IF NOT EXISTS S983_Column varchar(100);
+
+CREATE TABLE IF NOT EXISTS S990_Hilfe (S990_HelpNr varchar(100) NOT NULL, S990_Sprachkz varchar(10) NOT NULL, PRIMARY KEY (S990_HelpNr, S990_Sprachkz));
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_BenRecht integer DEFAULT 0;
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_Text varchar(4000);
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_FileName varchar(255);
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_Bez varchar(255);
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_Main varchar(100);
+ALTER TABLE S990_Hilfe ADD COLUMN IF NOT EXISTS S990_Detail varchar(100);
+
+-- Configuration exports --------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS S997_Config (S997_Ben varchar(50) NOT NULL, S997_Anwendung varchar(50) NOT NULL, S997_TableView varchar(100) NOT NULL, S997_Typ varchar(20) NOT NULL,
+  PRIMARY KEY (S997_Ben, S997_Anwendung, S997_TableView, S997_Typ));
+ALTER TABLE S997_Config ADD COLUMN IF NOT EXISTS S997_Config text;
+ALTER TABLE S997_Config ADD COLUMN IF NOT EXISTS S997_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS P030_Print (P030_FirmaNr varchar(10) NOT NULL, P030_Name varchar(100) NOT NULL, P030_Anwendung varchar(50) NOT NULL, P030_TableView varchar(100) NOT NULL,
+  P030_Ben varchar(50) NOT NULL DEFAULT '', PRIMARY KEY (P030_FirmaNr, P030_Name, P030_Anwendung, P030_TableView, P030_Ben));
+ALTER TABLE P030_Print ADD COLUMN IF NOT EXISTS P030_Config text;
+
+CREATE TABLE IF NOT EXISTS S935_Schichten (S935_FirmaNr varchar(10) NOT NULL, S935_Nr varchar(20) NOT NULL, PRIMARY KEY (S935_FirmaNr, S935_Nr));
+ALTER TABLE S935_Schichten ADD COLUMN IF NOT EXISTS S935_Bez varchar(100);
+ALTER TABLE S935_Schichten ADD COLUMN IF NOT EXISTS S935_Sort integer DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS S984_Referenz (S984_Typ varchar(20) NOT NULL, S984_RefId varchar(100) NOT NULL, PRIMARY KEY (S984_Typ, S984_RefId));
+ALTER TABLE S984_Referenz ADD COLUMN IF NOT EXISTS S984_Text varchar(2000);
+
+CREATE TABLE IF NOT EXISTS S993_TerminalGroups (S993_FirmaNr varchar(10) NOT NULL, S993_Nr varchar(20) NOT NULL, S993_Terminal varchar(50) NOT NULL,
+  PRIMARY KEY (S993_FirmaNr, S993_Nr, S993_Terminal));
+ALTER TABLE S993_TerminalGroups ADD COLUMN IF NOT EXISTS S993_Bez varchar(100);
+ALTER TABLE S993_TerminalGroups ADD COLUMN IF NOT EXISTS S993_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS SA00_AufStat (SA00_Nr varchar(10) NOT NULL, PRIMARY KEY (SA00_Nr));
+ALTER TABLE SA00_AufStat ADD COLUMN IF NOT EXISTS SA00_Bez varchar(100);
+CREATE TABLE IF NOT EXISTS SA01_AufStatErf (SA01_Nr varchar(10) NOT NULL, PRIMARY KEY (SA01_Nr));
+ALTER TABLE SA01_AufStatErf ADD COLUMN IF NOT EXISTS SA01_Bez varchar(100);
+
+-- Terminals ---------------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS S998_ConfigTerm (S998_FirmaNr varchar(10) NOT NULL, S998_Nr varchar(50) NOT NULL, PRIMARY KEY (S998_FirmaNr, S998_Nr));
+ALTER TABLE S998_ConfigTerm ADD COLUMN IF NOT EXISTS S998_ConfXML text;
+ALTER TABLE S998_ConfigTerm ADD COLUMN IF NOT EXISTS S998_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS X998_ConfigTerm (X998_FirmaNr varchar(10) NOT NULL, X998_Nr varchar(50) NOT NULL, PRIMARY KEY (X998_FirmaNr, X998_Nr));
+ALTER TABLE X998_ConfigTerm ADD COLUMN IF NOT EXISTS X998_TermVersion varchar(50);
+ALTER TABLE X998_ConfigTerm ADD COLUMN IF NOT EXISTS X998_LastStart timestamp;
+ALTER TABLE X998_ConfigTerm ADD COLUMN IF NOT EXISTS X998_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS X999_COMPort (X999_FirmaNr varchar(10) NOT NULL, X999_Nr varchar(50) NOT NULL, X999_PortName varchar(20) NOT NULL,
+  PRIMARY KEY (X999_FirmaNr, X999_Nr, X999_PortName));
+ALTER TABLE X999_COMPort ADD COLUMN IF NOT EXISTS X999_BaudRate integer;
+ALTER TABLE X999_COMPort ADD COLUMN IF NOT EXISTS X999_Aenderung timestamp;
+
+-- Import definitions read by TI05Read through kstf_TI05Read.
+CREATE TABLE IF NOT EXISTS TI05_Import (TI05_FirmaNr varchar(10) NOT NULL, TI05_Typ varchar(20) NOT NULL, TI05_Bez varchar(100) NOT NULL,
+  PRIMARY KEY (TI05_FirmaNr, TI05_Typ, TI05_Bez));
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Art varchar(1);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Path varchar(255);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Ext varchar(20);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Sep varchar(5);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Intervall integer DEFAULT 0;
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_LogPath varchar(255);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_DelFiles integer DEFAULT 0;
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_SumLog integer DEFAULT 0;
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_TopDirOnly integer DEFAULT 0;
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Platz varchar(50);
+ALTER TABLE TI05_Import ADD COLUMN IF NOT EXISTS TI05_Aenderung timestamp;
+
+-- The import definitions of a type, shortest interval first, with the time they were read.
+CREATE OR REPLACE FUNCTION kstf_TI05Read(p_firmanr varchar, p_typ varchar)
+RETURNS TABLE (TI05_Typ varchar, TI05_Bez varchar, TI05_Art varchar, TI05_Path varchar, TI05_Ext varchar, TI05_Sep varchar,
+  TI05_Intervall integer, TI05_LogPath varchar, TI05_DelFiles integer, TI05_SumLog integer, TI05_TopDirOnly integer,
+  TI05_Platz varchar, TI05_Aenderung timestamp, Readed timestamp) LANGUAGE sql AS $$
+  SELECT TI05_Typ, TI05_Bez, TI05_Art, TI05_Path, TI05_Ext, TI05_Sep, TI05_Intervall, TI05_LogPath, TI05_DelFiles, TI05_SumLog,
+         TI05_TopDirOnly, TI05_Platz, TI05_Aenderung, localtimestamp
+  FROM TI05_Import WHERE TI05_FirmaNr = p_firmanr AND TI05_Typ = p_typ
+  ORDER BY TI05_Intervall, TI05_Bez
+$$;
+
+-- People ------------------------------------------------------------------------------------------
+ALTER TABLE T910_Personalliste ADD COLUMN IF NOT EXISTS T910_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS T912_PersCard (T912_FirmaNr varchar(10) NOT NULL, T912_Nr bigint NOT NULL, PRIMARY KEY (T912_FirmaNr, T912_Nr));
+ALTER TABLE T912_PersCard ADD COLUMN IF NOT EXISTS T912_PersNr bigint;
+ALTER TABLE T912_PersCard ADD COLUMN IF NOT EXISTS T912_Aenderung timestamp;
+
+-- The staff of a company with their cards; a row changes when the person or the card changes.
+CREATE OR REPLACE FUNCTION kstf_T910T912(p_firmanr varchar)
+RETURNS TABLE (T910_FirmaNr varchar, T910_Nr integer, T910_Name varchar, T910_Vorname varchar, T912_Nr bigint, T910_Aenderung timestamp) LANGUAGE sql AS $$
+  SELECT p.T910_FirmaNr, p.T910_Nr, p.T910_Name, p.T910_Vorname, c.T912_Nr, greatest(p.T910_Aenderung, c.T912_Aenderung)
+  FROM T910_Personalliste p LEFT JOIN T912_PersCard c ON c.T912_FirmaNr = p.T910_FirmaNr AND c.T912_PersNr = p.T910_Nr
+  WHERE p.T910_FirmaNr = p_firmanr
+$$;
+
+CREATE TABLE IF NOT EXISTS T957_PersInfo (T957_FirmaNr varchar(10) NOT NULL, T957_Nr bigint NOT NULL, T957_Datum timestamp NOT NULL, PRIMARY KEY (T957_FirmaNr, T957_Nr, T957_Datum));
+ALTER TABLE T957_PersInfo ADD COLUMN IF NOT EXISTS T957_Info varchar(2000);
+ALTER TABLE T957_PersInfo ADD COLUMN IF NOT EXISTS T957_Aenderung timestamp;
+
+-- Groups, cost centres, workplaces, locks ---------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T903_Gruppen (T903_FirmaNr varchar(10) NOT NULL, T903_Nr varchar(20) NOT NULL, PRIMARY KEY (T903_FirmaNr, T903_Nr));
+ALTER TABLE T903_Gruppen ADD COLUMN IF NOT EXISTS T903_Bez varchar(100);
+ALTER TABLE T903_Gruppen ADD COLUMN IF NOT EXISTS T903_PrErg integer DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS T904_Kostenstellen (T904_FirmaNr varchar(10) NOT NULL, T904_Nr varchar(20) NOT NULL, PRIMARY KEY (T904_FirmaNr, T904_Nr));
+ALTER TABLE T904_Kostenstellen ADD COLUMN IF NOT EXISTS T904_Bez varchar(100);
+ALTER TABLE T904_Kostenstellen ADD COLUMN IF NOT EXISTS T904_GruppeNr varchar(20);
+ALTER TABLE T904_Kostenstellen ADD COLUMN IF NOT EXISTS T904_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS T905_ArbMasch (T905_FirmaNr varchar(10) NOT NULL, T905_Nr varchar(20) NOT NULL, PRIMARY KEY (T905_FirmaNr, T905_Nr));
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Bez varchar(100);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Bez2 varchar(100);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_KstNr varchar(20);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_ArbGrNr varchar(20);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Buart varchar(10);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Schleuse varchar(20);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Stellplatz varchar(50);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_TA25Kn varchar(10);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_TaetGrp varchar(20);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Terminal varchar(50);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Typ varchar(10);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Art varchar(10);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_ZG varchar(20);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Img varchar(255);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_StartScreen varchar(50);
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Sort integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Inaktiv integer NOT NULL DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_AgSum integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_CreateFA integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Freigabe integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Split integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Akkord integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Leist integer DEFAULT 0;
+ALTER TABLE T905_ArbMasch ADD COLUMN IF NOT EXISTS T905_Aenderung timestamp;
+
+CREATE TABLE IF NOT EXISTS G905_TermPlatz (G905_FirmaNr varchar(10) NOT NULL, G905_Nr varchar(20) NOT NULL, G905_Lfdnr integer NOT NULL, PRIMARY KEY (G905_FirmaNr, G905_Nr, G905_Lfdnr));
+ALTER TABLE G905_TermPlatz ADD COLUMN IF NOT EXISTS G905_Platz varchar(20);
+
+CREATE TABLE IF NOT EXISTS T906_GruppeKst (T906_FirmaNr varchar(10) NOT NULL, T906_Gruppe varchar(20) NOT NULL, T906_Kst varchar(20) NOT NULL, PRIMARY KEY (T906_FirmaNr, T906_Gruppe, T906_Kst));
+ALTER TABLE T906_GruppeKst ADD COLUMN IF NOT EXISTS T906_AktivLeistung integer DEFAULT 0;
+ALTER TABLE T906_GruppeKst ADD COLUMN IF NOT EXISTS T906_AktivQualitaet integer DEFAULT 0;
+ALTER TABLE T906_GruppeKst ADD COLUMN IF NOT EXISTS T906_Anlage timestamp;
+ALTER TABLE T906_GruppeKst ADD COLUMN IF NOT EXISTS T906_Aenderung timestamp;
+ALTER TABLE T906_GruppeKst ADD COLUMN IF NOT EXISTS T906_User varchar(50);
+
+CREATE TABLE IF NOT EXISTS T907_Schleuse (T907_FirmaNr varchar(10) NOT NULL, T907_Nr varchar(20) NOT NULL, PRIMARY KEY (T907_FirmaNr, T907_Nr));
+ALTER TABLE T907_Schleuse ADD COLUMN IF NOT EXISTS T907_Bez varchar(100);
+ALTER TABLE T907_Schleuse ADD COLUMN IF NOT EXISTS T907_Spalte integer DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS T908_GruppePlatz (T908_FirmaNr varchar(10) NOT NULL, T908_Nr varchar(20) NOT NULL, T908_Gruppe varchar(20) NOT NULL, PRIMARY KEY (T908_FirmaNr, T908_Nr, T908_Gruppe));
+
+-- Holidays: S933_Datum is "TT.MM" for a fixed day or a day count from Easter Sunday.
+CREATE TABLE IF NOT EXISTS S933_Feiertage (S933_Id integer NOT NULL, PRIMARY KEY (S933_Id));
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_Nr varchar(20);
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_Datum varchar(10);
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_Bez varchar(100);
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_BundKz varchar(10);
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_Feiertag varchar(20);
+ALTER TABLE S933_Feiertage ADD COLUMN IF NOT EXISTS S933_TextId varchar(100);
+
+-- Rounding, time models, time types ---------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T919_Runden (T919_FirmaNr varchar(10) NOT NULL, T919_SFolge integer NOT NULL, T919_Satzart varchar(1) NOT NULL, T919_SatzartNext varchar(1) NOT NULL,
+  T919_Time varchar(8) NOT NULL, PRIMARY KEY (T919_FirmaNr, T919_SFolge, T919_Satzart, T919_SatzartNext, T919_Time));
+
+CREATE TABLE IF NOT EXISTS T920_Zeitmodell_Kopf (T920_FirmaNr varchar(10) NOT NULL, T920_Nr varchar(20) NOT NULL, T920_GueltigAb timestamp NOT NULL, PRIMARY KEY (T920_FirmaNr, T920_Nr, T920_GueltigAb));
+ALTER TABLE T920_Zeitmodell_Kopf ADD COLUMN IF NOT EXISTS T920_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS T921_Zeitmodell_Details (T921_FirmaNr varchar(10) NOT NULL, T921_Nr varchar(20) NOT NULL, T921_TagesGruppe varchar(20) NOT NULL,
+  T921_GueltigAb timestamp NOT NULL, T921_Schicht integer NOT NULL, PRIMARY KEY (T921_FirmaNr, T921_Nr, T921_TagesGruppe, T921_GueltigAb, T921_Schicht));
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Bez varchar(100) NOT NULL DEFAULT '';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_BuArt varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Beginn_01 varchar(8) NOT NULL DEFAULT '00:00:00';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Ende_01 varchar(8) NOT NULL DEFAULT '00:00:00';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Beginn_02 varchar(8) NOT NULL DEFAULT '00:00:00';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Ende_02 varchar(8) NOT NULL DEFAULT '00:00:00';
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA1 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA2 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA3 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA4 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA5 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA1_Auto integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA2_Auto integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA3_Auto integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA4_Auto integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_PA5_Auto integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_SollZeit integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_NormalZeit integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_RundWert_01 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_RundWert_02 integer NOT NULL DEFAULT 0;
+ALTER TABLE T921_Zeitmodell_Details ADD COLUMN IF NOT EXISTS T921_Toleranz integer;
+
+CREATE TABLE IF NOT EXISTS T925_Zeitarten (T925_FirmaNr varchar(10) NOT NULL, T925_Nr varchar(20) NOT NULL, PRIMARY KEY (T925_FirmaNr, T925_Nr));
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Gruppe varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_RundGrp varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_RundWert integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_GLRel integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_La varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Anzeige integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_AnzeigeBasKal integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Farbe varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Bez varchar(100) NOT NULL DEFAULT '';
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_RegelAz integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Arbeitstag numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_FAVerteilung integer NOT NULL DEFAULT 0;
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_Kategorie varchar(20);
+ALTER TABLE T925_Zeitarten ADD COLUMN IF NOT EXISTS T925_LAZuschl varchar(20);
+
+CREATE TABLE IF NOT EXISTS T926_Zeitarten_GR (T926_FirmaNr varchar(10) NOT NULL, T926_Nr varchar(20) NOT NULL, PRIMARY KEY (T926_FirmaNr, T926_Nr));
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_KurzKn varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_Typ varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_Art varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkAuf_01 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkAuf_02 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkAuf_03 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkAuf_04 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkAuf_05 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkPar_01 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkPar_02 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkPar_03 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkPar_04 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_FunkPar_05 integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_Rund_G numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_Rund_K numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_Sollzeit integer NOT NULL DEFAULT 0;
+ALTER TABLE T926_Zeitarten_GR ADD COLUMN IF NOT EXISTS T926_IstZeitRel integer NOT NULL DEFAULT 0;
+
+-- Flexitime profile -------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T947_GleitMinMax (T947_FirmaNr varchar(10) NOT NULL, T947_Nr varchar(20) NOT NULL, PRIMARY KEY (T947_FirmaNr, T947_Nr));
+ALTER TABLE T947_GleitMinMax ADD COLUMN IF NOT EXISTS T947_GlMin numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T947_GleitMinMax ADD COLUMN IF NOT EXISTS T947_GlMax numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T947_GleitMinMax ADD COLUMN IF NOT EXISTS T947_GlRed numeric(18,4) NOT NULL DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS T948_GleitStdGehalt (T948_FirmaNr varchar(10) NOT NULL, T948_Nr varchar(20) NOT NULL, PRIMARY KEY (T948_FirmaNr, T948_Nr));
+ALTER TABLE T948_GleitStdGehalt ADD COLUMN IF NOT EXISTS T948_Stg varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T948_GleitStdGehalt ADD COLUMN IF NOT EXISTS T948_StdGeh numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T948_GleitStdGehalt ADD COLUMN IF NOT EXISTS T948_StdSchwell numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T948_GleitStdGehalt ADD COLUMN IF NOT EXISTS T948_Funktion varchar(20) NOT NULL DEFAULT '';
+
+-- Wage types --------------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T914_Lohnarten (T914_FirmaNr varchar(10) NOT NULL, T914_Nr varchar(20) NOT NULL, PRIMARY KEY (T914_FirmaNr, T914_Nr));
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_LAKonto varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Bez varchar(100) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Einheit varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Sort varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Funktion varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Param1 varchar(50) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Param2 varchar(50) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Param3 varchar(50) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Param4 varchar(50) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Param5 varchar(50) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_NrDatev varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Verrechnung integer NOT NULL DEFAULT 0;
+ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Vorzeichen integer NOT NULL DEFAULT 1;
+
+CREATE TABLE IF NOT EXISTS T915_LAErmittlung (T915_FirmaNr varchar(10) NOT NULL, T915_Zeitart varchar(20) NOT NULL, T915_Arg varchar(20) NOT NULL, PRIMARY KEY (T915_FirmaNr, T915_Zeitart, T915_Arg));
+ALTER TABLE T915_LAErmittlung ADD COLUMN IF NOT EXISTS T915_Lohnart varchar(20) NOT NULL DEFAULT '';
+
+CREATE TABLE IF NOT EXISTS T928_KstZulagen (T928_FirmaNr varchar(10) NOT NULL, T928_PersNr bigint NOT NULL, T928_Kst varchar(20) NOT NULL, T928_Zeitart varchar(20) NOT NULL,
+  PRIMARY KEY (T928_FirmaNr, T928_PersNr, T928_Kst, T928_Zeitart));
+ALTER TABLE T928_KstZulagen ADD COLUMN IF NOT EXISTS T928_LA varchar(20) NOT NULL DEFAULT '';
+
+-- Day types and special time rules ----------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T917_Tagestyp (T917_FirmaNr varchar(10) NOT NULL, T917_Nr varchar(20) NOT NULL, T917_GueltigAb timestamp NOT NULL, PRIMARY KEY (T917_FirmaNr, T917_Nr, T917_GueltigAb));
+ALTER TABLE T917_Tagestyp ADD COLUMN IF NOT EXISTS T917_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS T918_Tagestypen (T918_FirmaNr varchar(10) NOT NULL, T918_Nr varchar(20) NOT NULL, T918_GueltigAb timestamp NOT NULL, T918_LfdNr integer NOT NULL,
+  PRIMARY KEY (T918_FirmaNr, T918_Nr, T918_GueltigAb, T918_LfdNr));
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_Bez varchar(100) NOT NULL DEFAULT '';
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_Lohnart varchar(20) NOT NULL DEFAULT '';
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_KontoKn varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_IstZeitKn varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_Typ varchar(10) NOT NULL DEFAULT '';
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_UlKonto integer;
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_DauerVon numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_DauerBis numeric(18,4) NOT NULL DEFAULT 0;
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_ZeitVon varchar(8);
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_ZeitBis varchar(8);
+ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_Genehmigung integer NOT NULL DEFAULT 0;
+
+-- T944_UlKonto is written as quoted text, also ''; SQL Server takes '' as 0, here it is kept
+-- as NULL (the reader then leaves UlKonto at 0 alike).
+CREATE TABLE IF NOT EXISTS T944_Tagestypen (T944_FirmaNr varchar(10) NOT NULL, T944_Nr bigint NOT NULL, T944_Datum timestamp NOT NULL, T944_LfdNr integer NOT NULL,
+  PRIMARY KEY (T944_FirmaNr, T944_Nr, T944_Datum, T944_LfdNr));
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Bez varchar(100);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Lohnart varchar(20);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_KontoKn varchar(10);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_IstZeitKn varchar(10);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Typ varchar(10);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_UlKonto varchar(10);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_DauerVon numeric(18,4);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_DauerBis numeric(18,4);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_ZeitVon varchar(8);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_ZeitBis varchar(8);
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Genehmigung integer DEFAULT 0;
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Aktiv integer DEFAULT 1;
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Anlage timestamp;
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Aenderung timestamp;
+ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_User varchar(50);
+
+CREATE OR REPLACE FUNCTION T944_EmptyUlKonto() RETURNS trigger LANGUAGE plpgsql AS $$
+BEGIN
+  NEW.T944_UlKonto := nullif(trim(NEW.T944_UlKonto), '');
+  RETURN NEW;
+END $$;
+DROP TRIGGER IF EXISTS T944_EmptyUlKonto ON T944_Tagestypen;
+CREATE TRIGGER T944_EmptyUlKonto BEFORE INSERT OR UPDATE ON T944_Tagestypen FOR EACH ROW EXECUTE FUNCTION T944_EmptyUlKonto();
+
+-- Bonus master ------------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T930_PraStamGauss (T930_FirmaNr varchar(10) NOT NULL, T930_GRNr varchar(20) NOT NULL, T930_AbDat timestamp NOT NULL, PRIMARY KEY (T930_FirmaNr, T930_GRNr, T930_AbDat));
+ALTER TABLE T930_PraStamGauss ADD COLUMN IF NOT EXISTS T930_Bez varchar(100);
+ALTER TABLE T930_PraStamGauss ADD COLUMN IF NOT EXISTS T930_Mittelwert numeric(18,4);
+
+-- Calendars ---------------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T940_Kalender (T940_FirmaNr varchar(10) NOT NULL, T940_KalID bigint NOT NULL, T940_Datum timestamp NOT NULL, PRIMARY KEY (T940_FirmaNr, T940_KalID, T940_Datum));
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_KalID bigint;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Nr bigint;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Zeitart varchar(20);
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_TagKn integer;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_FeiertagID varchar(20) DEFAULT '';
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PruefStatus varchar(10);
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_BuArt varchar(10);
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_ZM varchar(30);
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId01 integer DEFAULT 0;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId02 integer DEFAULT 0;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId03 integer DEFAULT 0;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId04 integer DEFAULT 0;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId05 integer DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS T941_BasKalKopf (T941_FirmaNr varchar(10) NOT NULL, T941_Nr bigint NOT NULL, PRIMARY KEY (T941_FirmaNr, T941_Nr));
+ALTER TABLE T941_BasKalKopf ADD COLUMN IF NOT EXISTS T941_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS T942_BasKal (T942_FirmaNr varchar(10) NOT NULL, T942_Nr bigint NOT NULL, T942_Datum timestamp NOT NULL, PRIMARY KEY (T942_FirmaNr, T942_Nr, T942_Datum));
+ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_Zeitart varchar(20);
+ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_TagKn integer;
+ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_FeiertagID varchar(20) DEFAULT '';
+
+CREATE TABLE IF NOT EXISTS T943_Periodenstamm (T943_FirmaNr varchar(10) NOT NULL, T943_Nr varchar(6) NOT NULL, PRIMARY KEY (T943_FirmaNr, T943_Nr));
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_PerVon timestamp;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_PerBis timestamp;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_ATage integer DEFAULT 0;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_KTage integer DEFAULT 0;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_Abschluss integer DEFAULT 0;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_Archiv integer DEFAULT 0;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_T6Pra integer DEFAULT 0;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_Anlage timestamp;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_Aenderung timestamp;
+ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_User varchar(50);
+
+-- Leave accounts ----------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T946_Urlaubskonto (T946_FirmaNr varchar(10) NOT NULL, T946_PersNr bigint NOT NULL, T946_Datum timestamp NOT NULL, T946_Ulart varchar(10) NOT NULL,
+  T946_Kategorie varchar(10) NOT NULL, PRIMARY KEY (T946_FirmaNr, T946_PersNr, T946_Datum, T946_Ulart, T946_Kategorie));
+ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_Ultage numeric(18,4) DEFAULT 0;
+ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_UlStd numeric(18,4) DEFAULT 0;
+ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_Jahr integer;
+
+CREATE TABLE IF NOT EXISTS T966_Urlaubsart (T966_FirmaNr varchar(10) NOT NULL, T966_Nr varchar(10) NOT NULL, PRIMARY KEY (T966_FirmaNr, T966_Nr));
+ALTER TABLE T966_Urlaubsart ADD COLUMN IF NOT EXISTS T966_Bez varchar(100);
+ALTER TABLE T966_Urlaubsart ADD COLUMN IF NOT EXISTS T966_BuArt varchar(1);
+
+-- Day groups and person time models ---------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS T990_Tagesgruppen (T990_FirmaNr varchar(10) NOT NULL, T990_Nr varchar(20) NOT NULL, PRIMARY KEY (T990_FirmaNr, T990_Nr));
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_Bez varchar(100);
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_1 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_2 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_3 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_4 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_5 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_6 integer NOT NULL DEFAULT 0;
+ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_7 integer NOT NULL DEFAULT 0;
+
+CREATE TABLE IF NOT EXISTS T991_ZMPerson (T991_FirmaNr varchar(10) NOT NULL, T991_PersNr bigint NOT NULL, T991_ZM varchar(30) NOT NULL, PRIMARY KEY (T991_FirmaNr, T991_PersNr, T991_ZM));
+ALTER TABLE T991_ZMPerson ADD COLUMN IF NOT EXISTS T991_ZMNew varchar(30);
+
+-- Order masters -----------------------------------------------------------------------------------
+CREATE TABLE IF NOT EXISTS TA18_Verfahren (TA18_FirmaNr varchar(10) NOT NULL, TA18_Nr varchar(20) NOT NULL, PRIMARY KEY (TA18_FirmaNr, TA18_Nr));
+ALTER TABLE TA18_Verfahren ADD COLUMN IF NOT EXISTS TA18_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS TA20_Artikel (TA20_FirmaNr varchar(10) NOT NULL, TA20_Nr varchar(50) NOT NULL, PRIMARY KEY (TA20_FirmaNr, TA20_Nr));
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_Bez varchar(100);
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_ArtGr varchar(20);
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_ZeichNr varchar(50);
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_Anlage timestamp;
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_Aenderung timestamp;
+ALTER TABLE TA20_Artikel ADD COLUMN IF NOT EXISTS TA20_User varchar(50);
+
+CREATE TABLE IF NOT EXISTS TA21_AuArt (TA21_FirmaNr varchar(10) NOT NULL, TA21_Nr varchar(20) NOT NULL, PRIMARY KEY (TA21_FirmaNr, TA21_Nr));
+ALTER TABLE TA21_AuArt ADD COLUMN IF NOT EXISTS TA21_Bez varchar(100);
+ALTER TABLE TA21_AuArt ADD COLUMN IF NOT EXISTS TA21_Typ varchar(5);
+
+CREATE TABLE IF NOT EXISTS TA22_AuRueck (TA22_FirmaNr varchar(10) NOT NULL, TA22_Nr varchar(20) NOT NULL, PRIMARY KEY (TA22_FirmaNr, TA22_Nr));
+ALTER TABLE TA22_AuRueck ADD COLUMN IF NOT EXISTS TA22_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS TA25_Zeitartermittlung (TA25_FirmaNr varchar(10) NOT NULL, TA25_AuArt varchar(20) NOT NULL, TA25_EntlForm varchar(10) NOT NULL,
+  PRIMARY KEY (TA25_FirmaNr, TA25_AuArt, TA25_EntlForm));
+ALTER TABLE TA25_Zeitartermittlung ADD COLUMN IF NOT EXISTS TA25_Zeitart varchar(20);
+
+CREATE TABLE IF NOT EXISTS TA27_Zuschlaege (TA27_FirmaNr varchar(10) NOT NULL, TA27_Nr varchar(20) NOT NULL, PRIMARY KEY (TA27_FirmaNr, TA27_Nr));
+ALTER TABLE TA27_Zuschlaege ADD COLUMN IF NOT EXISTS TA27_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS TA28_AusGrund (TA28_FirmaNr varchar(10) NOT NULL, TA28_Nr varchar(20) NOT NULL, PRIMARY KEY (TA28_FirmaNr, TA28_Nr));
+ALTER TABLE TA28_AusGrund ADD COLUMN IF NOT EXISTS TA28_Bez varchar(100);
+
+CREATE TABLE IF NOT EXISTS TA29_Taetigkeit (TA29_FirmaNr varchar(10) NOT NULL, TA29_Nr varchar(20) NOT NULL, PRIMARY KEY (TA29_FirmaNr, TA29_Nr));
+ALTER TABLE TA29_Taetigkeit ADD COLUMN IF NOT EXISTS TA29_Bez varchar(100);
+ALTER TABLE TA29_Taetigkeit ADD COLUMN IF NOT EXISTS TA29_Zeitart varchar(20);
+
+CREATE TABLE IF NOT EXISTS T954_Status (T954_FirmaNr varchar(10) NOT NULL, T954_Nr varchar(10) NOT NULL, PRIMARY KEY (T954_FirmaNr, T954_Nr));
+ALTER TABLE T954_Status ADD COLUMN IF NOT EXISTS T954_Bez varchar(100);
