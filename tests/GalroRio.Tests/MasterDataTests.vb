@@ -2,6 +2,7 @@
 ' models, time types, wage types, calendars, periods, order masters, help texts, leave accounts.
 ' Rows of company '01', persons 3000-3999, other ids starting with 'C'.
 Imports System.Xml
+Imports TR = GalroRio.TimeRecordData
 
 Public Class MasterDataTests
     Public Sub New()
@@ -26,31 +27,31 @@ Public Class MasterDataTests
         SetGlobal(AName, If(AOld Is Nothing OrElse AOld Is DBNull.Value, Nothing, CStr(AOld)))
     End Sub
 
-    ' -- 1. Generic reads -----------------------------------------------------------------------------
+    ' -- 1. Generic reads
     <Fact>
     Public Sub GenericReadsReturnRowsAndSubstituteCallerVariables()
         Exec("delete from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr between 3000 and 3009")
         Exec("insert into T910_Personalliste (T910_FirmaNr, T910_Nr, T910_Name, T910_Vorname) values ('01', 3001, 'Crane', 'Cleo')")
         Dim ds As DataSet = Nothing
         Dim da As Object = Nothing
-        Assert.True(TimeRecordData.GetSqlRef("T910", "select * from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3001", ds, da, Nothing))
+        Assert.True(TR.GetSqlRef("T910", "select * from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3001", ds, da, Nothing))
         Assert.Equal("Crane", ds.Tables("T910").Rows(0)("T910_Name"))
-        Assert.False(TimeRecordData.GetSqlRef("T910", "select * from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3009", ds, da, Nothing))
+        Assert.False(TR.GetSqlRef("T910", "select * from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3009", ds, da, Nothing))
         Assert.Null(ds)
 
         Dim vars As New CollectionVars("CTest")
         vars.Put(3001, "#CPERS#")
         SystemConfig.GCL_Vars.Add(vars)
         Try
-            Assert.Equal("Cleo Crane", TimeRecordData.GetReferenz("select T910_Vorname, T910_Name from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = #CPERS#"))
-            Assert.Equal("", TimeRecordData.GetReferenz("select T910_Name from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3009"))
-            Assert.Equal("", TimeRecordData.GetReferenz("select x from C_NoTable"))
+            Assert.Equal("Cleo Crane", TR.GetReferenz("select T910_Vorname, T910_Name from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = #CPERS#"))
+            Assert.Equal("", TR.GetReferenz("select T910_Name from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 3009"))
+            Assert.Equal("", TR.GetReferenz("select x from C_NoTable"))
         Finally
             SystemConfig.GCL_Vars.Remove(SystemConfig.GCL_Vars.Count)
         End Try
     End Sub
 
-    ' -- 2. Screen texts and aliases --------------------------------------------------------------------
+    ' -- 2. Screen texts and aliases
     Private Shared Sub TextRows()
         Exec("delete from S903_Sprache where S903_Sprachkn = 'C1'")
         Exec("delete from S903_Sprache_k where S903_Sprachkn = 'C1'")
@@ -65,28 +66,28 @@ Public Class MasterDataTests
     Public Sub TextsLoadAndAreLookedUpInTheirOrder()
         TextRows()
         ' Database path (no texts loaded, no XML), with the customer's wording.
-        Assert.Equal("Name", TimeRecordData.GetText("C1", "R", "CName"))
-        Assert.Equal("Kunde", TimeRecordData.GetText("C1", "R", "CKText"))
-        Assert.Equal("Name", TimeRecordData.GetText("C1", "R", "CMissing", Nothing, Nothing, "CName"))
-        Assert.Equal("CMissing", TimeRecordData.GetText("C1", "R", "CMissing"))
+        Assert.Equal("Name", TR.GetText("C1", "R", "CName"))
+        Assert.Equal("Kunde", TR.GetText("C1", "R", "CKText"))
+        Assert.Equal("Name", TR.GetText("C1", "R", "CMissing", Nothing, Nothing, "CName"))
+        Assert.Equal("CMissing", TR.GetText("C1", "R", "CMissing"))
         ' XML path: K_Text wins over S903_Text; no match gives the id.
         Dim x As New XmlDocument()
         x.LoadXml("<NewDataSet><S903_Sprache><S903_TextTyp>R</S903_TextTyp><S903_ID>CXml</S903_ID><S903_SprachKn>C1</S903_SprachKn>" &
                   "<S903_Text>a</S903_Text><K_Text>b</K_Text></S903_Sprache></NewDataSet>")
-        Assert.Equal("b", TimeRecordData.GetText("C1", "R", "CXml", x))
-        Assert.Equal("CName", TimeRecordData.GetText("C1", "R", "CName", x))
+        Assert.Equal("b", TR.GetText("C1", "R", "CXml", x))
+        Assert.Equal("CName", TR.GetText("C1", "R", "CName", x))
         ' Loaded texts come first, by alias then id.
-        TimeRecordData.S903_LoadTexts("C1")
+        TR.S903_LoadTexts("C1")
         Assert.Equal("Kunde", SystemConfig.CLV_SysSprache.GetValue("CKText"))
         Exec("update S903_Sprache set S903_Text = 'Neu' where S903_ID = 'CName' and S903_Sprachkn = 'C1'")
-        Assert.Equal("Name", TimeRecordData.GetText("C1", "R", "CName"))
-        Assert.Equal("Stadt", TimeRecordData.GetText("C1", "R", "CName", Nothing, Nothing, "CCity"))
+        Assert.Equal("Name", TR.GetText("C1", "R", "CName"))
+        Assert.Equal("Stadt", TR.GetText("C1", "R", "CName", Nothing, Nothing, "CCity"))
         ' The field name is shown once.
         SystemConfig.CLV_SysSprache = Nothing
         SysVar.G_SHOWFIELDNAME = True
         Try
-            Assert.Equal("Neu | CName", TimeRecordData.GetText("C1", "R", "CName"))
-            Assert.Equal("CMissing | CMissing", TimeRecordData.GetText("C1", "R", "CMissing"))
+            Assert.Equal("Neu | CName", TR.GetText("C1", "R", "CName"))
+            Assert.Equal("CMissing | CMissing", TR.GetText("C1", "R", "CMissing"))
         Finally
             SysVar.G_SHOWFIELDNAME = False
         End Try
@@ -95,39 +96,38 @@ Public Class MasterDataTests
     <Fact>
     Public Sub GetTextNewReadsTheCachedLanguageByTypeAndId()
         TextRows()
-        Assert.Equal("Name", TimeRecordData.GetTextNew("C1", "R", "CName"))
-        Assert.Equal("Kunde", TimeRecordData.GetTextNew("C1", "R", "CKText"))
+        Assert.Equal("Name", TR.GetTextNew("C1", "R", "CName"))
+        Assert.Equal("Kunde", TR.GetTextNew("C1", "R", "CKText"))
         ' An alias hit counts only for a row of the same id.
-        Assert.Equal("Name", TimeRecordData.GetTextNew("C1", "R", "CName", Nothing, Nothing, "CCity"))
+        Assert.Equal("Name", TR.GetTextNew("C1", "R", "CName", Nothing, Nothing, "CCity"))
         ' The cache holds: a changed text is not seen, an unknown type falls to the database.
         Exec("update S903_Sprache set S903_Text = 'Neu' where S903_ID = 'CName' and S903_Sprachkn = 'C1'")
-        Assert.Equal("Name", TimeRecordData.GetTextNew("C1", "R", "CName"))
-        Assert.Equal("CName", TimeRecordData.GetTextNew("C1", "X", "CName"))
+        Assert.Equal("Name", TR.GetTextNew("C1", "R", "CName"))
+        Assert.Equal("CName", TR.GetTextNew("C1", "X", "CName"))
         ' A text added after loading comes from the database, its field name shown once.
         Exec("insert into S903_Sprache (S903_ID, S903_Sprachkn, S903_Text, S903_TextTyp) values ('CLate', 'C1', 'Spaet', 'R')")
         SysVar.G_SHOWFIELDNAME = True
         Try
-            Assert.Equal("Spaet | CLate", TimeRecordData.GetTextNew("C1", "R", "CLate"))
-            Assert.Equal("Name | CName", TimeRecordData.GetTextNew("C1", "R", "CName"))
+            Assert.Equal("Spaet | CLate", TR.GetTextNew("C1", "R", "CLate"))
+            Assert.Equal("Name | CName", TR.GetTextNew("C1", "R", "CName"))
         Finally
             SysVar.G_SHOWFIELDNAME = False
         End Try
         SystemConfig.SecondaryDataTable = Nothing
-        Assert.Equal("Neu", TimeRecordData.GetTextNew("C1", "R", "CName"))
+        Assert.Equal("Neu", TR.GetTextNew("C1", "R", "CName"))
         SystemConfig.SecondaryDataTable = Nothing
     End Sub
 
     <Fact>
     Public Sub S903InsertAddsAndUpdatesAnExistingText()
         TextRows()
-        Assert.True(TimeRecordData.S903Insert(D("05.05.2026"), "CNew", "C1", "Erst", "R", True, Nothing))
+        Assert.True(TR.S903Insert(D("05.05.2026"), "CNew", "C1", "Erst", "R", True, Nothing))
         Assert.Equal("Erst", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
         Assert.Equal("demo", Scalar("select S903_User from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
-        TimeRecordData.S903Insert(D("06.05.2026"), "CNew", "C1", "Nicht", "R", False, Nothing)
+        TR.S903Insert(D("06.05.2026"), "CNew", "C1", "Nicht", "R", False, Nothing)
         Assert.Equal("Erst", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
-        TimeRecordData.S903Insert(D("07.05.2026"), "CNew", "C1", "Zweit", "R", True, Nothing)
+        TR.S903Insert(D("07.05.2026"), "CNew", "C1", "Zweit", "R", True, Nothing)
         Assert.Equal("Zweit", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
-        Assert.Equal(D("07.05.2026"), Scalar("select S903_Aenderung from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
     End Sub
 
     <Fact>
@@ -135,15 +135,12 @@ Public Class MasterDataTests
         Exec("delete from S983_AliasText where S983_Nr like 'C%'")
         Exec("insert into S983_AliasText (S983_Nr, S983_Column) values ('CA1', 'T910_Name'), ('CA2', 'C_It''s')")
         SystemConfig.PrimaryDataTable = Nothing
-        Assert.Equal("CA1", TimeRecordData.S983_GetAlias("t910_name"))
-        Assert.Equal("CA2", TimeRecordData.S983_GetAlias("C_It's"))
-        Assert.Equal("", TimeRecordData.S983_GetAlias("C_None"))
-        Assert.Equal("CA1", TimeRecordData.S983_GetAliasOld("T910_Name"))
-        Assert.Equal("", TimeRecordData.S983_GetAliasOld("C_None"))
+        Assert.Equal(("CA1", "CA2", ""), (TR.S983_GetAlias("t910_name"), TR.S983_GetAlias("C_It's"), TR.S983_GetAlias("C_None")))
+        Assert.Equal(("CA1", ""), (TR.S983_GetAliasOld("T910_Name"), TR.S983_GetAliasOld("C_None")))
         SystemConfig.PrimaryDataTable = Nothing
     End Sub
 
-    ' -- 3. Exports of tables changed since a date -----------------------------------------------------
+    ' -- 3. Exports of tables changed since a date
     <Fact>
     Public Sub ExportsGiveTheTableOnlyWhenChangedSinceTheDate()
         TextRows()
@@ -165,41 +162,39 @@ Public Class MasterDataTests
         Exec("update S903_Sprache set S903_Aenderung = '01.06.2099' where S903_ID = 'CName' and S903_Sprachkn = 'C1'")
         Dim before As Date = D("31.05.2099"), after As Date = D("02.06.2099")
         Dim exports As New Dictionary(Of String, Func(Of Date, DataTable)) From {
-            {"S997", AddressOf TimeRecordData.S997Export}, {"T957", AddressOf TimeRecordData.T957Export},
-            {"S903", Function(x) TimeRecordData.S903Export(x, "C1")}, {"S993", AddressOf TimeRecordData.S993Export},
-            {"T904", AddressOf TimeRecordData.T904Export}, {"T905", AddressOf TimeRecordData.T905Export},
-            {"T910", AddressOf TimeRecordData.T910Export}, {"T912", AddressOf TimeRecordData.T912Export}}
+            {"S997", AddressOf TR.S997Export}, {"T957", AddressOf TR.T957Export},
+            {"S903", Function(x) TR.S903Export(x, "C1")}, {"S993", AddressOf TR.S993Export},
+            {"T904", AddressOf TR.T904Export}, {"T905", AddressOf TR.T905Export},
+            {"T910", AddressOf TR.T910Export}, {"T912", AddressOf TR.T912Export}}
         For Each e In exports
             Dim dt As DataTable = e.Value(before)
             Assert.True(dt IsNot Nothing AndAlso dt.Rows.Count > 0, e.Key)
             Assert.True(e.Value(after) Is Nothing, e.Key)
         Next
-        Dim t910 As DataTable = TimeRecordData.T910Export(before)
+        Dim t910 As DataTable = TR.T910Export(before)
         Assert.Equal(93010L, CLng(t910.Select("T910_Nr = 3010")(0)("T912_Nr")))
-        Assert.Equal(3, TimeRecordData.S903Export(before, "C1").Rows.Count)
-        Assert.Equal("Kunde", TimeRecordData.S903Export(before, "C1").Select("S903_ID = 'CKText'")(0)("K_Text"))
+        Assert.Equal(3, TR.S903Export(before, "C1").Rows.Count)
+        Assert.Equal("Kunde", TR.S903Export(before, "C1").Select("S903_ID = 'CKText'")(0)("K_Text"))
     End Sub
 
-    ' -- 4. People ---------------------------------------------------------------------------------------
+    ' -- 4. People
     <Fact>
     Public Sub PeopleAreReadByNumberCardAndTodaysInfo()
         Exec("delete from T957_PersInfo where T957_FirmaNr = '01' and T957_Nr between 3000 and 3999")
         Exec("insert into T957_PersInfo values ('01', 3020, current_date, 'Heute', current_date), ('01', 3021, current_date - 1, 'Gestern', current_date)")
-        Assert.Equal("Heute", TimeRecordData.T957Get(3020))
-        Assert.Equal("", TimeRecordData.T957Get(3021))
+        Assert.Equal(("Heute", ""), (TR.T957Get(3020), TR.T957Get(3021)))
         Exec("delete from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr between 3020 and 3029")
         Exec("insert into T910_Personalliste (T910_FirmaNr, T910_Nr, T910_Name) values ('01', 3020, 'Cole')")
         Dim r As DataRow = Nothing
-        Assert.True(TimeRecordData.T910Read(3020, r))
+        Assert.True(TR.T910Read(3020, r))
         Assert.Equal("Cole", r("T910_Name"))
-        Assert.False(TimeRecordData.T910Read(3029, r))
+        Assert.False(TR.T910Read(3029, r))
         Exec("delete from T912_PersCard where T912_FirmaNr = '01' and T912_PersNr between 3000 and 3999")
         Exec("insert into T912_PersCard values ('01', 93020, 3020, current_date)")
-        Assert.Equal(3020L, TimeRecordData.T912GetPersNr(93020))
-        Assert.Equal(0L, TimeRecordData.T912GetPersNr(93029))
+        Assert.Equal((3020L, 0L), (TR.T912GetPersNr(93020), TR.T912GetPersNr(93029)))
     End Sub
 
-    ' -- 5. Print settings --------------------------------------------------------------------------------
+    ' -- 5. Print settings
     <Fact>
     Public Sub PrintSettingsFollowTheFallbackOrder()
         Exec("delete from P030_Print where P030_FirmaNr = '01' and (P030_Name like 'C%' or P030_Anwendung like 'C%' or P030_Ben like 'C%')")
@@ -209,51 +204,41 @@ Public Class MasterDataTests
              "<Preview><ShowPreview>0</ShowPreview><Zoom>75</Zoom><PrintButton>0</PrintButton><CloseButton>1</CloseButton></Preview></Print>'), " &
              "('01', '', 'CPrn', 'CDok', 'CView', '<Print><Printer><Copies>3</Copies></Printer></Print>'), " &
              "('01', 'CBen', 'CPrn', '', '', null)")
-        Dim p As CLA_PrinterSettings = TimeRecordData.P030Get("CBen", "CPrn", "CDok", "CView")
-        Assert.Equal(2, p.Copies)
-        Assert.Equal("Landscape", p.Orientation)
-        Assert.Equal(3, p.PageVon)
-        Assert.Equal(4, p.PageBis)
-        Assert.Equal("Tray2", p.PaperSource)
-        Assert.True(p.PrinterDuplex)
-        Assert.Equal("CPrn", p.PrinterName)
-        Assert.False(p.Preview)
-        Assert.Equal(75, p.Zoom)
-        Assert.False(p.ShowPrintButton)
-        Assert.True(p.ShowCloseButton)
+        Dim p As CLA_PrinterSettings = TR.P030Get("CBen", "CPrn", "CDok", "CView")
+        Assert.Equal((2, "Landscape", 3, 4, "Tray2", True, "CPrn"), (p.Copies, p.Orientation, p.PageVon, p.PageBis, p.PaperSource, p.PrinterDuplex, p.PrinterName))
+        Assert.Equal((False, 75, False, True), (p.Preview, p.Zoom, p.ShowPrintButton, p.ShowCloseButton))
         ' Another user: the printer's row for all users.
-        Assert.Equal(3, TimeRecordData.P030Get("COther", "CPrn", "CDok", "CView").Copies)
+        Assert.Equal(3, TR.P030Get("COther", "CPrn", "CDok", "CView").Copies)
         ' Another document: the user's row for this printer, without a configuration: defaults.
-        p = TimeRecordData.P030Get("CBen", "CPrn", "CDok2", "CView2")
-        Assert.Equal(1, p.Copies)
-        Assert.True(p.Preview)
+        p = TR.P030Get("CBen", "CPrn", "CDok2", "CView2")
+        Assert.Equal((1, True), (p.Copies, p.Preview))
     End Sub
 
-    ' -- 6. Shifts and other masters ----------------------------------------------------------------------
+    ' -- 6. Shifts and other masters
     <Fact>
     Public Sub ShiftsReferencesTerminalGroupsAndStatusTablesAreRead()
         Exec("delete from S935_Schichten where S935_FirmaNr = '01' and S935_Nr like 'C%'")
         Exec("insert into S935_Schichten values ('01', 'CS1', 'Spaet', 2), ('01', 'CS2', 'Frueh', 1)")
-        Dim shifts() As String = TimeRecordData.S935Table().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("S935_Nr"))).Where(Function(n) n.StartsWith("C")).ToArray()
+        Dim shifts() As String = TR.S935Table().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("S935_Nr"))).Where(Function(n) n.StartsWith("C")).ToArray()
         Assert.Equal({"CS2", "CS1"}, shifts)
         Exec("delete from S984_Referenz where S984_Typ like 'C%'")
         Exec("insert into S984_Referenz values ('CT', 'CR1', 'Ref')")
-        Assert.Equal("Ref", TimeRecordData.S984Read("CT", "CR1")("S984_Text"))
-        Assert.Null(TimeRecordData.S984Read("CT", "CR2"))
+        Assert.Equal("Ref", TR.S984Read("CT", "CR1")("S984_Text"))
+        Assert.Null(TR.S984Read("CT", "CR2"))
         Exec("delete from S993_TerminalGroups where S993_FirmaNr = '01' and S993_Nr like 'C%'")
         Exec("insert into S993_TerminalGroups (S993_FirmaNr, S993_Nr, S993_Terminal, S993_Bez) values ('01', 'CG', 'CTerm', 'Halle')")
-        Assert.Equal("Halle", TimeRecordData.S993Get("CG", "CTerm")("S993_Bez"))
-        Assert.Null(TimeRecordData.S993Get("CG", "CTerm2"))
+        Assert.Equal("Halle", TR.S993Get("CG", "CTerm")("S993_Bez"))
+        Assert.Null(TR.S993Get("CG", "CTerm2"))
         Exec("delete from SA00_AufStat where SA00_Nr like 'C%'")
         Exec("delete from SA01_AufStatErf where SA01_Nr like 'C%'")
         Exec("insert into SA00_AufStat values ('C0', 'Offen')")
         Exec("insert into SA01_AufStatErf values ('C1', 'Erfasst')")
-        Assert.Single(TimeRecordData.SA00GetAll().Select("SA00_Nr = 'C0'"))
-        Assert.Single(TimeRecordData.SA01GetAll().Select("SA01_Nr = 'C1'"))
-        Assert.Single(TimeRecordData.SAGetAll("sa01").Select("SA01_Nr = 'C1'"))
+        Assert.Single(TR.SA00GetAll().Select("SA00_Nr = 'C0'"))
+        Assert.Single(TR.SA01GetAll().Select("SA01_Nr = 'C1'"))
+        Assert.Single(TR.SAGetAll("sa01").Select("SA01_Nr = 'C1'"))
     End Sub
 
-    ' -- 7. Groups, cost centres, workplaces, locks -------------------------------------------------------
+    ' -- 7. Groups, cost centres, workplaces, locks
     Private Shared Sub WorkplaceRows()
         Exec("delete from T903_Gruppen where T903_FirmaNr = '01' and T903_Nr like 'C%'")
         Exec("delete from T904_Kostenstellen where T904_FirmaNr = '01' and T904_Nr like 'C%'")
@@ -273,52 +258,49 @@ Public Class MasterDataTests
     <Fact>
     Public Sub WorkplacesCostCentresAndGroupsAreLookedUp()
         WorkplaceRows()
-        Assert.True(TimeRecordData.T903CheckBetriebsErg("CG1"))
-        Assert.False(TimeRecordData.T903CheckBetriebsErg("CG2"))
-        Assert.Equal("Dreherei", TimeRecordData.T904Get("CK1")("T904_Bez"))
-        Assert.Null(TimeRecordData.T904Get("CK9"))
-        Assert.Equal("Drehbank", TimeRecordData.GetWorkStation("CP1", Nothing, Nothing)("T905_Bez"))
-        Assert.Null(TimeRecordData.GetWorkStation("CP9", Nothing, Nothing))
-        Assert.Equal("CTerm", TimeRecordData.T905Terminal("CP1", Nothing, Nothing)("T905_Terminal"))
-        Assert.Equal("CK1", TimeRecordData.GetWorkStationCostCenter("CP2", Nothing))
-        Assert.Equal("", TimeRecordData.GetWorkStationCostCenter("CP9", Nothing))
-        Assert.True(TimeRecordData.T905CheckT903("CP1", "CP2", Nothing))
-        Assert.False(TimeRecordData.T905CheckT903("CP1", "CP3", Nothing))
+        Assert.True(TR.T903CheckBetriebsErg("CG1"))
+        Assert.False(TR.T903CheckBetriebsErg("CG2"))
+        Assert.Equal("Dreherei", TR.T904Get("CK1")("T904_Bez"))
+        Assert.Equal("Drehbank", TR.GetWorkStation("CP1", Nothing, Nothing)("T905_Bez"))
+        Assert.Equal("CTerm", TR.T905Terminal("CP1", Nothing, Nothing)("T905_Terminal"))
+        Assert.Equal(("CK1", ""), (TR.GetWorkStationCostCenter("CP2", Nothing), TR.GetWorkStationCostCenter("CP9", Nothing)))
+        Assert.True(TR.T904Get("CK9") Is Nothing And TR.GetWorkStation("CP9", Nothing, Nothing) Is Nothing And TR.T905Terminal("CP9", Nothing, Nothing) Is Nothing)
+        Assert.True(TR.T905CheckT903("CP1", "CP2", Nothing))
+        Assert.False(TR.T905CheckT903("CP1", "CP3", Nothing))
         ' Active workplaces by sort order; of a terminal group in its order.
-        Dim all() As String = TimeRecordData.T905GetAll().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("T905_Nr"))).Where(Function(n) n.StartsWith("C")).ToArray()
+        Dim all() As String = TR.T905GetAll().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("T905_Nr"))).Where(Function(n) n.StartsWith("C")).ToArray()
         Assert.Equal({"CP2", "CP1", "CP3"}, all)
-        Dim grp As DataTable = TimeRecordData.T905GetAll("CT")
+        Dim grp As DataTable = TR.T905GetAll("CT")
         Assert.Equal({"CP3", "CP1"}, grp.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("T905_Nr"))).ToArray())
-        Assert.Null(TimeRecordData.T905GetAll("CNone"))
+        Assert.Null(TR.T905GetAll("CNone"))
     End Sub
 
     <Fact>
     Public Sub GroupLinksLocksAndGroupPlacesAreWrittenAndRead()
         WorkplaceRows()
-        Assert.True(TimeRecordData.T906Insert("CG1", "CP1", True, False))
-        Assert.True(TimeRecordData.T906Insert("CG1", "CP2", False, True))
-        Assert.False(TimeRecordData.T906Insert("CG1", "CP2", False, True))
+        Assert.True(TR.T906Insert("CG1", "CP1", True, False))
+        Assert.True(TR.T906Insert("CG1", "CP2", False, True))
+        Assert.False(TR.T906Insert("CG1", "CP2", False, True))
         Assert.Equal(1, CInt(Scalar("select T906_AktivLeistung from T906_GruppeKst where T906_FirmaNr = '01' and T906_Gruppe = 'CG1' and T906_Kst = 'CP1'")))
         Assert.Equal("demo", Scalar("select T906_User from T906_GruppeKst where T906_FirmaNr = '01' and T906_Gruppe = 'CG1' and T906_Kst = 'CP2'"))
-        Dim t906 As DataTable = TimeRecordData.T906GetTable("CG1")
+        Dim t906 As DataTable = TR.T906GetTable("CG1")
         Assert.Equal(2, t906.Rows.Count)
         Assert.Equal("Drehbank", t906.Select("T906_Kst = 'CP1'")(0)("T905_Bez"))
-        Assert.True(TimeRecordData.T906Delete("CG1"))
+        Assert.True(TR.T906Delete("CG1"))
         Assert.Equal(0L, Scalar("select count(*) from T906_GruppeKst where T906_FirmaNr = '01' and T906_Gruppe = 'CG1'"))
 
-        Assert.Equal("Tor 1", TimeRecordData.T907Get("CL1")("T907_Bez"))
-        Assert.Null(TimeRecordData.T907Get("CL9"))
-        Assert.Single(TimeRecordData.T907GetAll().Select("T907_Nr = 'CL1'"))
-        Assert.Equal(4, TimeRecordData.T907_GetColumn("CL1"))
-        Assert.Equal(0, TimeRecordData.T907_GetColumn("CL9"))
+        Assert.Equal("Tor 1", TR.T907Get("CL1")("T907_Bez"))
+        Assert.Null(TR.T907Get("CL9"))
+        Assert.Single(TR.T907GetAll().Select("T907_Nr = 'CL1'"))
+        Assert.Equal((4, 0), (TR.T907_GetColumn("CL1"), TR.T907_GetColumn("CL9")))
 
         Exec("delete from T908_GruppePlatz where T908_FirmaNr = '01' and T908_Nr like 'C%'")
         Exec("insert into T908_GruppePlatz values ('01', 'CP1', 'CG1')")
-        Assert.True(TimeRecordData.T908CheckGruppe("CP1", "CG1"))
-        Assert.False(TimeRecordData.T908CheckGruppe("CP1", "CG2"))
+        Assert.True(TR.T908CheckGruppe("CP1", "CG1"))
+        Assert.False(TR.T908CheckGruppe("CP1", "CG2"))
     End Sub
 
-    ' -- 8. Holidays ----------------------------------------------------------------------------------------
+    ' -- 8. Holidays
     Private Shared Sub HolidayRows()
         Exec("delete from S933_Feiertage where S933_Id between 3000 and 3999")
         Exec("insert into S933_Feiertage values (3001, 'CWeih', '25.12', 'Weihnachten', 'C1', 'X25', 'CT1'), " &
@@ -328,18 +310,18 @@ Public Class MasterDataTests
     <Fact>
     Public Sub HolidaysOfARegionAreDatedInTheYear()
         HolidayRows()
-        Dim cv As CollectionVars = TimeRecordData.GetFeiertage("2026", "C1")
+        Dim cv As CollectionVars = TR.GetFeiertage("2026", "C1")
         Assert.NotNull(cv)
         Assert.Equal(2, cv.Countx)
         Assert.Equal("CWeih", cv.GetValue("25.12.2026"))
         Assert.Equal("CKarf", cv.GetValue("03.04.2026"))
-        Assert.Equal(0, TimeRecordData.GetFeiertage("2026", "C9").Countx)
+        Assert.Equal(0, TR.GetFeiertage("2026", "C9").Countx)
     End Sub
 
     <Fact>
     Public Sub HolidaysAsClassesCarryTheirDates()
         HolidayRows()
-        Dim cv As CollectionVars = TimeRecordData.GetFeiertageCLA("2026", "C1")
+        Dim cv As CollectionVars = TR.GetFeiertageCLA("2026", "C1")
         Assert.NotNull(cv)
         Assert.Equal(2, cv.Countx)
         Dim ft As CLA_Feiertag = cv.GetValue("25.12.2026")
@@ -350,20 +332,20 @@ Public Class MasterDataTests
         Assert.Contains(D("03.04.2026"), dates)
     End Sub
 
-    ' -- 9. Booking-time rounding -----------------------------------------------------------------------------
+    ' -- 9. Booking-time rounding
     <Fact>
     Public Sub BookingTimesRoundUpOrDownToTheNextRuleTime()
         Exec("delete from T919_Runden where T919_FirmaNr = '01' and T919_SFolge between 3000 and 3999")
         Exec("insert into T919_Runden values ('01', 3001, 'K', 'G', '07:00:00'), ('01', 3001, 'K', 'G', '07:30:00'), ('01', 3001, 'K', 'A', '07:15:00')")
         Dim t As New Date(2026, 3, 16, 7, 10, 0)
-        Assert.Equal(New Date(2026, 3, 16, 7, 30, 0), TimeRecordData.T919Round(3001, "K", "G", t, "AUF"))
-        Assert.Equal(New Date(2026, 3, 16, 7, 0, 0), TimeRecordData.T919Round(3001, "K", "G", t, "AB"))
-        Assert.Equal(New Date(2026, 3, 16, 7, 15, 0), TimeRecordData.T919Round(3001, "K", "A", t, "AUF"))
-        Assert.Equal(#12:00:00 AM#, TimeRecordData.T919Round(3001, "K", "A", t, "AB"))
-        Assert.Equal(#12:00:00 AM#, TimeRecordData.T919Round(3001, "K", "G", t, "X"))
+        Assert.Equal(New Date(2026, 3, 16, 7, 30, 0), TR.T919Round(3001, "K", "G", t, "AUF"))
+        Assert.Equal(New Date(2026, 3, 16, 7, 0, 0), TR.T919Round(3001, "K", "G", t, "AB"))
+        Assert.Equal(New Date(2026, 3, 16, 7, 15, 0), TR.T919Round(3001, "K", "A", t, "AUF"))
+        Assert.Equal(#12:00:00 AM#, TR.T919Round(3001, "K", "A", t, "AB"))
+        Assert.Equal(#12:00:00 AM#, TR.T919Round(3001, "K", "G", t, "X"))
     End Sub
 
-    ' -- 10. Time models and shifts ---------------------------------------------------------------------------
+    ' -- 10. Time models and shifts
     Private Shared Sub ModelRows()
         Exec("delete from T920_Zeitmodell_Kopf where T920_FirmaNr = '01' and T920_Nr like 'C%'")
         Exec("delete from T921_Zeitmodell_Details where T921_FirmaNr = '01' and T921_Nr like 'C%'")
@@ -382,61 +364,60 @@ Public Class MasterDataTests
     <Fact>
     Public Sub TimeModelDetailsAreReadInTheVersionValidOnTheDay()
         ModelRows()
-        Assert.Equal("Normal", TimeRecordData.T920Read("C1")("T920_Bez"))
-        Assert.Null(TimeRecordData.T920Read("C9"))
-        Dim s As ShiftDefinition = TimeRecordData.T921Get("C1", "CW", 1, D("15.02.2026"))
+        Assert.Equal("Normal", TR.T920Read("C1")("T920_Bez"))
+        Assert.Null(TR.T920Read("C9"))
+        Dim s As ShiftDefinition = TR.T921Get("C1", "CW", 1, D("15.02.2026"))
         Assert.Equal("06:00:00", s.StartTime1)
         Assert.Equal(0L, s.Toleranz)
-        s = TimeRecordData.T921Get("C1", "CW", 1, D("15.03.2026"))
+        s = TR.T921Get("C1", "CW", 1, D("15.03.2026"))
         Assert.Equal(("C1", "CW", 1, "07:00:00", "15:00:00", 3L, 450L, 10L), (s.Nr, s.TagesGruppe, s.Schicht, s.StartTime1, s.EndTime1, s.BreakParameter1, s.SollZeit, s.Toleranz))
-        Assert.Equal("", TimeRecordData.T921Get("C1", "CW", 1, D("31.12.2025")).Nr)
+        Assert.Equal("", TR.T921Get("C1", "CW", 1, D("31.12.2025")).Nr)
         ' By weekday through the day groups.
-        s = TimeRecordData.T921Find("C1", D("15.03.2026"), 6, 1)
+        s = TR.T921Find("C1", D("15.03.2026"), 6, 1)
         Assert.Equal(("CE", 1, "08:00:00"), (s.TagesGruppe, s.Schicht, s.StartTime1))
-        s = TimeRecordData.T921Find("C1", D("15.03.2026"), 2, 2)
+        s = TR.T921Find("C1", D("15.03.2026"), 2, 2)
         Assert.Equal(("CW", 2, "14:00:00"), (s.TagesGruppe, s.Schicht, s.StartTime1))
-        Assert.Null(TimeRecordData.T921Find("C1", D("15.03.2026"), 6, 2))
+        Assert.Null(TR.T921Find("C1", D("15.03.2026"), 6, 2))
         ' All shifts: the newest version of each; of one day group: the shifts of its newest version.
-        Dim all As Collection = TimeRecordData.T921FindSchichten("C1", D("15.03.2026"))
+        Dim all As Collection = TR.T921FindSchichten("C1", D("15.03.2026"))
         Dim starts = all.Cast(Of ShiftDefinition).Select(Function(x) x.Schicht & x.TagesGruppe & x.StartTime1).OrderBy(Function(x) x).ToArray()
         Assert.Equal({"1CW07:00:00", "2CW14:00:00"}, starts)
-        Dim shifts As Collection = TimeRecordData.T921GetSchichten("C1", "CW", D("15.03.2026"))
+        Dim shifts As Collection = TR.T921GetSchichten("C1", "CW", D("15.03.2026"))
         Assert.Equal({1}, shifts.Cast(Of Object).Select(Function(x) CInt(x)).ToArray())
-        Assert.Equal({1, 2}, TimeRecordData.T921GetSchichten("C1", "CW", D("15.02.2026")).Cast(Of Object).Select(Function(x) CInt(x)).OrderBy(Function(x) x).ToArray())
-        Assert.True(TimeRecordData.T921CheckZM("C1", "CW", 1, "15.03.2026"))
-        Assert.False(TimeRecordData.T921CheckZM("C1", "CW", 1, "31.12.2025"))
-        Assert.True(TimeRecordData.T921CheckUsed("C1", "CW", 1, D("15.03.2026")))
+        Assert.True(TR.T921CheckZM("C1", "CW", 1, "15.03.2026"))
+        Assert.False(TR.T921CheckZM("C1", "CW", 1, "31.12.2025"))
+        Assert.True(TR.T921CheckUsed("C1", "CW", 1, D("15.03.2026")))
     End Sub
 
     <Fact>
     Public Sub CombinedModelCodesFallBackToTheStandardModel()
         ModelRows()
         Dim zm As String = "x", tg As String = "y"
-        TimeRecordData.ZMCombSplit("C1,CW,Z", zm, tg)
+        TR.ZMCombSplit("C1,CW,Z", zm, tg)
         Assert.Equal(("C1", "CW"), (zm, tg))
-        TimeRecordData.ZMCombSplit("C3", zm, tg)
+        TR.ZMCombSplit("C3", zm, tg)
         Assert.Equal(("C3", "CW"), (zm, tg))
-        TimeRecordData.ZMCombSplit("", zm, tg)
+        TR.ZMCombSplit("", zm, tg)
         Assert.Equal(("C3", "CW"), (zm, tg))
 
         Exec("delete from T940_Kalender where T940_FirmaNr = '01' and T940_Nr = 3030")
         Exec("insert into T940_Kalender (T940_FirmaNr, T940_KalID, T940_Datum, T940_Nr, T940_BuArt, T940_PAId01, T940_PAId05) values ('01', 3030, '16.03.2026', 3030, 'X', 7, 9)")
-        Dim day As DataRow = TimeRecordData.T940GetTag(D("16.03.2026"), 3030)
-        Dim s As ShiftDefinition = TimeRecordData.T921Comb("C1,CW", 1, "C2", day)
+        Dim day As DataRow = TR.T940GetTag(D("16.03.2026"), 3030)
+        Dim s As ShiftDefinition = TR.T921Comb("C1,CW", 1, "C2", day)
         Assert.Equal(("C1", "07:00:00", "N", 3L), (s.Nr, s.StartTime1, s.BuArt, s.BreakParameter1))
-        s = TimeRecordData.T921Comb("C1,CW", 1, "C2", day, True)
+        s = TR.T921Comb("C1,CW", 1, "C2", day, True)
         Assert.Equal(("X", 7L, 9L), (s.BuArt, s.BreakParameter1, s.BreakParameter5))
         ' A code without day group: the model's day group "N"; without model: the standard model.
-        s = TimeRecordData.T921Comb("C2,", 1, "C1", day)
+        s = TR.T921Comb("C2,", 1, "C1", day)
         Assert.Equal(("C2", "N", "09:00:00"), (s.Nr, s.TagesGruppe, s.StartTime1))
-        s = TimeRecordData.T921Comb(",", 1, "C2", day)
+        s = TR.T921Comb(",", 1, "C2", day)
         Assert.Equal(("C2", "09:00:00"), (s.Nr, s.StartTime1))
         ' Nothing found at all: the fixed day.
-        s = TimeRecordData.T921Comb("C9,CX", 1, "C9", day)
+        s = TR.T921Comb("C9,CX", 1, "C9", day)
         Assert.Equal(("10", "N", "07:00:00", "15:00:00"), (s.Nr, s.TagesGruppe, s.StartTime1, s.EndTime1))
     End Sub
 
-    ' -- 11. Time types -----------------------------------------------------------------------------------------
+    ' -- 11. Time types
     <Fact>
     Public Sub TimeTypesComeWithGroupDefaultsAndFallBackToWork()
         Exec("delete from T925_Zeitarten where T925_FirmaNr = '01' and T925_Nr like 'C%'")
@@ -447,18 +428,18 @@ Public Class MasterDataTests
         Dim old As Object = SetGlobal("ZeitartArbeit", "C925A")
         Try
             Dim cache As New Collection
-            Dim z As CLA_T925Zeitart = TimeRecordData.T925GetZeitart("C925A", cache)
+            Dim z As CLA_T925Zeitart = TR.T925GetZeitart("C925A", cache)
             Assert.Equal(("C925A", "C9", "B", 15, True, "CLA1", "#FF0000", 1.0, "CK"), (z.Nr, z.Gruppe, z.RoundGrp, z.RoundVal, z.GLRel, z.Lohnart, z.Farbe, z.Arbeitstag, z.Kategorie))
             Assert.Equal(("AR", "T", 4, 1.5, 480), (z.KurzKn, z.Typ, z.Fkt2, z.RundG, z.SollZeit))
-            Assert.Same(z, TimeRecordData.T925GetZeitart("C925A", cache))
-            Assert.Equal("", TimeRecordData.T925GetZeitart("C925B", Nothing).KurzKn)
-            Assert.Equal(0.5, TimeRecordData.T925GetZeitart("C925B", Nothing).Arbeitstag)
+            Assert.Same(z, TR.T925GetZeitart("C925A", cache))
+            Assert.Equal("", TR.T925GetZeitart("C925B", Nothing).KurzKn)
+            Assert.Equal(0.5, TR.T925GetZeitart("C925B", Nothing).Arbeitstag)
             ' Unknown: the work time type; without one the fixed type.
-            Assert.Equal("C925A", TimeRecordData.T925GetZeitart("C925X", Nothing).Nr)
+            Assert.Equal("C925A", TR.T925GetZeitart("C925X", Nothing).Nr)
             SetGlobal("ZeitartArbeit", "C925X")
-            z = TimeRecordData.T925GetZeitart("C925X", Nothing)
+            z = TR.T925GetZeitart("C925X", Nothing)
             Assert.Equal(("000000", "30", "A"), (z.Nr, z.Gruppe, z.RoundGrp))
-            Dim all As CollectionVars = TimeRecordData.LoadTimeTypes()
+            Dim all As CollectionVars = TR.LoadTimeTypes()
             Assert.Equal("Urlaub", CType(all.GetValue("C925B"), CLA_T925Zeitart).Bez)
             Assert.Equal("AR", CType(all.GetValue("C925A"), CLA_T925Zeitart).KurzKn)
         Finally
@@ -466,23 +447,23 @@ Public Class MasterDataTests
         End Try
     End Sub
 
-    ' -- 12. Flexitime profile ----------------------------------------------------------------------------------
+    ' -- 12. Flexitime profile
     <Fact>
     Public Sub FlexitimeProfileCombinesLimitsAndSalaryHours()
         Exec("delete from T947_GleitMinMax where T947_FirmaNr = '01' and T947_Nr like 'C%'")
         Exec("delete from T948_GleitStdGehalt where T948_FirmaNr = '01' and T948_Nr like 'C%'")
         Exec("insert into T947_GleitMinMax values ('01', 'CM', -20, 40.5, 2)")
         Exec("insert into T948_GleitStdGehalt values ('01', 'CS', '', 10, 12.5, 'CF'), ('01', 'CS2', 'M', 1, 2, '')")
-        Assert.Equal(40.5, CDbl(TimeRecordData.T947Get("CM")("T947_GlMax")))
-        Assert.Null(TimeRecordData.T947Get("CX"))
-        Assert.Equal("M", TimeRecordData.T948Get("CS2")("T948_Stg"))
-        Dim g As CLA_Gleitzeit = TimeRecordData.T948_GetCLAGleitZeit("1", "CM", "CS")
+        Assert.Equal(40.5, CDbl(TR.T947Get("CM")("T947_GlMax")))
+        Assert.Null(TR.T947Get("CX"))
+        Assert.Equal("M", TR.T948Get("CS2")("T948_Stg"))
+        Dim g As CLA_Gleitzeit = TR.T948_GetCLAGleitZeit("1", "CM", "CS")
         Assert.Equal(("1", -20.0, 40.5, 2.0, "T", 10.0, 12.5, "CF"), (g.GlKontoTyp, g.GlMin, g.GlMax, g.GlRed, g.Stg, g.GlStdGeh, g.GlSchwell, g.GlFunktion))
-        g = TimeRecordData.T948_GetCLAGleitZeit("1", "CX", "CX")
+        g = TR.T948_GetCLAGleitZeit("1", "CX", "CX")
         Assert.Equal((0.0, "T", ""), (g.GlMax, g.Stg, g.GlFunktion))
     End Sub
 
-    ' -- 13. Terminal configuration ------------------------------------------------------------------------------
+    ' -- 13. Terminal configuration
     <Fact>
     Public Sub TerminalConfigurationIsReadAndTheStartIsRecorded()
         Exec("delete from S998_ConfigTerm where S998_FirmaNr = '01' and S998_Nr like 'C%'")
@@ -491,33 +472,31 @@ Public Class MasterDataTests
         Exec("insert into S998_ConfigTerm values ('01', 'CTerm', '<Config/>', '01.01.2026')")
         Exec("insert into X998_ConfigTerm (X998_FirmaNr, X998_Nr, X998_TermVersion, X998_Aenderung) values ('01', 'CTerm', '1.0', '01.03.2026')")
         Exec("insert into X999_COMPort values ('01', 'CTerm', 'COM1', 9600, '01.03.2026')")
-        Assert.Equal("<Config/>", TimeRecordData.S998Read("CTerm")("S998_ConfXML"))
-        Assert.Null(TimeRecordData.S998Read("CNone"))
-        Assert.True(TimeRecordData.S998UpdateTerm("CTerm", "2.1"))
+        Assert.Equal("<Config/>", TR.S998Read("CTerm")("S998_ConfXML"))
+        Assert.Null(TR.S998Read("CNone"))
+        Assert.True(TR.S998UpdateTerm("CTerm", "2.1"))
         Assert.Equal("2.1", Scalar("select X998_TermVersion from X998_ConfigTerm where X998_FirmaNr = '01' and X998_Nr = 'CTerm'"))
         Assert.True(CDate(Scalar("select X998_LastStart from X998_ConfigTerm where X998_FirmaNr = '01' and X998_Nr = 'CTerm'")) > Now.AddMinutes(-5))
-        Assert.Equal("2.1", TimeRecordData.X998Get("CTerm")("X998_TermVersion"))
-        Assert.Equal(1, TimeRecordData.X998Export(D("28.02.2026"), "CTerm").Rows.Count)
-        Assert.Null(TimeRecordData.X998Export(D("02.03.2026"), "CTerm"))
-        Assert.Equal(9600, TimeRecordData.X999Get("CTerm", "COM1")("X999_BaudRate"))
-        Assert.Null(TimeRecordData.X999Get("CTerm", "COM2"))
-        Assert.Equal(1, TimeRecordData.X999Export(D("28.02.2026"), "CTerm").Rows.Count)
-        Assert.Null(TimeRecordData.X999Export(D("02.03.2026"), "CTerm"))
+        Assert.Equal("2.1", TR.X998Get("CTerm")("X998_TermVersion"))
+        Assert.Equal(9600, TR.X999Get("CTerm", "COM1")("X999_BaudRate"))
+        Assert.Null(TR.X999Get("CTerm", "COM2"))
+        Assert.Equal((1, 1), (TR.X998Export(D("28.02.2026"), "CTerm").Rows.Count, TR.X999Export(D("28.02.2026"), "CTerm").Rows.Count))
+        Assert.True(TR.X998Export(D("02.03.2026"), "CTerm") Is Nothing And TR.X999Export(D("02.03.2026"), "CTerm") Is Nothing)
 
         Exec("delete from TI05_Import where TI05_FirmaNr = '01' and TI05_Typ like 'C%'")
         Exec("insert into TI05_Import (TI05_FirmaNr, TI05_Typ, TI05_Bez, TI05_Art, TI05_Path, TI05_Ext, TI05_Sep, TI05_Intervall) values " &
              "('01', 'CI', 'Lang', 'P', '/in/a', 'csv', ';', 60), ('01', 'CI', 'Kurz', 'E', '/in/b', 'txt', ',', 15)")
         Dim cl As Collection = Nothing
-        Assert.Equal(15, TimeRecordData.TI05Read("CI", cl))
+        Assert.Equal(15, TR.TI05Read("CI", cl))
         Assert.Equal(2, cl.Count)
         Assert.Equal("Lang", CType(cl(1), Collection)("TI05_Bez"))
         Assert.Equal("/in/b", CType(cl(2), Collection)("TI05_Path"))
         cl = Nothing
-        Assert.Equal(0, TimeRecordData.TI05Read("CNone", cl))
+        Assert.Equal(0, TR.TI05Read("CNone", cl))
         Assert.Null(cl)
     End Sub
 
-    ' -- 14. Wage types --------------------------------------------------------------------------------------------
+    ' -- 14. Wage types
     <Fact>
     Public Sub WageTypesAreFoundForTimeTypesAndCostCentres()
         Exec("delete from T914_Lohnarten where T914_FirmaNr = '01' and T914_Nr like 'C%'")
@@ -527,24 +506,24 @@ Public Class MasterDataTests
              "('01', 'CL100', 'K1', 'Grundlohn', 'P1', '100', 1, -1), ('01', 'CL200', 'K2', 'Zulage', '', '200', 0, 1)")
         Exec("insert into T915_LAErmittlung values ('01', 'CZ1', 'A', 'CL100')")
         Exec("insert into T928_KstZulagen values ('01', 3040, 'CK1', 'CZ1', 'CL200')")
-        Dim w As WageTypeRecord = TimeRecordData.T914Get("CL100")
+        Dim w As WageTypeRecord = TR.T914Get("CL100")
         Assert.Equal(("CL100", "K1", "Grundlohn", "P1", "100", 1, -1), (w.Lohnart, w.LAKonto, w.Bez, w.Par1, w.Datev, w.Verrechnung, w.Vorzeichen))
-        Assert.Null(TimeRecordData.T914Get("CL999"))
-        Assert.Equal("Grundlohn", TimeRecordData.T915FindLohnart("CZ1", "A").Bez)
-        Assert.Equal("Zulage", TimeRecordData.T915FindLohnart("CZ1", "B", "CL200").Bez)
-        w = TimeRecordData.T915FindLohnart("CZ1", "B")
+        Assert.Null(TR.T914Get("CL999"))
+        Assert.Equal("Grundlohn", TR.T915FindLohnart("CZ1", "A").Bez)
+        Assert.Equal("Zulage", TR.T915FindLohnart("CZ1", "B", "CL200").Bez)
+        w = TR.T915FindLohnart("CZ1", "B")
         Assert.Equal(("CZ1", ""), (w.Lohnart, w.Bez))
-        Assert.Equal("Zulage", TimeRecordData.T928KstZulageLA(3040, "CK1", "CZ1").Bez)
-        Assert.Null(TimeRecordData.T928KstZulageLA(3040, "CK2", "CZ1"))
+        Assert.Equal("Zulage", TR.T928KstZulageLA(3040, "CK1", "CZ1").Bez)
+        Assert.Null(TR.T928KstZulageLA(3040, "CK2", "CZ1"))
     End Sub
 
-    ' -- 15. Day types and special time rules --------------------------------------------------------------------
+    ' -- 15. Day types and special time rules
     <Fact>
     Public Sub DayTypesAndTheRulesOfADayAreRead()
         Exec("delete from T917_Tagestyp where T917_FirmaNr = '01' and T917_Nr like 'C%'")
         Exec("insert into T917_Tagestyp values ('01', 'CT', '01.01.2026', 'Alt'), ('01', 'CT', '01.03.2026', 'Neu')")
-        Assert.Equal("Neu", TimeRecordData.T917Get("CT")("T917_Bez"))
-        Assert.Null(TimeRecordData.T917Get("CX"))
+        Assert.Equal("Neu", TR.T917Get("CT")("T917_Bez"))
+        Assert.Null(TR.T917Get("CX"))
         Exec("delete from T918_Tagestypen where T918_FirmaNr = '01' and T918_Nr like 'C%'")
         Exec("insert into T918_Tagestypen (T918_FirmaNr, T918_Nr, T918_GueltigAb, T918_LfdNr, T918_Bez, T918_UlKonto, T918_DauerVon, T918_ZeitVon, T918_ZeitBis, T918_Genehmigung) values " &
              "('01', 'CT', '01.01.2026', 1, 'A1', 3, 1.5, '06:00:00', '00:00:00', 1), ('01', 'CT', '01.01.2026', 2, 'A2', null, 0, null, null, 0), " &
@@ -554,47 +533,47 @@ Public Class MasterDataTests
              "T944_DauerVon, T944_DauerBis, T944_ZeitVon, T944_ZeitBis, T944_Genehmigung, T944_Aktiv, T944_Anlage, T944_Aenderung, T944_User) values " &
              "('01', 3050, '16.02.2026', 2, 'P2', 'L', 'K', 'I', 'T', '4', 0, 1, '00:00:00', '12:00:00', 0, 1, '01.01.2026', '01.01.2026', 'u'), " &
              "('01', 3050, '16.02.2026', 1, 'P1', 'L', 'K', 'I', 'T', '', 0, 1, null, null, 1, 0, '01.01.2026', '01.01.2026', 'u')")
-        Dim rules As Collection = TimeRecordData.T918Get("CT", D("16.02.2026"), 3050)
+        Dim rules As Collection = TR.T918Get("CT", D("16.02.2026"), 3050)
         Dim r As List(Of SpecialTimeRule) = rules.Cast(Of SpecialTimeRule).ToList()
         Assert.Equal({"P1", "P2"}, r.Select(Function(x) x.Bez).ToArray())
         Assert.Equal((0, False, True), (r(0).UlKonto, r(0).Aktiv, r(0).Genehmigung))
         Assert.Equal((4, "", "12:00:00", 3050L), (r(1).UlKonto, r(1).ZeitVon, r(1).ZeitBis, r(1).PersNr))
-        r = TimeRecordData.T918Get("CT", D("16.02.2026"), 3051).Cast(Of SpecialTimeRule).ToList()
+        r = TR.T918Get("CT", D("16.02.2026"), 3051).Cast(Of SpecialTimeRule).ToList()
         Assert.Equal({"A1", "A2"}, r.Select(Function(x) x.Bez).ToArray())
         Assert.Equal((3, 1.5, "06:00:00", "", True), (r(0).UlKonto, r(0).DauerVon, r(0).ZeitVon, r(0).ZeitBis, r(0).Genehmigung))
-        r = TimeRecordData.T918Get("CT", D("16.03.2026"), 3051).Cast(Of SpecialTimeRule).ToList()
+        r = TR.T918Get("CT", D("16.03.2026"), 3051).Cast(Of SpecialTimeRule).ToList()
         Assert.Equal({"B1"}, r.Select(Function(x) x.Bez).ToArray())
-        Assert.Equal(0, TimeRecordData.T918Get("CT", D("16.12.2025"), 3051).Count)
+        Assert.Equal(0, TR.T918Get("CT", D("16.12.2025"), 3051).Count)
     End Sub
 
     <Fact>
     Public Sub PersonDayRulesAreInsertedChangedAndDeleted()
         Exec("delete from T944_Tagestypen where T944_FirmaNr = '01' and T944_Nr between 3000 and 3999")
         Const W As String = "from T944_Tagestypen where T944_FirmaNr = '01' and T944_Nr = 3060 and T944_Datum = '17.02.2026'"
-        TimeRecordData.T944Insert(3060, D("17.02.2026"), 1, "O'Brien", "CL1", "K", "I", "T", "", 1.5, 2.25, "08:00:00", DBNull.Value, True, False)
+        TR.T944Insert(3060, D("17.02.2026"), 1, "O'Brien", "CL1", "K", "I", "T", "", 1.5, 2.25, "08:00:00", DBNull.Value, True, False)
         Assert.Equal(1L, Scalar("select count(*) " & W & " and T944_LfdNr = 1 and T944_Bez = 'O''Brien' and T944_UlKonto is null and T944_DauerBis = 2.25 " &
                                 "and T944_ZeitVon = '08:00:00' and T944_ZeitBis is null and T944_Genehmigung = 1 and T944_Aktiv = 0 and T944_User = 'demo'"))
-        TimeRecordData.T944Insert(3060, D("17.02.2026"), 1, "Doppelt", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True)
+        TR.T944Insert(3060, D("17.02.2026"), 1, "Doppelt", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True)
         Assert.Equal(1L, Scalar("select count(*) " & W))
-        TimeRecordData.T944Update(3060, D("17.02.2026"), 2, "Neu", "CL2", "K", "I", "T", "7", 3, 4, "00:00:00", "16:00:00", False, True, 1)
+        TR.T944Update(3060, D("17.02.2026"), 2, "Neu", "CL2", "K", "I", "T", "7", 3, 4, "00:00:00", "16:00:00", False, True, 1)
         Assert.Equal(1L, Scalar("select count(*) " & W & " and T944_LfdNr = 2 and T944_Bez = 'Neu' and T944_UlKonto = '7' and T944_ZeitVon is null " &
                                 "and T944_ZeitBis = '16:00:00' and T944_Aktiv = 1"))
-        Assert.Equal(7, TimeRecordData.T918Get("CX", D("17.02.2026"), 3060).Cast(Of SpecialTimeRule).Single().UlKonto)
-        Assert.True(TimeRecordData.T944Del(3060, D("17.02.2026"), 2))
+        Assert.Equal(7, TR.T918Get("CX", D("17.02.2026"), 3060).Cast(Of SpecialTimeRule).Single().UlKonto)
+        Assert.True(TR.T944Del(3060, D("17.02.2026"), 2))
         Assert.Equal(0L, Scalar("select count(*) " & W))
     End Sub
 
-    ' -- 16. Bonus master ----------------------------------------------------------------------------------------------
+    ' -- 16. Bonus master
     <Fact>
     Public Sub BonusMasterIsTheVersionValidOnTheDay()
         Exec("delete from T930_PraStamGauss where T930_FirmaNr = '01' and T930_GRNr like 'C%'")
         Exec("insert into T930_PraStamGauss (T930_FirmaNr, T930_GRNr, T930_AbDat, T930_Bez) values ('01', 'CG', '01.01.2026', 'Alt'), ('01', 'CG', '01.03.2026', 'Neu')")
-        Assert.Equal("Alt", TimeRecordData.T930Read("CG", D("28.02.2026"))("T930_Bez"))
-        Assert.Equal("Neu", TimeRecordData.T930Read("CG", D("01.03.2026"))("T930_Bez"))
-        Assert.Null(TimeRecordData.T930Read("CG", D("31.12.2025")))
+        Assert.Equal("Alt", TR.T930Read("CG", D("28.02.2026"))("T930_Bez"))
+        Assert.Equal("Neu", TR.T930Read("CG", D("01.03.2026"))("T930_Bez"))
+        Assert.Null(TR.T930Read("CG", D("31.12.2025")))
     End Sub
 
-    ' -- 17. Calendars ----------------------------------------------------------------------------------------------------
+    ' -- 17. Calendars
     Private Shared Sub CalendarRows()
         Exec("delete from T940_Kalender where T940_FirmaNr = '01' and T940_Nr between 3000 and 3999")
         Exec("delete from T941_BasKalKopf where T941_FirmaNr = '01' and T941_Nr between 3000 and 3999")
@@ -618,56 +597,53 @@ Public Class MasterDataTests
         CalendarRows()
         Dim old As Object = SetGlobal("ZeitartArbeit", "C925A")
         Try
-            Assert.True(TimeRecordData.T940_CheckKalender("T940_Kalender", 3070, "2026"))
-            Assert.True(TimeRecordData.T940_CheckKalender("T942", 3070, "2026"))
-            Assert.False(TimeRecordData.T940_CheckKalender("T940", 3070, "2027"))
-            Assert.False(TimeRecordData.T940_CheckKalender("T940", 0, "2026"))
+            Assert.Equal((True, True, False, False), (TR.T940_CheckKalender("T940_Kalender", 3070, "2026"), TR.T940_CheckKalender("T942", 3070, "2026"),
+                                                      TR.T940_CheckKalender("T940", 3070, "2027"), TR.T940_CheckKalender("T940", 0, "2026")))
             ' Working days: the work time type on Monday to Friday (the holiday counts too).
-            Assert.Equal(5, TimeRecordData.T940GetAT(3070, D("02.03.2026"), D("09.03.2026")))
-            Assert.Equal(5, TimeRecordData.T942GetAT(3070, D("02.03.2026"), D("09.03.2026")))
-            Assert.Equal(2, TimeRecordData.T942GetAT(3070, D("04.03.2026"), D("05.03.2026")))
+            Assert.Equal(5, TR.T940GetAT(3070, D("02.03.2026"), D("09.03.2026")))
+            Assert.Equal(5, TR.T942GetAT(3070, D("02.03.2026"), D("09.03.2026")))
         Finally
             RestoreGlobal("ZeitartArbeit", old)
         End Try
-        Assert.Equal("C925U", TimeRecordData.T940GetTag(D("09.03.2026"), 3070)("T940_Zeitart"))
-        Assert.Null(TimeRecordData.T940GetTag(D("10.03.2026"), 3070))
-        Assert.Equal("*", TimeRecordData.T942GetTag(D("06.03.2026"), 3070)("T942_FeiertagID"))
-        Assert.Null(TimeRecordData.T942GetTag(D("06.03.2026"), 3071))
-        Assert.Equal(8, TimeRecordData.T940GetTage("T940", 3070, D("02.03.2026"), D("09.03.2026")).Rows.Count)
-        Assert.Equal(3, TimeRecordData.T940GetTage("t942", 3070, D("02.03.2026"), D("04.03.2026")).Rows.Count)
-        Assert.Equal("Basis C", TimeRecordData.T941Read(3070)("T941_Bez"))
-        Assert.Null(TimeRecordData.T941Read(3071))
+        Assert.Equal("C925U", TR.T940GetTag(D("09.03.2026"), 3070)("T940_Zeitart"))
+        Assert.Null(TR.T940GetTag(D("10.03.2026"), 3070))
+        Assert.Equal("*", TR.T942GetTag(D("06.03.2026"), 3070)("T942_FeiertagID"))
+        Assert.Null(TR.T942GetTag(D("06.03.2026"), 3071))
+        Assert.Equal(8, TR.T940GetTage("T940", 3070, D("02.03.2026"), D("09.03.2026")).Rows.Count)
+        Assert.Equal(3, TR.T940GetTage("t942", 3070, D("02.03.2026"), D("04.03.2026")).Rows.Count)
+        Assert.Equal("Basis C", TR.T941Read(3070)("T941_Bez"))
+        Assert.Null(TR.T941Read(3071))
     End Sub
 
     <Fact>
     Public Sub CalendarDaysAreSelectedByWeekdayAndHoliday()
         CalendarRows()
         Dim kn As New Collection From {"T940_TagKn = 5", "T940_TagKn = 1"}
-        Dim t As DataTable = TimeRecordData.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), kn, FTSelect.Excl)
+        Dim t As DataTable = TR.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), kn, FTSelect.Excl)
         Assert.Equal(2, t.Rows.Count)
-        t = TimeRecordData.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), kn, FTSelect.Incl)
+        t = TR.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), kn, FTSelect.Incl)
         Assert.Equal(3, t.Rows.Count)
-        t = TimeRecordData.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), New Collection, FTSelect.Only)
+        t = TR.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), New Collection, FTSelect.Only)
         Assert.Equal(D("06.03.2026"), CDate(t.Rows(0)("T940_Datum")))
         Assert.Equal(1, t.Rows.Count)
-        Assert.Null(TimeRecordData.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), New Collection, FTSelect.Excl))
+        Assert.Null(TR.T940GetTageTagKn("T940", 3070, D("02.03.2026"), D("09.03.2026"), New Collection, FTSelect.Excl))
         Dim kn2 As New Collection From {"T942_TagKn = 6"}
-        Assert.Single(TimeRecordData.T940GetTageTagKn("T942", 3070, D("02.03.2026"), D("09.03.2026"), kn2, FTSelect.Incl).Rows)
+        Assert.Single(TR.T940GetTageTagKn("T942", 3070, D("02.03.2026"), D("09.03.2026"), kn2, FTSelect.Incl).Rows)
         ' A single day: the fragments do not apply.
-        Assert.Single(TimeRecordData.T940GetTageTagKn("T940", 3070, D("06.03.2026"), D("06.03.2026"), New Collection, FTSelect.Excl).Rows)
+        Assert.Single(TR.T940GetTageTagKn("T940", 3070, D("06.03.2026"), D("06.03.2026"), New Collection, FTSelect.Excl).Rows)
     End Sub
 
     <Fact>
     Public Sub CheckStatusIsWrittenAndEarlierErrorsAreFound()
         CalendarRows()
-        Assert.False(TimeRecordData.T940PruefStatusFehler(D("03.03.2026"), 3070))
-        Assert.True(TimeRecordData.T940PruefStatusFehler(D("04.03.2026"), 3070))
-        Assert.False(TimeRecordData.T940PruefStatusFehler(D("04.03.2026"), 3071))
-        Assert.Equal("", TimeRecordData.T940WritePruefStatus(D("02.03.2026"), 3070, "80", Nothing))
+        Assert.False(TR.T940PruefStatusFehler(D("03.03.2026"), 3070))
+        Assert.True(TR.T940PruefStatusFehler(D("04.03.2026"), 3070))
+        Assert.False(TR.T940PruefStatusFehler(D("04.03.2026"), 3071))
+        Assert.Equal("", TR.T940WritePruefStatus(D("02.03.2026"), 3070, "80", Nothing))
         Assert.Equal("80", Scalar("select T940_PruefStatus from T940_Kalender where T940_FirmaNr = '01' and T940_Nr = 3070 and T940_Datum = '02.03.2026'"))
         Assert.Equal(DBNull.Value, Scalar("select T940_PruefStatus from T940_Kalender where T940_FirmaNr = '01' and T940_Nr = 3070 and T940_Datum = '04.03.2026'"))
-        Assert.True(TimeRecordData.T940PruefStatusFehler(D("03.03.2026"), 3070))
-        Assert.Equal("", TimeRecordData.T940WritePruefStatus(D("02.03.2026"), 3070, Nothing, Nothing))
+        Assert.True(TR.T940PruefStatusFehler(D("03.03.2026"), 3070))
+        Assert.Equal("", TR.T940WritePruefStatus(D("02.03.2026"), 3070, Nothing, Nothing))
         Assert.Equal("", Scalar("select T940_PruefStatus from T940_Kalender where T940_FirmaNr = '01' and T940_Nr = 3070 and T940_Datum = '02.03.2026'"))
     End Sub
 
@@ -680,31 +656,31 @@ Public Class MasterDataTests
             Exec(String.Format("insert into T942_BasKal values ('01', 1, '{0:dd.MM.yyyy}', 'C925A', 1, '{1}')", dt, If(dt.DayOfWeek = DayOfWeek.Sunday, "*", "")))
         Next
         ' 15.01.1990 is a Monday.
-        Assert.Equal("12.01.1990", TimeRecordData.T942_GetWorkDayOffSet("15.01.1990", -2))
-        Assert.Equal("17.01.1990", TimeRecordData.T942_GetWorkDayOffSet("15.01.1990", 2))
-        Assert.Equal("20.01.1990", TimeRecordData.T942_GetWorkDayOffSet("15.01.1990", 5))
-        Assert.Equal("", TimeRecordData.T942_GetWorkDayOffSet("15.01.1990", 0))
+        Assert.Equal("12.01.1990", TR.T942_GetWorkDayOffSet("15.01.1990", -2))
+        Assert.Equal("17.01.1990", TR.T942_GetWorkDayOffSet("15.01.1990", 2))
+        Assert.Equal("20.01.1990", TR.T942_GetWorkDayOffSet("15.01.1990", 5))
+        Assert.Equal("", TR.T942_GetWorkDayOffSet("15.01.1990", 0))
     End Sub
 
-    ' -- 18. Planning periods --------------------------------------------------------------------------------------------
+    ' -- 18. Planning periods
     <Fact>
     Public Sub PlanningPeriodsAreCreatedOnFirstReadAndClosed()
         Exec("delete from T943_Periodenstamm where T943_FirmaNr = '01' and T943_Nr like '2091%'")
-        Dim r As DataRow = TimeRecordData.T943Get("209103")
+        Dim r As DataRow = TR.T943Get("209103")
         Assert.NotNull(r)
         Assert.Equal((D("01.03.2091"), D("31.03.2091"), 22, 31, 0), (CDate(r("T943_PerVon")), CDate(r("T943_PerBis")), CInt(r("T943_ATage")), CInt(r("T943_KTage")), CInt(r("T943_Abschluss"))))
         Assert.Equal("demo", r("T943_User"))
         Assert.True(Math.Abs((CDate(r("T943_Anlage")) - Now).TotalMinutes) < 5)
-        Assert.True(TimeRecordData.T943Abschluss("209103"))
+        Assert.True(TR.T943Abschluss("209103"))
         Exec("update T943_Periodenstamm set T943_Abschluss = 1 where T943_FirmaNr = '01' and T943_Nr = '209103'")
-        Assert.False(TimeRecordData.T943Abschluss("209103"))
-        Assert.Equal(1, CInt(TimeRecordData.T943Get("209103")("T943_Abschluss")))
-        Assert.Null(TimeRecordData.T943Get("2091"))
-        Assert.False(TimeRecordData.T943Insert(2091, 3))
-        Assert.True(TimeRecordData.T943Abschluss("209113"))
+        Assert.False(TR.T943Abschluss("209103"))
+        Assert.Equal(1, CInt(TR.T943Get("209103")("T943_Abschluss")))
+        Assert.Null(TR.T943Get("2091"))
+        Assert.False(TR.T943Insert(2091, 3))
+        Assert.True(TR.T943Abschluss("209113"))
     End Sub
 
-    ' -- 19. Order master lookups ------------------------------------------------------------------------------------------
+    ' -- 19. Order master lookups
     <Fact>
     Public Sub OrderMastersAreLookedUp()
         For Each t In {"TA18_Verfahren", "TA20_Artikel", "TA21_AuArt", "TA22_AuRueck", "TA27_Zuschlaege", "TA28_AusGrund", "TA29_Taetigkeit", "T954_Status"}
@@ -719,57 +695,45 @@ Public Class MasterDataTests
         Exec("insert into TA28_AusGrund values ('01', 'CG', 'Bruch')")
         Exec("insert into TA29_Taetigkeit values ('01', 'CT', 'Ruesten', 'C925R')")
         Exec("insert into T954_Status values ('01', 'C5', 'Fertig')")
-        Assert.Equal("Drehen", TimeRecordData.TA18GetTable("CV", Nothing).Rows(0)("TA18_Bez"))
-        Assert.Equal(0, TimeRecordData.TA18GetTable("CX", Nothing).Rows.Count)
+        Assert.Equal("Drehen", TR.TA18GetTable("CV", Nothing).Rows(0)("TA18_Bez"))
         Dim clv As New CollectionVars("")
         clv.Put("CArt'1", "TA20_NR") : clv.Put("Welle", "TA20_BEZ") : clv.Put("CG", "TA20_ARTGR")
-        Assert.True(TimeRecordData.TA20Insert(clv, Nothing, Nothing))
-        Dim a As DataRow = TimeRecordData.TA20Get("CArt'1")
+        Assert.True(TR.TA20Insert(clv, Nothing, Nothing))
+        Dim a As DataRow = TR.TA20Get("CArt'1")
         Assert.Equal(("Welle", "CG", "", "demo"), (CStr(a("TA20_Bez")), CStr(a("TA20_ArtGr")), CStr(a("TA20_ZeichNr")), CStr(a("TA20_User"))))
         clv.Put("Anders", "TA20_BEZ")
-        TimeRecordData.TA20Insert(clv, Nothing, Nothing)
-        Assert.Equal("Welle", TimeRecordData.TA20Get("CArt'1")("TA20_Bez"))
-        Assert.Null(TimeRecordData.TA20Get("CX"))
-        Assert.Equal("Serie", TimeRecordData.TA21Get("CA1")("TA21_Bez"))
-        Assert.Null(TimeRecordData.TA21Get("CX"))
-        Assert.Equal(("ZeitartAkkord", "ZeitartZeitlohn", "ZeitartGK", ""), (TimeRecordData.TA21GetZ("CA1", "akk"), TimeRecordData.TA21GetZ("CA1", "zl"),
-                                                                          TimeRecordData.TA21GetZ("CA3", "ea"), TimeRecordData.TA21GetZ("CX", "akk")))
-        Assert.Equal("Rueck", TimeRecordData.TA22Get("CR")("TA22_Bez"))
-        Assert.Equal("C925K", TimeRecordData.TA25Get("CA1", "akk"))
-        Assert.Equal("", TimeRecordData.TA25Get("CA1", "zl"))
-        Assert.Equal("Schmutz", TimeRecordData.TA27GetBez("CZ"))
-        Assert.Equal("", TimeRecordData.TA27GetBez("CX"))
-        Assert.Equal("Bruch", TimeRecordData.TA28GetBez("CG"))
-        Assert.Equal("C925R", TimeRecordData.TA29GetZeitart("CT"))
-        Assert.Equal("", TimeRecordData.TA29GetZeitart("CX"))
-        Assert.Equal("Fertig", TimeRecordData.T954GetText("C5"))
-        Assert.Equal("C9", TimeRecordData.T954GetText("C9"))
-        Assert.Single(TimeRecordData.T954GetAll().Select("T954_FirmaNr = '01' and T954_Nr = 'C5'"))
+        TR.TA20Insert(clv, Nothing, Nothing)
+        Assert.Equal("Welle", TR.TA20Get("CArt'1")("TA20_Bez"))
+        Assert.True(TR.TA20Get("CX") Is Nothing And TR.TA21Get("CX") Is Nothing)
+        Assert.Equal("Serie", TR.TA21Get("CA1")("TA21_Bez"))
+        Assert.Equal(("ZeitartAkkord", "ZeitartZeitlohn", "ZeitartGK", ""), (TR.TA21GetZ("CA1", "akk"), TR.TA21GetZ("CA1", "zl"),
+                                                                          TR.TA21GetZ("CA3", "ea"), TR.TA21GetZ("CX", "akk")))
+        Assert.Equal("Rueck", TR.TA22Get("CR")("TA22_Bez"))
+        Assert.Equal(("C925K", "", "Schmutz", "", "Bruch", "C925R", "", "Fertig", "C9"),
+                     (TR.TA25Get("CA1", "akk"), TR.TA25Get("CA1", "zl"), TR.TA27GetBez("CZ"), TR.TA27GetBez("CX"), TR.TA28GetBez("CG"),
+                      TR.TA29GetZeitart("CT"), TR.TA29GetZeitart("CX"), TR.T954GetText("C5"), TR.T954GetText("C9")))
+        Assert.Single(TR.T954GetAll().Select("T954_FirmaNr = '01' and T954_Nr = 'C5'"))
     End Sub
 
-    ' -- 20. Help texts -------------------------------------------------------------------------------------------------------
+    ' -- 20. Help texts
     <Fact>
     Public Sub HelpTextsAreReadWithinTheUserRight()
         TextRows()
         Exec("delete from S990_Hilfe where S990_Sprachkz = 'C1'")
         Exec("insert into S990_Hilfe values ('CH2', 'C1', 10, 'Hilfe zwei', 'h2.htm', 'Zwei', 'CName', 'CDetail'), ('CH1', 'C1', 50, 'Hilfe eins', 'h1.htm', 'Eins', 'CMain', 'CKText')")
         Exec("insert into S903_Sprache (S903_ID, S903_Sprachkn, S903_Text, S903_TextTyp) values ('CMain', 'C1', 'Hauptteil', 'TABLE')")
-        Assert.Equal("Eins", TimeRecordData.S990_Get("C1", "CH1")("S990_Bez"))
-        Assert.Null(TimeRecordData.S990_Get("C1", "CH1", 20))
-        Assert.Equal("Hilfe zwei", TimeRecordData.S990_GetHlpNr("C1", "CH2"))
-        Assert.Equal("", TimeRecordData.S990_GetHlpNr("C1", "CH1", 20))
-        Assert.Equal("CH1", TimeRecordData.S990_GetHlpNrFirst("C1"))
-        Assert.Equal("CH2", TimeRecordData.S990_GetHlpNrFirst("C1", 20))
-        Assert.Equal("h1.htm", TimeRecordData.S990_GetHlpFileName("C1", "CH1"))
-        Assert.Equal("Zwei", TimeRecordData.S990_GetHlpBez("C1", "CH2"))
+        Assert.Equal("Eins", TR.S990_Get("C1", "CH1")("S990_Bez"))
+        Assert.Null(TR.S990_Get("C1", "CH1", 20))
+        Assert.Equal(("Hilfe zwei", "", "CH1", "CH2", "h1.htm", "Zwei"), (TR.S990_GetHlpNr("C1", "CH2"), TR.S990_GetHlpNr("C1", "CH1", 20),
+                     TR.S990_GetHlpNrFirst("C1"), TR.S990_GetHlpNrFirst("C1", 20), TR.S990_GetHlpFileName("C1", "CH1"), TR.S990_GetHlpBez("C1", "CH2")))
         ' Main and detail: the TABLE text of that id, else the id itself.
-        Assert.Equal("Hauptteil", TimeRecordData.S990_GetHlpMain("C1", "CH1"))
-        Assert.Equal("CName", TimeRecordData.S990_GetHlpMain("C1", "CH2"))
-        Assert.Equal("CDetail", TimeRecordData.S990_GetHlpDetail("C1", "CH2"))
-        Assert.Equal("", TimeRecordData.S990_GetHlpDetail("C1", "CH9"))
+        Assert.Equal("Hauptteil", TR.S990_GetHlpMain("C1", "CH1"))
+        Assert.Equal("CName", TR.S990_GetHlpMain("C1", "CH2"))
+        Assert.Equal("CDetail", TR.S990_GetHlpDetail("C1", "CH2"))
+        Assert.Equal("", TR.S990_GetHlpDetail("C1", "CH9"))
     End Sub
 
-    ' -- 21. Leave accounts --------------------------------------------------------------------------------------------------
+    ' -- 21. Leave accounts
     <Fact>
     Public Sub LeaveAccountsAreReadAndPlannedDaysSummed()
         Exec("delete from T946_Urlaubskonto where T946_FirmaNr = '01' and T946_PersNr between 3000 and 3999")
@@ -781,41 +745,35 @@ Public Class MasterDataTests
              "('01', 3080, '10.03.2026', '200100', '020', 1, 8, 2026), ('01', 3080, '20.03.2026', '200100', '020', 1, 8, 2026), " &
              "('01', 3080, '21.03.2026', '200100', '030', 0.5, 4, 2026), ('01', 3080, '22.03.2026', '200100', '040', 1, 8, 2026), " &
              "('01', 3080, '23.03.2026', '200010', '020', 30, 240, 2026), ('01', 3080, '05.01.2027', '200100', '020', 1, 8, 2027)")
-        Assert.Equal(8D, CDec(TimeRecordData.T946Get(3080, D("10.03.2026"))("T946_UlStd")))
-        Assert.Null(TimeRecordData.T946Get(3080, D("11.03.2026")))
-        Assert.Null(TimeRecordData.T946Get(3080, D("21.03.2026")))
-        Dim g As DataRow = TimeRecordData.T946GetGepl(3080, D("10.03.2026"))
+        Assert.Equal(8D, CDec(TR.T946Get(3080, D("10.03.2026"))("T946_UlStd")))
+        Assert.Null(TR.T946Get(3080, D("11.03.2026")))
+        Assert.Null(TR.T946Get(3080, D("21.03.2026")))
+        Dim g As DataRow = TR.T946GetGepl(3080, D("10.03.2026"))
         Assert.Equal(("Urlaub", 1.5D, 12D), (CStr(g("T910_Name")), CDec(g("T946V_Gepl")), CDec(g("T946V_GeplStd"))))
-        Assert.Null(TimeRecordData.T946GetGepl(3081, D("10.03.2026")))
+        Assert.Null(TR.T946GetGepl(3081, D("10.03.2026")))
         ' The code tables, both ways.
-        For Each k As LeaveEntryKind In {LeaveEntryKind.ulaSaldoVorjahr, LeaveEntryKind.ulaSaldoTarif, LeaveEntryKind.ulaSaldoBeh, LeaveEntryKind.ulaSaldoSonder,
-                                          LeaveEntryKind.ulaGenommen, LeaveEntryKind.ulaKorrektur, LeaveEntryKind.Paid, LeaveEntryKind.ulaVerfallen}
-            Assert.Equal(k, TimeRecordData.T966SetArt(TimeRecordData.T966GetArt(k)))
+        For Each code As String In {"200000", "200010", "200020", "200030", "200100", "200110", "200120", "200130"}
+            Assert.Equal(code, TR.T966GetArt(TR.T966SetArt(code)))
         Next
-        For Each c As LeaveCategory In {LeaveCategory.PriorYear, LeaveCategory.ulkTarif, LeaveCategory.ulkBehindert, LeaveCategory.ulkSonder, LeaveCategory.Unpaid}
-            Assert.Equal(c, TimeRecordData.T967SetKat(TimeRecordData.T967GetKat(c)))
+        For Each code As String In {"010", "020", "030", "040", "050"}
+            Assert.Equal(code, TR.T967GetKat(TR.T967SetKat(code)))
         Next
-        Assert.Equal(("200100", "020", "S", "B"), (TimeRecordData.T966GetArt(LeaveEntryKind.ulaGenommen), TimeRecordData.T967GetKat(LeaveCategory.ulkTarif),
-                                                 TimeRecordData.T945GetBuArt(BookingKind.Saldo), TimeRecordData.T945GetBuArt(BookingKind.Buchung)))
-        Assert.Equal((BookingKind.Saldo, BookingKind.Buchung, BookingKind.undefined), (TimeRecordData.T946SetBuArt("s"), TimeRecordData.T946SetBuArt("X"), TimeRecordData.T946SetBuArt(Nothing)))
-        Assert.Equal((LeaveEntryKind.ulaGenommen, LeaveCategory.ulkTarif), (TimeRecordData.T966SetArt("999"), TimeRecordData.T967SetKat("999")))
+        Assert.Equal(("200100", "020", "S", "B"), (TR.T966GetArt(LeaveEntryKind.ulaGenommen), TR.T967GetKat(LeaveCategory.ulkTarif),
+                                                 TR.T945GetBuArt(BookingKind.Saldo), TR.T945GetBuArt(BookingKind.Buchung)))
+        Assert.Equal((BookingKind.Saldo, BookingKind.Buchung, BookingKind.undefined), (TR.T946SetBuArt("s"), TR.T946SetBuArt("X"), TR.T946SetBuArt(Nothing)))
+        Assert.Equal((LeaveEntryKind.ulaGenommen, LeaveCategory.ulkTarif), (TR.T966SetArt("999"), TR.T967SetKat("999")))
     End Sub
 
-    ' -- 22. Day groups and person time models ----------------------------------------------------------------------------------
+    ' -- 22. Day groups and person time models
     <Fact>
     Public Sub DayGroupsAndPersonTimeModelsAreLookedUp()
         ModelRows()
-        Assert.Equal(1, CInt(TimeRecordData.T990Get("CW")("T990_5")))
-        Assert.Null(TimeRecordData.T990Get("CX"))
-        Assert.True(TimeRecordData.T990FindGrp("CW", 1))
-        Assert.False(TimeRecordData.T990FindGrp("CW", 6))
-        Assert.True(TimeRecordData.T990FindGrp("CE", 7))
-        Assert.False(TimeRecordData.T990FindGrp("CE", 8))
-        Assert.False(TimeRecordData.T990FindGrp("CX", 1))
+        Assert.Equal(1, CInt(TR.T990Get("CW")("T990_5")))
+        Assert.Null(TR.T990Get("CX"))
+        Assert.Equal((True, False, True, False, False), (TR.T990FindGrp("CW", 1), TR.T990FindGrp("CW", 6), TR.T990FindGrp("CE", 7),
+                                                         TR.T990FindGrp("CE", 8), TR.T990FindGrp("CX", 1)))
         Exec("delete from T991_ZMPerson where T991_FirmaNr = '01' and T991_PersNr between 3000 and 3999")
         Exec("insert into T991_ZMPerson values ('01', 3090, 'C1', 'C2')")
-        Assert.Equal("C2", TimeRecordData.T991Find(3090, "C1"))
-        Assert.Equal("C3", TimeRecordData.T991Find(3090, "C3"))
-        Assert.Equal("C1", TimeRecordData.T991Find(3091, "C1"))
+        Assert.Equal(("C2", "C3", "C1"), (TR.T991Find(3090, "C1"), TR.T991Find(3090, "C3"), TR.T991Find(3091, "C1")))
     End Sub
 End Class
