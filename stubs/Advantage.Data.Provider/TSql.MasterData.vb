@@ -10,7 +10,7 @@ Namespace Advantage.Data.Provider
         ' date from the first row.
         Private Shared Sub RewriteMasterData(ByRef s As String)
             If s.IndexOf("_Aenderung", StringComparison.OrdinalIgnoreCase) < 0 Then Return
-            s = Regex.Replace(s, "\border\s+by\s+(\w+_Aenderung)\s+desc\b(?!\s+nulls\b)", "order by $1 desc nulls last", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\border\s+by\s+([\w.]+_Aenderung)\s+desc\b(?!\s+nulls\b)", "order by $1 desc nulls last", RegexOptions.IgnoreCase)
         End Sub
 
     End Class

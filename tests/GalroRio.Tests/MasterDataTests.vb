@@ -160,6 +160,7 @@ Public Class MasterDataTests
         Exec("insert into T910_Personalliste (T910_FirmaNr, T910_Nr, T910_Name, T910_Aenderung) values ('01', 3010, 'Card', '01.01.2026')")
         Exec("insert into T912_PersCard values ('01', 93010, 3010, '01.06.2099')")
         Exec("update S903_Sprache set S903_Aenderung = '01.06.2099' where S903_ID = 'CName' and S903_Sprachkn = 'C1'")
+        Exec("insert into S903_Sprache (S903_ID, S903_Sprachkn, S903_Text) values ('CNull', 'C1', 'ohne Datum')")
         Dim before As Date = D("31.05.2099"), after As Date = D("02.06.2099")
         Dim exports As New Dictionary(Of String, Func(Of Date, DataTable)) From {
             {"S997", AddressOf TR.S997Export}, {"T957", AddressOf TR.T957Export},
@@ -173,7 +174,7 @@ Public Class MasterDataTests
         Next
         Dim t910 As DataTable = TR.T910Export(before)
         Assert.Equal(93010L, CLng(t910.Select("T910_Nr = 3010")(0)("T912_Nr")))
-        Assert.Equal(3, TR.S903Export(before, "C1").Rows.Count)
+        Assert.Equal(4, TR.S903Export(before, "C1").Rows.Count)
         Assert.Equal("Kunde", TR.S903Export(before, "C1").Select("S903_ID = 'CKText'")(0)("K_Text"))
     End Sub
 
