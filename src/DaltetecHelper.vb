@@ -1276,7 +1276,7 @@ ExitFunc:
         For ix = 0 To snz8.Length - 1
             snStr = snz8(ix)
 
-            If snCount = 0 And (snStr = "0" Or snStr = "-" Or snStr = "+") Then
+            If snCount = 0 And (snStr = "0" Or snStr = "+") Then
                 Continue For
             End If
             snStell = snStell & snz8(ix)
