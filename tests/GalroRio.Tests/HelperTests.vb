@@ -61,6 +61,19 @@ Public Class HelperTests
         Assert.Equal(53, DaltetecHelper.GetWeekNumber(New Date(2026, 12, 31)))
         Assert.Equal(202653, DaltetecHelper.GetWeekNumberYear(New Date(2027, 1, 1)))
         Assert.Equal(202610, DaltetecHelper.GetWeekNumberYear(D))
+        Assert.Equal("Donnerstag", DaltetecHelper.GetWeekDayName(D))
+        Assert.Equal("März", DaltetecHelper.GetMonthname(D))
+        ' Under another week rule (SetWeekRule sets it from CALWEEKRULE) the .NET number stands.
+        Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Dim c As Globalization.CultureInfo = CType(saved.Clone(), Globalization.CultureInfo)
+            c.DateTimeFormat.CalendarWeekRule = Globalization.CalendarWeekRule.FirstDay
+            Threading.Thread.CurrentThread.CurrentCulture = c
+            Assert.Equal(53, DaltetecHelper.GetWeekNumber(New Date(2024, 12, 30)))
+            Assert.Equal(1, DaltetecHelper.GetWeekNumber(New Date(2026, 1, 1)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
 
         Assert.Equal(20262, DaltetecHelper.GetQuartalNumber(New Date(2026, 5, 15)))
         Assert.Equal(20254, DaltetecHelper.GetQuartal_Date(2026, 1, -1))
@@ -236,6 +249,7 @@ Public Class HelperTests
         Assert.Equal("", err)
         Dim r As Object = DaltetecHelper.ParseVarCalc("Return ""K"" & $N", vars, err)
         Assert.Equal("K3", r)
+        Assert.Equal("True", DaltetecHelper.ParseVarCalc("Return $N > 2", vars, err))
         Assert.Null(DaltetecHelper.ParseVarCalc("Return $A * Unbekannt", vars, err))
         Assert.Contains("BC30451", err)
         Assert.Contains("Unbekannt", err)
