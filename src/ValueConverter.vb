@@ -274,11 +274,11 @@ Public Class ValueConverter
   Public Shared Function GetFileFromPath(ByRef AValue As String) As String
     Dim RetFileName As String = ""
 
-    ' Mid is one-based, so i + 2 starts just after the backslash at index i: C:\a\b.txt has it at
-    ' 4 and yields b.txt. Setting i to 0 ends the loop; with no backslash after the first
-    ' character the result is empty.
+    ' Mid is one-based, so i + 2 starts just after the backslash (or the platform's separator) at
+    ' index i: C:\a\b.txt has it at 4 and yields b.txt. Setting i to 0 ends the loop; with no
+    ' separator after the first character the result is empty.
     For i = AValue.Length - 1 To 1 Step -1
-      If CStr(AValue(i)) = "\" Then
+      If CStr(AValue(i)) = "\" Or AValue(i) = Path.DirectorySeparatorChar Then
         RetFileName = Mid(AValue, i + 2, AValue.Length - i)
         i = 0
       End If

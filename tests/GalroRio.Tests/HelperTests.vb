@@ -307,8 +307,15 @@ Public Class HelperTests
         Assert.Equal(folder, ValueConverter.GetAbsolutePath(file))
         Assert.Equal("b.txt", ValueConverter.GetFileFromPath("C:\Daten\b.txt"))
         Assert.Equal("", ValueConverter.GetFileFromPath("b.txt"))
+        Assert.Equal("a.txt", ValueConverter.GetFileFromPath(file))
         Assert.True(ValueConverter.ComparePath(folder & "/", file))
         Assert.False(ValueConverter.ComparePath(root & "/", file))
+        Assert.False(IO.File.Exists(root & "/a.txt"))
+        ' With ACopyByFalse the file is copied into the other folder, and a copy there is replaced.
+        Assert.False(ValueConverter.ComparePath(root & "/", file, True))
+        IO.File.WriteAllText(file, "neu")
+        Assert.False(ValueConverter.ComparePath(root & "/", file, True))
+        Assert.Equal("neu", IO.File.ReadAllText(root & "/a.txt"))
         IO.Directory.Delete(root, True)
     End Sub
 
