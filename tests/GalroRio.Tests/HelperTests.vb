@@ -250,6 +250,8 @@ Public Class HelperTests
         Dim r As Object = DaltetecHelper.ParseVarCalc("Return ""K"" & $N", vars, err)
         Assert.Equal("K3", r)
         Assert.Equal("True", DaltetecHelper.ParseVarCalc("Return $N > 2", vars, err))
+        ' A compiler warning (not every path returns) does not stop the formula.
+        Assert.Equal(1, DaltetecHelper.ParseVarCalc("If $N > 2 Then Return 1", vars, err))
         Assert.Null(DaltetecHelper.ParseVarCalc("Return $A * Unbekannt", vars, err))
         Assert.Contains("BC30451", err)
         Assert.Contains("Unbekannt", err)
@@ -258,6 +260,9 @@ Public Class HelperTests
         Assert.Equal(12, p.Eval("Return 3 * 4", err))
         Assert.Equal("", err)
         Assert.Null(p.CompilerErrors)
+        ' One evaluation per instance: a second one gives Nothing and an error text.
+        Assert.Null(p.Eval("Return 1", err))
+        Assert.NotEqual("", err)
         p = New DALTETECParser
         Assert.Null(p.Eval("Return Foo * 4", err))
         Assert.StartsWith("Line number ", err)
