@@ -357,8 +357,8 @@ ALTER TABLE T930_PraStamGauss ADD COLUMN IF NOT EXISTS T930_Bez varchar(100);
 ALTER TABLE T930_PraStamGauss ADD COLUMN IF NOT EXISTS T930_Mittelwert numeric(18,4);
 
 -- Calendars ---------------------------------------------------------------------------------------
-CREATE TABLE IF NOT EXISTS T940_Kalender (T940_FirmaNr varchar(10) NOT NULL, T940_KalID bigint NOT NULL, T940_Datum timestamp NOT NULL, PRIMARY KEY (T940_FirmaNr, T940_KalID, T940_Datum));
-ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_KalID bigint;
+CREATE TABLE IF NOT EXISTS T940_Kalender (T940_FirmaNr varchar(10) NOT NULL, T940_KalID varchar(20) NOT NULL, T940_Datum timestamp NOT NULL, PRIMARY KEY (T940_FirmaNr, T940_KalID, T940_Datum));
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_KalID varchar(20);
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Nr bigint;
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Zeitart varchar(20);
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_TagKn integer;

@@ -175,7 +175,7 @@ Partial Public Class TimeRecordData
         Dim myRet As Boolean = True
         Dim mySql As String
         Dim myError As Integer
-        Dim mySqlErr As SqlException
+        Dim mySqlErr As Object
         Dim myUpdate As Boolean
         Dim myDate As String
 
@@ -210,7 +210,7 @@ Partial Public Class TimeRecordData
             ASqlCmd.CommandText = mySql
             ASqlCmd.ExecuteNonQuery()
         Catch ex As Exception
-            If TypeOf (ex) Is SqlException Then
+            If TypeOf (ex) Is SqlException OrElse TypeOf (ex) Is Advantage.Data.Provider.AdsException Then
                 mySqlErr = ex
                 ' 2627 is the SQL Server duplicate-key error, so an existing ID and language pair
                 ' is updated only when AUpdate is set. 1204 and 1205 (lock resources, deadlock

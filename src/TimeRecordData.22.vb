@@ -888,7 +888,7 @@ Partial Public Class TimeRecordData
                 ' date.
                 sDat = R1("S933_Datum")
                 If InStr(sDat, ".") > 0 Then
-                    sDat = DaltetecHelper.SetDate(Mid(sDat, 4, 2), Mid(sDat, 1, 2), AYear, SysVar.G_SepDate, SysVar.G_SepTime, False)
+                    sDat = DaltetecHelper.SetDate(Mid(sDat, 1, 2), Mid(sDat, 4, 2), AYear, SysVar.G_SepDate, SysVar.G_SepTime, False)
                 Else
                     lNr = sDat
                     sDat = DaltetecHelper.GetDate(3, DateAdd(DateInterval.Day, lNr, DaltetecHelper.GetDateOstern(AYear)), SysVar.G_SepDate, SysVar.G_SepTime, False)

@@ -315,9 +315,9 @@ Partial Public Class TimeRecordData
             Next
 
             If AClv_Key.Countx > 0 Then
-                lsql += " Primary Key ("
+                lsql += ", Primary Key ("
                 For i = 0 To CInt(AClv_Key.Countx - 1)
-                    lField = AClv_fields.GetItemKey(i)
+                    lField = AClv_Key.GetItemKey(i)
                     lsql += lField
                     If i < AClv_Key.Countx - 1 Then lsql += ", "
                 Next
@@ -342,7 +342,7 @@ Partial Public Class TimeRecordData
         Dim lsql As String
         Dim lDBComm As System.Data.IDbCommand = Nothing
         lDBComm = SysVar.DBCon.CreateCommand
-        lsql = "Delete Table " & ATabName
+        lsql = "Delete from " & ATabName
         lsql += " where "
         If AClv_Key.Countx > 0 Then
             Dim lField As String
@@ -352,13 +352,13 @@ Partial Public Class TimeRecordData
                 lField = AClv_Key.GetItemKey(i)
                 lValue = AClv_Key.GetItemVal(i)
                 If lValue.length > 0 Then
-                    If CLng(lValue) Or CInt(lValue) Or CShort(lValue) Or CInt(lValue) Or CDbl(lValue) Then
+                    If IsNumeric(lValue) Then
                         lValue = Replace(lValue.ToString, ",", ".")
                     Else
                         lValue = "'" + lValue + "'"
                     End If
                     lsql += lField & "=" + lValue
-                    If i < AClv_Key.Countx - 1 Then lsql += "and "
+                    If i < AClv_Key.Countx - 1 Then lsql += " and "
                 End If
             Next
         End If

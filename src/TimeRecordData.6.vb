@@ -568,7 +568,7 @@ Partial Public Class TimeRecordData
         sql = sql & " and  T942_Nr = 1"
         ' ADate is compared as text, so it must be in the same format as the stored T942_Datum
         ' values.
-        sql = sql & " and T942_Datum <= '" & SqlLiteral(Datum) & "'"
+        sql = sql & " and T942_Datum " & If(AOffSet < 0, "<=", ">=") & " '" & SqlLiteral(Datum) & "'"
         sql = sql & " and T942_FeiertagId = ''"
         sql = sql & " order by T942_Datum " & ASort
 

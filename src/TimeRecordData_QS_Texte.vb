@@ -102,8 +102,8 @@ Partial Public Class TimeRecordData
         xDatum = DaltetecHelper.GetDate(3, Now(), G_SepDate, G_SepTime, True)
 
         xStr = ""
-        'TA06_FAD1 Aufbauen
-        xStr = "Update TA06_FAD1 set "
+        'TA06_FAD2 Aufbauen
+        xStr = "Update TA06_FAD2 set "
         xStr += " TA06_BelegNr = '" + AClv.GetValue("TA06_BELEGNR") + "'"
         xStr += ",TA06_FA_Art = '" + AClv.GetValue("TA06_FA_ART") + "'"
         xStr += ",TA06_RueckArt = '" + AClv.GetValue("TA06_RUECKART") + "'"

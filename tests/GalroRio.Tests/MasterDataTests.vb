@@ -742,7 +742,7 @@ Public Class MasterDataTests
         Exec("insert into T910_Personalliste (T910_FirmaNr, T910_Nr, T910_Name, T910_Vorname) values ('01', 3080, 'Urlaub', 'Uta')")
         Exec("insert into T966_Urlaubsart (T966_FirmaNr, T966_Nr, T966_BuArt) values ('01', '200100', 'B'), ('01', '200010', 'S') " &
              "on conflict (T966_FirmaNr, T966_Nr) do update set T966_BuArt = excluded.T966_BuArt")
-        Exec("insert into T946_Urlaubskonto values " &
+        Exec("insert into T946_Urlaubskonto (T946_FirmaNr, T946_PersNr, T946_Datum, T946_Ulart, T946_Kategorie, T946_Ultage, T946_UlStd, T946_Jahr) values " &
              "('01', 3080, '10.03.2026', '200100', '020', 1, 8, 2026), ('01', 3080, '20.03.2026', '200100', '020', 1, 8, 2026), " &
              "('01', 3080, '21.03.2026', '200100', '030', 0.5, 4, 2026), ('01', 3080, '22.03.2026', '200100', '040', 1, 8, 2026), " &
              "('01', 3080, '23.03.2026', '200010', '020', 30, 240, 2026), ('01', 3080, '05.01.2027', '200100', '020', 1, 8, 2027)")

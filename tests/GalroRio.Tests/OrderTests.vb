@@ -216,6 +216,7 @@ Public Class OrderTests
         Assert.True(TimeRecordData.TA06Update3(upd, Nothing, Nothing))
         Assert.Equal("neu", Fad(1, "TA06_AgBez", "E1B4"))
         Assert.Equal(12D, CDec(Fad(1, "TA06_Soll_Me", "E1B4")))
+        Assert.Equal(12D, CDec(Fad(2, "TA06_Soll_Me", "E1B4")))
         Assert.Equal(1.5D, CDec(Fad(1, "TA06_Soll_ME_MinPro", "E1B4")))
         Assert.Equal("E9", Fad(3, "TA06_ErpNr1", "E1B4"))
         Assert.Equal(1.5D, CDec(Fad(3, "TA06_Soll_ME_MinPro", "E1B4")))
