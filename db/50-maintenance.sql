@@ -1,4 +1,4 @@
--- Maintenance: version records, the hours status, the table catalogue the code asks for, and the
+-- Maintenance: version records, the hours status, and the
 -- bookings table the message counter counts (TimeRecordData.22.vb, TimeRecordData_Config.vb,
 -- TimeRecordData.23.vb, ClassCollection.vb ISN_Pers).
 SET client_min_messages TO warning;
@@ -31,9 +31,3 @@ CREATE TABLE IF NOT EXISTS T951_Buchungsdaten (
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_TagId timestamp;
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_Satzart varchar(10);
 
--- SQL Server's catalogue of objects, as ContentFormatter.TableExists reads it: Type 'U' for a
--- table, 'V' for a view.
-CREATE OR REPLACE VIEW sysobjects AS
-  SELECT c.relname::varchar AS name, (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::varchar AS type
-  FROM pg_class c JOIN pg_namespace n ON n.oid = c.relnamespace
-  WHERE n.nspname = 'dbo' AND c.relkind IN ('r', 'v', 'p');

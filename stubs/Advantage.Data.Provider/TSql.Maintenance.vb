@@ -1,5 +1,5 @@
 ' Part of the stand-in database client: the rewrites that the maintenance helpers need
-' (TimeRecordData.23.vb CreateTableTmp/CreateTable, ContentFormatter.TableExists).
+' (TimeRecordData.23.vb CreateTableTmp/CreateTable).
 Imports System.Text.RegularExpressions
 
 Namespace Advantage.Data.Provider
@@ -7,9 +7,6 @@ Namespace Advantage.Data.Provider
     Partial Public Class TSql
 
         Private Shared Sub RewriteMaintenance(ByRef s As String)
-            ' SQL Server compares object names without regard to case; PostgreSQL keeps the
-            ' unquoted names in lower case.
-            s = Regex.Replace(s, "(\bfrom\s+sysobjects\s+where\b.*?\bName\s*=\s*)('(?:[^']|'')*')", "$1lower($2)", Opt)
             ' T-SQL column types of a Create Table: [type], IDENTITY(1,1), datetime, image.
             If Not Regex.IsMatch(s, "^\s*create\s+table\b", Opt) Then Return
             s = Regex.Replace(s, "\[(\w+)\]", "$1", Opt)
