@@ -244,31 +244,26 @@ Namespace Advantage.Data.Provider
             Next
         End Sub
 
-        Public Overrides Function ExecuteNonQuery() As Integer
+        ' Runs the call on Npgsql; a failed statement comes back as AdsException.
+        Private Function Run(Of T)(ByVal ACall As Func(Of T)) As T
             PrepareInner()
             Try
-                Return Inner.ExecuteNonQuery()
+                Return ACall()
             Catch ex As PostgresException
                 Throw New AdsException(ex)
             End Try
+        End Function
+
+        Public Overrides Function ExecuteNonQuery() As Integer
+            Return Run(Function() Inner.ExecuteNonQuery())
         End Function
 
         Public Overrides Function ExecuteScalar() As Object
-            PrepareInner()
-            Try
-                Return Inner.ExecuteScalar()
-            Catch ex As PostgresException
-                Throw New AdsException(ex)
-            End Try
+            Return Run(Function() Inner.ExecuteScalar())
         End Function
 
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
-            PrepareInner()
-            Try
-                Return Inner.ExecuteReader(behavior)
-            Catch ex As PostgresException
-                Throw New AdsException(ex)
-            End Try
+            Return Run(Of DbDataReader)(Function() Inner.ExecuteReader(behavior))
         End Function
     End Class
 
