@@ -245,6 +245,16 @@ Public Class OrderTests
         TimeRecordData.TA06SetStatusBelegNr(TS.AddMinutes(4), 5003, "E1B5", "11", "", cmd)
         Assert.Equal("3", Fad(1, "TA06_Auf_Stat", "E1B5"))
 
+        ' The same taken from the step's capture bookings: started by 5006, finished by 5007.
+        Assert.True(AddStep("E1FA", "0010", "E1B9", "PL9"))
+        Exec("delete from TA50_FAErfassung where TA50_BelegNr = 'E1B9'")
+        Exec("insert into TA50_FAErfassung (TA50_FirmaNr, TA50_DatumTS, TA50_BelegNr, TA50_PersNr, TA50_Auf_Stat) values " &
+             "('01', '15.12.2026 08:00:00', 'E1B9', 5006, '10'), ('01', '15.12.2026 09:00:00', 'E1B9', 5007, '30')")
+        TimeRecordData.TA06SetStatusBelegNrx(5007, "E1B9", Nothing, Nothing)
+        Assert.Equal("3", Fad(1, "TA06_Auf_Stat", "E1B9"))
+        Assert.Equal((TS, TS.AddHours(1)), (CDate(Fad(1, "TA06_StartTerm_Ist", "E1B9")), CDate(Fad(1, "TA06_EndTerm_Ist", "E1B9"))))
+        Assert.Equal((5006L, 5007L), (CLng(Fad(1, "TA06_StartPersNr", "E1B9")), CLng(Fad(1, "TA06_EndPersNr", "E1B9"))))
+
         ' The same through the server routine, which keeps FAD2 and FAD3 too.
         Assert.True(AddStep("E1F6", "0010", "E1B6", "PL6"))
         TimeRecordData.TA06SetStatusBelegNrN(TS, 5004, "E1B6", "10", "", Nothing)
