@@ -393,15 +393,8 @@ ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_Aenderung timestamp
 ALTER TABLE T943_Periodenstamm ADD COLUMN IF NOT EXISTS T943_User varchar(50);
 
 -- Leave accounts ----------------------------------------------------------------------------------
-CREATE TABLE IF NOT EXISTS T946_Urlaubskonto (T946_FirmaNr varchar(10) NOT NULL, T946_PersNr bigint NOT NULL, T946_Datum timestamp NOT NULL, T946_Ulart varchar(10) NOT NULL,
-  T946_Kategorie varchar(10) NOT NULL, PRIMARY KEY (T946_FirmaNr, T946_PersNr, T946_Datum, T946_Ulart, T946_Kategorie));
-ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_Ultage numeric(18,4) DEFAULT 0;
-ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_UlStd numeric(18,4) DEFAULT 0;
-ALTER TABLE T946_Urlaubskonto ADD COLUMN IF NOT EXISTS T946_Jahr integer;
 
-CREATE TABLE IF NOT EXISTS T966_Urlaubsart (T966_FirmaNr varchar(10) NOT NULL, T966_Nr varchar(10) NOT NULL, PRIMARY KEY (T966_FirmaNr, T966_Nr));
 ALTER TABLE T966_Urlaubsart ADD COLUMN IF NOT EXISTS T966_Bez varchar(100);
-ALTER TABLE T966_Urlaubsart ADD COLUMN IF NOT EXISTS T966_BuArt varchar(1);
 
 -- Day groups and person time models ---------------------------------------------------------------
 CREATE TABLE IF NOT EXISTS T990_Tagesgruppen (T990_FirmaNr varchar(10) NOT NULL, T990_Nr varchar(20) NOT NULL, PRIMARY KEY (T990_FirmaNr, T990_Nr));

@@ -6,12 +6,6 @@ SET client_min_messages TO warning;
 SET search_path TO dbo, public;
 
 -- Bookings. Day columns (TagId) hold the day at midnight; the code writes '' into RundAnf/RundEnd.
-CREATE TABLE IF NOT EXISTS T951_Buchungsdaten (
-  T951_FirmaNr varchar(10) NOT NULL,
-  T951_DatumTS timestamp NOT NULL,
-  T951_PersNr bigint NOT NULL,
-  PRIMARY KEY (T951_FirmaNr, T951_DatumTS, T951_PersNr)
-);
 CREATE TABLE IF NOT EXISTS T951_BD1 (
   T951_FirmaNr varchar(10) NOT NULL,
   T951_DatumTS timestamp NOT NULL,
@@ -266,14 +260,6 @@ ALTER TABLE T939_PauseDyn
   ADD COLUMN IF NOT EXISTS T939_User varchar(50) DEFAULT '';
 
 -- Flexitime account and regular working time.
-CREATE TABLE IF NOT EXISTS T945_Gleitzeitkonto (
-  T945_FirmaNr varchar(10) NOT NULL,
-  T945_PersNr bigint NOT NULL,
-  T945_LAKonto varchar(20) NOT NULL,
-  T945_Datum timestamp NOT NULL,
-  T945_Lohnart varchar(20) NOT NULL,
-  PRIMARY KEY (T945_FirmaNr, T945_PersNr, T945_LAKonto, T945_Datum, T945_Lohnart)
-);
 ALTER TABLE T945_Gleitzeitkonto
   ADD COLUMN IF NOT EXISTS T945_Tag numeric(18,4) DEFAULT 0,
   ADD COLUMN IF NOT EXISTS T945_Stunde numeric(18,4) DEFAULT 0,
@@ -338,12 +324,6 @@ CREATE TABLE IF NOT EXISTS TA50_FAErfassung (
 ALTER TABLE TA50_FAErfassung
   ADD COLUMN IF NOT EXISTS TA50_PersNr bigint DEFAULT 0,
   ADD COLUMN IF NOT EXISTS TA50_TagId timestamp;
-CREATE TABLE IF NOT EXISTS T940_Kalender (
-  T940_FirmaNr varchar(10) NOT NULL,
-  T940_KalID varchar(20) NOT NULL,
-  T940_Datum timestamp NOT NULL,
-  PRIMARY KEY (T940_FirmaNr, T940_KalID, T940_Datum)
-);
 ALTER TABLE T940_Kalender
   ADD COLUMN IF NOT EXISTS T940_Nr bigint DEFAULT 0,
   ADD COLUMN IF NOT EXISTS T940_PruefStatus varchar(10) DEFAULT '';

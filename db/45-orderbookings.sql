@@ -6,12 +6,6 @@ SET client_min_messages TO warning;
 SET search_path TO dbo, public;
 
 -- Order capture bookings
-CREATE TABLE IF NOT EXISTS TA50_FAErfassung (
-  TA50_FirmaNr varchar(10) NOT NULL,
-  TA50_DatumTS timestamp NOT NULL,
-  TA50_BelegNr varchar(30) NOT NULL,
-  PRIMARY KEY (TA50_FirmaNr, TA50_DatumTS, TA50_BelegNr)
-);
 ALTER TABLE TA50_FAErfassung ADD COLUMN IF NOT EXISTS TA50_RueckNr varchar(30);
 ALTER TABLE TA50_FAErfassung ADD COLUMN IF NOT EXISTS TA50_PersNr bigint;
 ALTER TABLE TA50_FAErfassung ADD COLUMN IF NOT EXISTS TA50_TagId timestamp;
@@ -104,19 +98,7 @@ BEGIN
 END $$;
 
 -- Order types and time-category rules that TA50Write looks up.
-CREATE TABLE IF NOT EXISTS TA21_AuArt (
-  TA21_FirmaNr varchar(10) NOT NULL,
-  TA21_Nr varchar(20) NOT NULL,
-  PRIMARY KEY (TA21_FirmaNr, TA21_Nr)
-);
 ALTER TABLE TA21_AuArt ADD COLUMN IF NOT EXISTS TA21_Typ varchar(10);
-CREATE TABLE IF NOT EXISTS TA25_Zeitartermittlung (
-  TA25_FirmaNr varchar(10) NOT NULL,
-  TA25_AuArt varchar(20) NOT NULL,
-  TA25_EntlForm varchar(20) NOT NULL,
-  PRIMARY KEY (TA25_FirmaNr, TA25_AuArt, TA25_EntlForm)
-);
-ALTER TABLE TA25_Zeitartermittlung ADD COLUMN IF NOT EXISTS TA25_Zeitart varchar(20);
 
 -- Quantity lists
 CREATE TABLE IF NOT EXISTS UA51_FABuchung (
@@ -185,19 +167,7 @@ ALTER TABLE TA55_FAB1 ADD COLUMN IF NOT EXISTS TA55_Aenderung timestamp;
 ALTER TABLE TA55_FAB1 ADD COLUMN IF NOT EXISTS TA55_User varchar(20);
 
 -- What the order log reads and closes: orders, operations, and the bookings that give the day.
-CREATE TABLE IF NOT EXISTS TA05_FAK1 (
-  TA05_FirmaNr varchar(10) NOT NULL,
-  TA05_FA_Nr varchar(30) NOT NULL,
-  PRIMARY KEY (TA05_FirmaNr, TA05_FA_Nr)
-);
 ALTER TABLE TA05_FAK1 ADD COLUMN IF NOT EXISTS TA05_AufArt varchar(10);
-CREATE TABLE IF NOT EXISTS TA06_FAD1 (
-  TA06_FirmaNr varchar(10) NOT NULL,
-  TA06_FA_Nr varchar(30) NOT NULL,
-  TA06_FA_AgNr varchar(30) NOT NULL,
-  TA06_FA_Sort varchar(30) NOT NULL,
-  PRIMARY KEY (TA06_FirmaNr, TA06_FA_Nr, TA06_FA_AgNr, TA06_FA_Sort)
-);
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_BelegNr varchar(30);
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_EndTerm_Ist timestamp;
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_EndPersNr bigint;
@@ -205,13 +175,6 @@ ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_Soll_Me numeric(18,4);
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_Ist_Me numeric(18,4);
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_Ist_Me_Gut numeric(18,4);
 ALTER TABLE TA06_FAD1 ADD COLUMN IF NOT EXISTS TA06_Auf_Stat varchar(5);
-CREATE TABLE IF NOT EXISTS T951_Buchungsdaten (
-  T951_FirmaNr varchar(10) NOT NULL,
-  T951_DatumTS timestamp NOT NULL,
-  T951_PersNr bigint NOT NULL,
-  PRIMARY KEY (T951_FirmaNr, T951_DatumTS, T951_PersNr)
-);
-ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_TagId timestamp;
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_ArbIst varchar(30);
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_Kst varchar(30);
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_Taetigkeit varchar(30);
@@ -297,12 +260,6 @@ ALTER TABLE TA66_EFG_Kst ADD COLUMN IF NOT EXISTS TA66_Aenderung timestamp;
 ALTER TABLE TA66_EFG_Kst ADD COLUMN IF NOT EXISTS TA66_User varchar(20);
 
 -- Bonus groups of a person, joined with the groups.
-CREATE TABLE IF NOT EXISTS T903_Gruppen (
-  T903_FirmaNr varchar(10) NOT NULL,
-  T903_Nr varchar(20) NOT NULL,
-  PRIMARY KEY (T903_FirmaNr, T903_Nr)
-);
-ALTER TABLE T903_Gruppen ADD COLUMN IF NOT EXISTS T903_Bez varchar(100);
 CREATE TABLE IF NOT EXISTS TA71_MaPraemienGrp (
   TA71_FirmaNr varchar(10) NOT NULL,
   TA71_PersNr bigint NOT NULL,

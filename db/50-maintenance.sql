@@ -4,12 +4,6 @@
 SET client_min_messages TO warning;
 SET search_path TO dbo, public;
 
-CREATE TABLE IF NOT EXISTS SVER_Version (
-  SVER_Name varchar(50) NOT NULL,
-  PRIMARY KEY (SVER_Name)
-);
-ALTER TABLE SVER_Version ADD COLUMN IF NOT EXISTS SVER_Nr varchar(50);
-ALTER TABLE SVER_Version ADD COLUMN IF NOT EXISTS SVER_Update timestamp;
 ALTER TABLE SVER_Version ADD COLUMN IF NOT EXISTS SVER_Text text;
 
 CREATE TABLE IF NOT EXISTS U952_Stunden (
@@ -22,12 +16,4 @@ ALTER TABLE U952_Stunden ADD COLUMN IF NOT EXISTS U952_Status integer;
 ALTER TABLE U952_Stunden ADD COLUMN IF NOT EXISTS U952_Aenderung timestamp;
 ALTER TABLE U952_Stunden ADD COLUMN IF NOT EXISTS U952_User varchar(20);
 
-CREATE TABLE IF NOT EXISTS T951_Buchungsdaten (
-  T951_FirmaNr varchar(10) NOT NULL,
-  T951_DatumTS timestamp NOT NULL,
-  T951_PersNr bigint NOT NULL,
-  PRIMARY KEY (T951_FirmaNr, T951_DatumTS, T951_PersNr)
-);
-ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_TagId timestamp;
-ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_Satzart varchar(10);
 
