@@ -20,12 +20,12 @@ $$;
 CREATE TABLE S000_Counter (
   S000_FirmaNr varchar(10) NOT NULL,
   S000_Typ varchar(20) NOT NULL,
-  S000_Cnt bigint NOT NULL DEFAULT 0,
+  S000_Cnt integer NOT NULL DEFAULT 0,
   PRIMARY KEY (S000_FirmaNr, S000_Typ)
 );
 
 -- The next number of a counter; a counter that does not exist yet starts at 1.
-CREATE FUNCTION kspr_Getcounter(p_firmanr varchar, p_typ varchar) RETURNS bigint LANGUAGE sql AS $$
+CREATE FUNCTION kspr_Getcounter(p_firmanr varchar, p_typ varchar) RETURNS integer LANGUAGE sql AS $$
   INSERT INTO S000_Counter (S000_FirmaNr, S000_Typ, S000_Cnt) VALUES (p_firmanr, p_typ, 1)
   ON CONFLICT (S000_FirmaNr, S000_Typ) DO UPDATE SET S000_Cnt = S000_Counter.S000_Cnt + 1
   RETURNING S000_Cnt

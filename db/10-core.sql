@@ -34,7 +34,7 @@ CREATE OR REPLACE VIEW information_schema_columns AS
 -- Flexitime accounts (GetTVW_AdminGl, GetTVW_AdminKto).
 CREATE TABLE IF NOT EXISTS T945_Gleitzeitkonto (
   T945_FirmaNr varchar(10) NOT NULL,
-  T945_PersNr bigint NOT NULL,
+  T945_PersNr integer NOT NULL,
   T945_LAKonto varchar(20) NOT NULL,
   T945_Datum timestamp NOT NULL,
   T945_Lohnart varchar(20) NOT NULL,
@@ -47,7 +47,7 @@ ALTER TABLE T945_Gleitzeitkonto ADD COLUMN IF NOT EXISTS T945_Inaktiv integer DE
 -- Vacation accounts and kinds (kstf_T946Admin, kstf_T946List).
 CREATE TABLE IF NOT EXISTS T946_Urlaubskonto (
   T946_FirmaNr varchar(10) NOT NULL,
-  T946_PersNr bigint NOT NULL,
+  T946_PersNr integer NOT NULL,
   T946_Datum timestamp NOT NULL,
   T946_Ulart varchar(10) NOT NULL,
   T946_Kategorie varchar(10) NOT NULL,
@@ -68,7 +68,7 @@ ALTER TABLE T966_Urlaubsart ADD COLUMN IF NOT EXISTS T966_BuArt varchar(1);
 CREATE TABLE IF NOT EXISTS T951_Buchungsdaten (
   T951_FirmaNr varchar(10) NOT NULL,
   T951_DatumTS timestamp NOT NULL,
-  T951_PersNr bigint NOT NULL,
+  T951_PersNr integer NOT NULL,
   PRIMARY KEY (T951_FirmaNr, T951_DatumTS, T951_PersNr)
 );
 ALTER TABLE T951_Buchungsdaten ADD COLUMN IF NOT EXISTS T951_TagId timestamp;

@@ -127,19 +127,19 @@ $$;
 -- People ------------------------------------------------------------------------------------------
 ALTER TABLE T910_Personalliste ADD COLUMN IF NOT EXISTS T910_Aenderung timestamp;
 
-CREATE TABLE IF NOT EXISTS T912_PersCard (T912_FirmaNr varchar(10) NOT NULL, T912_Nr bigint NOT NULL, PRIMARY KEY (T912_FirmaNr, T912_Nr));
-ALTER TABLE T912_PersCard ADD COLUMN IF NOT EXISTS T912_PersNr bigint;
+CREATE TABLE IF NOT EXISTS T912_PersCard (T912_FirmaNr varchar(10) NOT NULL, T912_Nr integer NOT NULL, PRIMARY KEY (T912_FirmaNr, T912_Nr));
+ALTER TABLE T912_PersCard ADD COLUMN IF NOT EXISTS T912_PersNr integer;
 ALTER TABLE T912_PersCard ADD COLUMN IF NOT EXISTS T912_Aenderung timestamp;
 
 -- The staff of a company with their cards; a row changes when the person or the card changes.
 CREATE OR REPLACE FUNCTION kstf_T910T912(p_firmanr varchar)
-RETURNS TABLE (T910_FirmaNr varchar, T910_Nr integer, T910_Name varchar, T910_Vorname varchar, T912_Nr bigint, T910_Aenderung timestamp) LANGUAGE sql AS $$
+RETURNS TABLE (T910_FirmaNr varchar, T910_Nr integer, T910_Name varchar, T910_Vorname varchar, T912_Nr integer, T910_Aenderung timestamp) LANGUAGE sql AS $$
   SELECT p.T910_FirmaNr, p.T910_Nr, p.T910_Name, p.T910_Vorname, c.T912_Nr, greatest(p.T910_Aenderung, c.T912_Aenderung)
   FROM T910_Personalliste p LEFT JOIN T912_PersCard c ON c.T912_FirmaNr = p.T910_FirmaNr AND c.T912_PersNr = p.T910_Nr
   WHERE p.T910_FirmaNr = p_firmanr
 $$;
 
-CREATE TABLE IF NOT EXISTS T957_PersInfo (T957_FirmaNr varchar(10) NOT NULL, T957_Nr bigint NOT NULL, T957_Datum timestamp NOT NULL, PRIMARY KEY (T957_FirmaNr, T957_Nr, T957_Datum));
+CREATE TABLE IF NOT EXISTS T957_PersInfo (T957_FirmaNr varchar(10) NOT NULL, T957_Nr integer NOT NULL, T957_Datum timestamp NOT NULL, PRIMARY KEY (T957_FirmaNr, T957_Nr, T957_Datum));
 ALTER TABLE T957_PersInfo ADD COLUMN IF NOT EXISTS T957_Info varchar(2000);
 ALTER TABLE T957_PersInfo ADD COLUMN IF NOT EXISTS T957_Aenderung timestamp;
 
@@ -301,7 +301,7 @@ ALTER TABLE T914_Lohnarten ADD COLUMN IF NOT EXISTS T914_Vorzeichen integer NOT 
 CREATE TABLE IF NOT EXISTS T915_LAErmittlung (T915_FirmaNr varchar(10) NOT NULL, T915_Zeitart varchar(20) NOT NULL, T915_Arg varchar(20) NOT NULL, PRIMARY KEY (T915_FirmaNr, T915_Zeitart, T915_Arg));
 ALTER TABLE T915_LAErmittlung ADD COLUMN IF NOT EXISTS T915_Lohnart varchar(20) NOT NULL DEFAULT '';
 
-CREATE TABLE IF NOT EXISTS T928_KstZulagen (T928_FirmaNr varchar(10) NOT NULL, T928_PersNr bigint NOT NULL, T928_Kst varchar(20) NOT NULL, T928_Zeitart varchar(20) NOT NULL,
+CREATE TABLE IF NOT EXISTS T928_KstZulagen (T928_FirmaNr varchar(10) NOT NULL, T928_PersNr integer NOT NULL, T928_Kst varchar(20) NOT NULL, T928_Zeitart varchar(20) NOT NULL,
   PRIMARY KEY (T928_FirmaNr, T928_PersNr, T928_Kst, T928_Zeitart));
 ALTER TABLE T928_KstZulagen ADD COLUMN IF NOT EXISTS T928_LA varchar(20) NOT NULL DEFAULT '';
 
@@ -325,7 +325,7 @@ ALTER TABLE T918_Tagestypen ADD COLUMN IF NOT EXISTS T918_Genehmigung integer NO
 
 -- T944_UlKonto is written as quoted text, also ''; SQL Server takes '' as 0, here it is kept
 -- as NULL (the reader then leaves UlKonto at 0 alike).
-CREATE TABLE IF NOT EXISTS T944_Tagestypen (T944_FirmaNr varchar(10) NOT NULL, T944_Nr bigint NOT NULL, T944_Datum timestamp NOT NULL, T944_LfdNr integer NOT NULL,
+CREATE TABLE IF NOT EXISTS T944_Tagestypen (T944_FirmaNr varchar(10) NOT NULL, T944_Nr integer NOT NULL, T944_Datum timestamp NOT NULL, T944_LfdNr integer NOT NULL,
   PRIMARY KEY (T944_FirmaNr, T944_Nr, T944_Datum, T944_LfdNr));
 ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Bez varchar(100);
 ALTER TABLE T944_Tagestypen ADD COLUMN IF NOT EXISTS T944_Lohnart varchar(20);
@@ -359,7 +359,7 @@ ALTER TABLE T930_PraStamGauss ADD COLUMN IF NOT EXISTS T930_Mittelwert numeric(1
 -- Calendars ---------------------------------------------------------------------------------------
 CREATE TABLE IF NOT EXISTS T940_Kalender (T940_FirmaNr varchar(10) NOT NULL, T940_KalID varchar(20) NOT NULL, T940_Datum timestamp NOT NULL, PRIMARY KEY (T940_FirmaNr, T940_KalID, T940_Datum));
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_KalID varchar(20);
-ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Nr bigint;
+ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Nr integer;
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_Zeitart varchar(20);
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_TagKn integer;
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_FeiertagID varchar(20) DEFAULT '';
@@ -372,10 +372,10 @@ ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId03 integer DEFAULT 0
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId04 integer DEFAULT 0;
 ALTER TABLE T940_Kalender ADD COLUMN IF NOT EXISTS T940_PAId05 integer DEFAULT 0;
 
-CREATE TABLE IF NOT EXISTS T941_BasKalKopf (T941_FirmaNr varchar(10) NOT NULL, T941_Nr bigint NOT NULL, PRIMARY KEY (T941_FirmaNr, T941_Nr));
+CREATE TABLE IF NOT EXISTS T941_BasKalKopf (T941_FirmaNr varchar(10) NOT NULL, T941_Nr integer NOT NULL, PRIMARY KEY (T941_FirmaNr, T941_Nr));
 ALTER TABLE T941_BasKalKopf ADD COLUMN IF NOT EXISTS T941_Bez varchar(100);
 
-CREATE TABLE IF NOT EXISTS T942_BasKal (T942_FirmaNr varchar(10) NOT NULL, T942_Nr bigint NOT NULL, T942_Datum timestamp NOT NULL, PRIMARY KEY (T942_FirmaNr, T942_Nr, T942_Datum));
+CREATE TABLE IF NOT EXISTS T942_BasKal (T942_FirmaNr varchar(10) NOT NULL, T942_Nr integer NOT NULL, T942_Datum timestamp NOT NULL, PRIMARY KEY (T942_FirmaNr, T942_Nr, T942_Datum));
 ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_Zeitart varchar(20);
 ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_TagKn integer;
 ALTER TABLE T942_BasKal ADD COLUMN IF NOT EXISTS T942_FeiertagID varchar(20) DEFAULT '';
@@ -407,7 +407,7 @@ ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_5 integer NOT NULL D
 ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_6 integer NOT NULL DEFAULT 0;
 ALTER TABLE T990_Tagesgruppen ADD COLUMN IF NOT EXISTS T990_7 integer NOT NULL DEFAULT 0;
 
-CREATE TABLE IF NOT EXISTS T991_ZMPerson (T991_FirmaNr varchar(10) NOT NULL, T991_PersNr bigint NOT NULL, T991_ZM varchar(30) NOT NULL, PRIMARY KEY (T991_FirmaNr, T991_PersNr, T991_ZM));
+CREATE TABLE IF NOT EXISTS T991_ZMPerson (T991_FirmaNr varchar(10) NOT NULL, T991_PersNr integer NOT NULL, T991_ZM varchar(30) NOT NULL, PRIMARY KEY (T991_FirmaNr, T991_PersNr, T991_ZM));
 ALTER TABLE T991_ZMPerson ADD COLUMN IF NOT EXISTS T991_ZMNew varchar(30);
 
 -- Order masters -----------------------------------------------------------------------------------

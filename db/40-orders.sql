@@ -60,7 +60,7 @@ ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_Bez varchar(100) DEFAULT ''
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_Liefertermin timestamp;
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_Volumen numeric(18,4) DEFAULT 0;
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_Gewicht numeric(18,4) DEFAULT 0;
-ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_PersNr bigint DEFAULT 0;
+ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_PersNr integer DEFAULT 0;
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_DatumTS timestamp;
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_Stellplatz varchar(30) DEFAULT '';
 ALTER TABLE TA02_Colli ADD COLUMN IF NOT EXISTS TA02_LinkNr varchar(30) DEFAULT '';
@@ -194,7 +194,7 @@ DECLARE
     ['TA06_Ist_Me','numeric(18,4)','1','1','0'],
     ['TA06_Ist_Me_Gut','numeric(18,4)','1','1','0'],
     ['TA06_Ist_Me_Aus','numeric(18,4)','1','1','0'],
-    ['TA06_Ist_PersNr','bigint','1','0','1'],
+    ['TA06_Ist_PersNr','integer','1','0','1'],
     ['TA06_ZusArt','varchar(10)','1','0','1'],
     ['TA06_TE_Soll','numeric(18,4)','1','1','0'],
     ['TA06_TE','numeric(18,4)','1','1','0'],
@@ -226,8 +226,8 @@ DECLARE
     ['TA06_Istzeit','numeric(18,4)','1','0','1'],
     ['TA06_StartTerm_Ist','timestamp','1','0','1'],
     ['TA06_EndTerm_Ist','timestamp','1','0','1'],
-    ['TA06_StartPersNr','bigint','1','0','1'],
-    ['TA06_EndPersNr','bigint','1','0','1'],
+    ['TA06_StartPersNr','integer','1','0','1'],
+    ['TA06_EndPersNr','integer','1','0','1'],
     ['TA06_Freigabe','integer','1','1','0'],
     ['TA06_Inaktiv','integer','1','1','0'],
     ['TA06_Gen_Stat','varchar(4)','1','1','0'],
@@ -258,13 +258,13 @@ CREATE TABLE IF NOT EXISTS TA07_FAD1Zus (
   TA07_Typ varchar(10) NOT NULL,
   PRIMARY KEY (TA07_FirmaNr, TA07_BelegNr, TA07_Typ)
 );
-ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_PersNr bigint DEFAULT 0;
+ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_PersNr integer DEFAULT 0;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_ZusArt varchar(10) DEFAULT '';
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_Zuschlag numeric(18,4) DEFAULT 0;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_TR numeric(18,4) DEFAULT 0;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_TR1 numeric(18,4) DEFAULT 0;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_TRKn integer DEFAULT 0;
-ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_AnlPersNr bigint DEFAULT 0;
+ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_AnlPersNr integer DEFAULT 0;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_AnlDatum timestamp;
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_Herkunft varchar(32) DEFAULT '';
 ALTER TABLE TA07_FAD1Zus ADD COLUMN IF NOT EXISTS TA07_Anlage timestamp;

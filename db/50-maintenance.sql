@@ -9,7 +9,7 @@ ALTER TABLE SVER_Version ADD COLUMN IF NOT EXISTS SVER_Text text;
 CREATE TABLE IF NOT EXISTS U952_Stunden (
   U952_FirmaNr varchar(10) NOT NULL,
   U952_Datum timestamp NOT NULL,
-  U952_PersNr bigint NOT NULL,
+  U952_PersNr integer NOT NULL,
   PRIMARY KEY (U952_FirmaNr, U952_Datum, U952_PersNr)
 );
 ALTER TABLE U952_Stunden ADD COLUMN IF NOT EXISTS U952_Status integer;

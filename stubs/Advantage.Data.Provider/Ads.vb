@@ -244,12 +244,21 @@ Namespace Advantage.Data.Provider
             Next
         End Sub
 
-        ' Runs the call on Npgsql; a failed statement comes back as AdsException.
-        Private Function Run(Of T)(ByVal ACall As Func(Of T)) As T
+        ' Runs the call on Npgsql; a failed statement comes back as AdsException. Inside a
+        ' transaction each statement runs under a savepoint, so that a failed one is undone alone and
+        ' the transaction goes on, as on the database server the code was written for. A reader's
+        ' savepoint stays until the transaction ends, as the reader still holds the connection.
+        Private Function Run(Of T)(ByVal ACall As Func(Of T), Optional ByVal AKeepSavepoint As Boolean = False) As T
             PrepareInner()
+            Dim tr As NpgsqlTransaction = If(mTransaction Is Nothing, Nothing, mTransaction.Inner)
+            If tr IsNot Nothing AndAlso tr.Connection Is Nothing Then tr = Nothing
+            If tr IsNot Nothing Then tr.Save("ads_statement")
             Try
-                Return ACall()
+                Dim result As T = ACall()
+                If tr IsNot Nothing AndAlso Not AKeepSavepoint Then tr.Release("ads_statement")
+                Return result
             Catch ex As PostgresException
+                If tr IsNot Nothing Then tr.Rollback("ads_statement")
                 Throw New AdsException(ex)
             End Try
         End Function
@@ -263,7 +272,7 @@ Namespace Advantage.Data.Provider
         End Function
 
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
-            Return Run(Of DbDataReader)(Function() Inner.ExecuteReader(behavior))
+            Return Run(Of DbDataReader)(Function() Inner.ExecuteReader(behavior), True)
         End Function
     End Class
 

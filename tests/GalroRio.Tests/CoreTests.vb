@@ -429,7 +429,7 @@ Public Class CoreTests
         Dim dt As DataTable = ContentFormatter.GetDataSql("T945", "select T945_PersNr, T945_Datum, T945_Lohnart, T945_Stunde, T945_Inaktiv from T945_Gleitzeitkonto where T945_PersNr = 1001", Nothing).Tables("T945")
         Dim c As DataColumnCollection = dt.Columns
         Assert.Equal("12.5", TimeRecordData.GetFieldValue("12,5", c("T945_Stunde")))
-        Assert.Equal("0", TimeRecordData.GetFieldValue(" ", c("T945_Inaktiv")))
+        Assert.Equal("0", TimeRecordData.GetFieldValue(" ", c("T945_PersNr")))
         Assert.Equal("'x1'", TimeRecordData.GetFieldValue("x1", c("T945_Inaktiv")))
         Assert.Equal("'O''Brien'", TimeRecordData.GetFieldValue("O'Brien", c("T945_Lohnart")))
         Assert.Equal("'O''Brien'", TimeRecordData.GetFieldValue("O''Brien", c("T945_Lohnart")))

@@ -120,6 +120,22 @@ Public Class MaintenanceTests
         Assert.Equal(2L, Scalar("select count(*) from S995_Logbuch where S995_Key = 'F6001'"))
     End Sub
 
+    ' In the caller's transaction the failed insert is undone alone: the update and both logbook rows stay.
+    <Fact>
+    Public Sub XmlInsertRecordInACallersTransaction()
+        Exec("delete from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr between 6000 and 6999")
+        Exec("delete from S995_Logbuch where S995_Key like 'F6001%'")
+        Dim cmd As IDbCommand = SysVar.DBCon.CreateCommand()
+        cmd.Transaction = SysVar.DBCon.BeginTransaction()
+        For Each name As String In {"Falk", "Fink"}
+            Dim xml As String = String.Format(XmlT910, name)
+            Assert.Equal("", TimeRecordData.XML_InsertRecord("T910_Personalliste", "F6001", xml, xml, "", True, cmd, True))
+        Next
+        cmd.Transaction.Commit()
+        Assert.Equal("Fink", Scalar("select T910_Name from T910_Personalliste where T910_FirmaNr = '01' and T910_Nr = 6001"))
+        Assert.Equal(2L, Scalar("select count(*) from S995_Logbuch where S995_Key = 'F6001' and S995_Aktion in ('INSERT T910', 'UPDATE T910')"))
+    End Sub
+
     <Fact>
     Public Sub XmlInsertOverwritesOnlyWhenAskedAndReportsOtherErrors()
         MakeFX01()
