@@ -62,9 +62,6 @@ Partial Public Class TimeRecordData
             Lst_Sql = Lst_Sql + ",TA05_STARTTERMIN= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_STARTTERMIN")) + " "
             Lst_Sql = Lst_Sql + ",TA05_ENDTERMIN= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_ENDTERMIN")) + " "
 
-            Lst_Sql = Lst_Sql + ",TA05_MENGEIST= " + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA05_MENGEIST")))
-            Lst_Sql = Lst_Sql + ",TA05_MENGEAUS= " + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA05_MENGEAUS")))
-
             Lst_Sql = Lst_Sql + ",TA05_PRIO= " + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA05_PRIO")))
 
 
@@ -88,7 +85,6 @@ Partial Public Class TimeRecordData
             Lst_Sql = Lst_Sql + ",TA05_LagerPlatz= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_LAGERPLATZ"))
             Lst_Sql = Lst_Sql + ",TA05_WagenNr= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_WAGENNR"))
 
-            Lst_Sql = Lst_Sql + ",TA05_PREIS= " + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA05_PREIS")))
             Lst_Sql = Lst_Sql + ",TA05_KLASSE= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_KLASSE")) + " "
 
             Lst_Sql = Lst_Sql + ",TA05_AFPLAN= " + SqlPar(ASqlCmd, AClv.GetValue("TA05_AFPLAN")) + " "

@@ -891,7 +891,7 @@ Partial Public Class TimeRecordData
                     sDat = DaltetecHelper.SetDate(Mid(sDat, 1, 2), Mid(sDat, 4, 2), AYear, SysVar.G_SepDate, SysVar.G_SepTime, False)
                 Else
                     lNr = sDat
-                    sDat = DaltetecHelper.GetDate(3, DateAdd(DateInterval.Day, lNr, DaltetecHelper.GetDateOstern(AYear)), SysVar.G_SepDate, SysVar.G_SepTime, False)
+                    sDat = DaltetecHelper.GetDate(5, DateAdd(DateInterval.Day, lNr, DaltetecHelper.GetDateOstern(AYear)), SysVar.G_SepDate, SysVar.G_SepTime, False)
                 End If
 
 

@@ -205,6 +205,8 @@ Public Class ValueConverter
         MsgTypeStr = "MTINFO"
       Case MsgType.mtNachricht
         MsgTypeStr = "MTNACHRICHT"
+      Case MsgType.mtError
+        MsgTypeStr = "MTERROR"
       Case MsgType.mtWarning
         ' Warnings map to MTWARNUNG; anything reading this text back must use that spelling.
         MsgTypeStr = "MTWARNUNG"

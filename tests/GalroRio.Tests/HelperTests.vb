@@ -294,6 +294,7 @@ Public Class HelperTests
         Assert.Equal(IPPosition.ipNone, ValueConverter.GetIPPositionFromString("links"))
         Assert.Equal("MTWARNUNG", ValueConverter.MsgTypetoStr(MsgType.mtWarning))
         Assert.Equal("MTINFO", ValueConverter.MsgTypetoStr(MsgType.mtInfo))
+        Assert.Equal("MTERROR", ValueConverter.MsgTypetoStr(MsgType.mtError))
         For Each ct As CheckTyp In {CheckTyp.ctNone, CheckTyp.ctCheck, CheckTyp.ctStrong}
             Assert.Equal(ct, ValueConverter.StrToCheckType(ValueConverter.CheckTypeToStr(ct).ToLower))
         Next

@@ -329,8 +329,7 @@ Public Class MasterDataTests
         Assert.Equal(D("25.12.2026"), ft.Datum)
         Assert.Equal("Weihnachten", ft.Description)
         Assert.Equal(3001, ft.RecordId)
-        Dim dates = Enumerable.Range(0, 2).Select(Function(i) CType(cv.GetItemVal(i), CLA_Feiertag).Datum).ToList()
-        Assert.Contains(D("03.04.2026"), dates)
+        Assert.Equal("Karfreitag", CType(cv.GetValue("03.04.2026"), CLA_Feiertag).Description)
     End Sub
 
     ' -- 9. Booking-time rounding

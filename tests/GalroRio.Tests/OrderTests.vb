@@ -116,20 +116,18 @@ Public Class OrderTests
         Assert.Equal("demo", row("TA05_User"))
         Assert.False(TimeRecordData.TA05Insert(clv, Nothing, Nothing))
 
-        ' The copy for an update leaves out status, quantities and prices.
-        Exec("update TA05_FAK1 set TA05_Auf_Stat = '2', TA05_Preis = 9 where TA05_FA_Nr = 'E1P1'")
+        ' The copy for an update leaves out status, quantities and prices; the update keeps them.
+        Exec("update TA05_FAK1 set TA05_Auf_Stat = '2', TA05_Preis = 9, TA05_MengeIst = 5 where TA05_FA_Nr = 'E1P1'")
         Dim upd As CollectionVars = TimeRecordData.TA05_CopyUpdate(clv)
         Assert.Null(upd.GetObject("TA05_PREIS"))
         upd.Put("neu", "TA05_ARTIKELBEZ")
         upd.Put("1,5", "TA05_MASS01")
-        upd.Put("0", "TA05_PREIS")
-        upd.Put("0", "TA05_MENGEIST")
-        upd.Put("0", "TA05_MENGEAUS")
         Dim cmd As IDbCommand = Nothing
         Assert.True(TimeRecordData.TA05Update(upd, cmd, Nothing))
         Assert.Equal("neu", Q("select TA05_ArtikelBez from TA05_FAK1 where TA05_FA_Nr = 'E1P1'"))
         Assert.Equal(1.5D, CDec(Q("select TA05_Mass01 from TA05_FAK1 where TA05_FA_Nr = 'E1P1'")))
         Assert.Equal("2", Q("select TA05_Auf_Stat from TA05_FAK1 where TA05_FA_Nr = 'E1P1'"))
+        Assert.Equal(5D, CDec(Q("select TA05_MengeIst from TA05_FAK1 where TA05_FA_Nr = 'E1P1'")))
         ' The same command again: its parameters are cleared first. A field that is no number fails.
         upd.Put("2", "TA05_MASS01")
         Assert.True(TimeRecordData.TA05Update(upd, cmd, Nothing))
