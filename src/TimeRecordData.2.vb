@@ -170,8 +170,7 @@ Partial Public Class TimeRecordData
     ''' <param name="AText">Text</param>
     Public Shared Function S903Insert(ByVal ADate As Date, ByVal AID As String, ByVal ASprachKn As String, ByVal AText As String, ByVal ATextTyp As String,
                                       ByVal AUpdate As Boolean, ByRef ASqlCmd As IDbCommand) As Boolean
-        ' myRet is never changed, so the result is always True, whether the insert, the update or
-        ' neither took effect.
+        ' myRet is False when neither the insert nor the update took effect.
         Dim myRet As Boolean = True
         Dim mySql As String
         Dim myError As Integer
@@ -210,11 +209,12 @@ Partial Public Class TimeRecordData
             ASqlCmd.CommandText = mySql
             ASqlCmd.ExecuteNonQuery()
         Catch ex As Exception
+            myRet = False
             If TypeOf (ex) Is SqlException OrElse TypeOf (ex) Is Advantage.Data.Provider.AdsException Then
                 mySqlErr = ex
                 ' 2627 is the SQL Server duplicate-key error, so an existing ID and language pair
                 ' is updated only when AUpdate is set. 1204 and 1205 (lock resources, deadlock
-                ' victim) and every other error are dropped without a retry or update.
+                ' victim) and every other error give False without a retry or update.
                 Select Case mySqlErr.Number
                     Case 1204, 1205              ' ADO - Update Error, MSSQL, Deadlock
                     Case 2627                    ' Object exists 
@@ -234,7 +234,7 @@ Partial Public Class TimeRecordData
             mySql &= " where "
             mySql &= " S903_ID ='" & Replace(AID, "'", "''") & "'"
             mySql &= " and S903_SprachKn ='" & Replace(ASprachKn, "'", "''") & "'"
-            ContentFormatter.SQLDirect(mySql, "S903Insert", ASqlCmd, "", False)
+            myRet = (ContentFormatter.SQLDirect(mySql, "S903Insert", ASqlCmd, "", False).Length = 0)
         End If
         Return myRet
     End Function

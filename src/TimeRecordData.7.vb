@@ -18,7 +18,7 @@ Partial Public Class TimeRecordData
     ''' <summary>
     ''' Feiertag Insert
     ''' </summary>
-    Public Shared Sub T944Insert(ByVal APersNr As Long, _
+    Public Shared Function T944Insert(ByVal APersNr As Long, _
                           ByVal ADatum As Date, _
                           ByVal ALfdNr As Integer, _
                           ByVal ABez As String, _
@@ -32,7 +32,7 @@ Partial Public Class TimeRecordData
                           ByVal AZeitVon As Object, _
                           ByVal AZeitBis As Object, _
                           ByVal AGenehmigung As Boolean, _
-                          ByVal AAktiv As Boolean)
+                          ByVal AAktiv As Boolean) As Boolean
 
 
         '******************************************
@@ -125,18 +125,19 @@ Partial Public Class TimeRecordData
             dbCmd.CommandText = dbName
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
-            ' A failed insert is only logged, with the full statement text, and is not rethrown.
+            ' A failed insert is logged, with the full statement text, and gives False; it is not
+            ' rethrown.
             RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Insert  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
             b = False
         End Try
-        dbCmd.Dispose()
-
-    End Sub
+        If dbCmd IsNot Nothing Then dbCmd.Dispose()
+        Return b
+    End Function
 
     ''' <summary>
     ''' Feiertag Update
     ''' </summary>
-    Public Shared Sub T944Update(ByVal APersNr As Long, _
+    Public Shared Function T944Update(ByVal APersNr As Long, _
                           ByVal ADatum As Date, _
                           ByVal ALfdNr As Integer, _
                           ByVal ABez As String, _
@@ -151,7 +152,7 @@ Partial Public Class TimeRecordData
                           ByVal AZeitBis As Object, _
                           ByVal AGenehmigung As Boolean, _
                           ByVal AAktiv As Boolean, _
-                          ByVal AOldLfdnNr As Integer)
+                          ByVal AOldLfdnNr As Integer) As Boolean
 
 
         '******************************************
@@ -220,8 +221,9 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Update  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
             b = False
         End Try
-        dbCmd.Dispose()
-    End Sub
+        If dbCmd IsNot Nothing Then dbCmd.Dispose()
+        Return b
+    End Function
 
     ''' <summary>
     ''' Feiertag löschen

@@ -594,7 +594,7 @@ Partial Public Class TimeRecordData
             ' This must run after the first update. It moves the rows with Satzart N, which the
             ' first update just set to AStatusTmp, on to 'VA'.
             sqlUpd = sqlUpd & " and T951_Satzart = 'N' "
-            tmp = SQLDirect(sqlUpd, "T951Update_StatusDay", ASqlCmd)
+            tmp &= SQLDirect(sqlUpd, "T951Update_StatusDay", ASqlCmd)
 
         Catch ex As Exception
             RaiseEvent OnLog("ks001.T951Update_StatusDay", "IztErrLog", Now.ToString & "  --  Fehler bei Update Status Tag T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)

@@ -124,9 +124,10 @@ Public Class MasterDataTests
         Assert.True(TR.S903Insert(D("05.05.2026"), "CNew", "C1", "Erst", "R", True, Nothing))
         Assert.Equal("Erst", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
         Assert.Equal("demo", Scalar("select S903_User from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
-        TR.S903Insert(D("06.05.2026"), "CNew", "C1", "Nicht", "R", False, Nothing)
+        ' An existing text with no update allowed is not saved.
+        Assert.False(TR.S903Insert(D("06.05.2026"), "CNew", "C1", "Nicht", "R", False, Nothing))
         Assert.Equal("Erst", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
-        TR.S903Insert(D("07.05.2026"), "CNew", "C1", "Zweit", "R", True, Nothing)
+        Assert.True(TR.S903Insert(D("07.05.2026"), "CNew", "C1", "Zweit", "R", True, Nothing))
         Assert.Equal("Zweit", Scalar("select S903_Text from S903_Sprache where S903_ID = 'CNew' and S903_Sprachkn = 'C1'"))
     End Sub
 
@@ -550,15 +551,19 @@ Public Class MasterDataTests
     Public Sub PersonDayRulesAreInsertedChangedAndDeleted()
         Exec("delete from T944_Tagestypen where T944_FirmaNr = '01' and T944_Nr between 3000 and 3999")
         Const W As String = "from T944_Tagestypen where T944_FirmaNr = '01' and T944_Nr = 3060 and T944_Datum = '17.02.2026'"
-        TR.T944Insert(3060, D("17.02.2026"), 1, "O'Brien", "CL1", "K", "I", "T", "", 1.5, 2.25, "08:00:00", DBNull.Value, True, False)
+        Assert.True(TR.T944Insert(3060, D("17.02.2026"), 1, "O'Brien", "CL1", "K", "I", "T", "", 1.5, 2.25, "08:00:00", DBNull.Value, True, False))
         Assert.Equal(1L, Scalar("select count(*) " & W & " and T944_LfdNr = 1 and T944_Bez = 'O''Brien' and T944_UlKonto is null and T944_DauerBis = 2.25 " &
                                 "and T944_ZeitVon = '08:00:00' and T944_ZeitBis is null and T944_Genehmigung = 1 and T944_Aktiv = 0 and T944_User = 'demo'"))
-        TR.T944Insert(3060, D("17.02.2026"), 1, "Doppelt", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True)
+        Assert.False(TR.T944Insert(3060, D("17.02.2026"), 1, "Doppelt", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True))
         Assert.Equal(1L, Scalar("select count(*) " & W))
-        TR.T944Update(3060, D("17.02.2026"), 2, "Neu", "CL2", "K", "I", "T", "7", 3, 4, "00:00:00", "16:00:00", False, True, 1)
+        Assert.True(TR.T944Update(3060, D("17.02.2026"), 2, "Neu", "CL2", "K", "I", "T", "7", 3, 4, "00:00:00", "16:00:00", False, True, 1))
         Assert.Equal(1L, Scalar("select count(*) " & W & " and T944_LfdNr = 2 and T944_Bez = 'Neu' and T944_UlKonto = '7' and T944_ZeitVon is null " &
                                 "and T944_ZeitBis = '16:00:00' and T944_Aktiv = 1"))
         Assert.Equal(7, TR.T918Get("CX", D("17.02.2026"), 3060).Cast(Of SpecialTimeRule).Single().UlKonto)
+        ' A new number that another rule of the day holds is not taken.
+        Assert.True(TR.T944Insert(3060, D("17.02.2026"), 1, "Zweite", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True))
+        Assert.False(TR.T944Update(3060, D("17.02.2026"), 2, "Zweite", "", "", "", "", "", 0, 0, DBNull.Value, DBNull.Value, False, True, 1))
+        Assert.True(TR.T944Del(3060, D("17.02.2026"), 1))
         Assert.True(TR.T944Del(3060, D("17.02.2026"), 2))
         Assert.Equal(0L, Scalar("select count(*) " & W))
     End Sub
