@@ -298,11 +298,14 @@ Partial Public Class TimeRecordData
         Dim sTg As String = ""
         Dim Bereich(3) As String
         Dim aZMDetail As ShiftDefinition = Nothing
+        ' Without a day record the versions valid today are read.
+        Dim dGueltig As Date = Now
+        If Adr_t940 IsNot Nothing Then dGueltig = Adr_t940("T940_DAtum")
 
         'ZM aus combinierter Angabe aufsplitten
         ZMCombSplit(AZMComb, sZM, sTg)
         'ZM Details Holen
-        aZMDetail = T921Get(sZM, sTg, ASchicht, Adr_t940("T940_DAtum"))
+        aZMDetail = T921Get(sZM, sTg, ASchicht, dGueltig)
         If Adr_t940 IsNot Nothing Then
             ' When AIstZm is True, booking type and the five break parameters come from the day
             ' record and override the model values.
@@ -325,17 +328,17 @@ Partial Public Class TimeRecordData
             ' from the combined code are kept.
             If sZM.Length = 0 Then sZM = AZM
             If sTg.Length = 0 Then sTg = "N"
-            aZMDetail = T921Get(sZM, sTg, ASchicht, Adr_t940("T940_DAtum"))
+            aZMDetail = T921Get(sZM, sTg, ASchicht, dGueltig)
         End If
 
         ' Fallback order: combined code, then the standard model, then "NO" with the day groups
         ' shown below and shift 0, and finally the fixed values below.
         If aZMDetail Is Nothing Then
             'NO - die Tagesgruppe 10, Schicht 0 verwenden
-            aZMDetail = T921Get("NO", "10", 0, Adr_t940("T940_DAtum"))
+            aZMDetail = T921Get("NO", "10", 0, dGueltig)
         Else
             'Standardwerte verwenden, Tagesgruppre N, Schichtnr 0 => allgemeiner Arbeitsplan
-            If aZMDetail.Nr.Length = 0 Then aZMDetail = T921Get("NO", "N", 0, Adr_t940("T940_DAtum"))
+            If aZMDetail.Nr.Length = 0 Then aZMDetail = T921Get("NO", "N", 0, dGueltig)
             'Wenn in NO keine Detailwerte gefunden, Standardwerte setzen
             If aZMDetail.Nr.Length = 0 Then
                 ' Last resort: only start, end, Nr and TagesGruppe are set. The other fields keep

@@ -357,6 +357,7 @@ Partial Public Class TimeRecordData
                 ' ARes is late bound. Any object with a GetString(String) method works, for
                 ' example a ResourceManager.
                 GetText = ARes.GetString(AId)
+                If GetText Is Nothing Then GetText = ""
             End If
 
         End If
@@ -539,6 +540,7 @@ Partial Public Class TimeRecordData
         If GetTextNew.Length = 0 Then
             If ARes IsNot Nothing Then
                 GetTextNew = ARes.GetString(AId)
+                If GetTextNew Is Nothing Then GetTextNew = ""
             End If
 
         End If

@@ -62,6 +62,13 @@ Public Class MasterDataTests
         SystemConfig.SecondaryDataTable = Nothing
     End Sub
 
+    ' A resource source that holds no text for any id.
+    Public Class NoTexts
+        Public Function GetString(ByVal AId As String) As String
+            Return Nothing
+        End Function
+    End Class
+
     <Fact>
     Public Sub TextsLoadAndAreLookedUpInTheirOrder()
         TextRows()
@@ -70,6 +77,8 @@ Public Class MasterDataTests
         Assert.Equal("Kunde", TR.GetText("C1", "R", "CKText"))
         Assert.Equal("Name", TR.GetText("C1", "R", "CMissing", Nothing, Nothing, "CName"))
         Assert.Equal("CMissing", TR.GetText("C1", "R", "CMissing"))
+        ' A resource source without the id goes on to the database.
+        Assert.Equal("Name", TR.GetText("C1", "R", "CName", Nothing, New NoTexts()))
         ' XML path: K_Text wins over S903_Text; no match gives the id.
         Dim x As New XmlDocument()
         x.LoadXml("<NewDataSet><S903_Sprache><S903_TextTyp>R</S903_TextTyp><S903_ID>CXml</S903_ID><S903_SprachKn>C1</S903_SprachKn>" &
@@ -104,6 +113,7 @@ Public Class MasterDataTests
         Exec("update S903_Sprache set S903_Text = 'Neu' where S903_ID = 'CName' and S903_Sprachkn = 'C1'")
         Assert.Equal("Name", TR.GetTextNew("C1", "R", "CName"))
         Assert.Equal("CName", TR.GetTextNew("C1", "X", "CName"))
+        Assert.Equal("CName", TR.GetTextNew("C1", "X", "CName", Nothing, New NoTexts()))
         ' A text added after loading comes from the database, its field name shown once.
         Exec("insert into S903_Sprache (S903_ID, S903_Sprachkn, S903_Text, S903_TextTyp) values ('CLate', 'C1', 'Spaet', 'R')")
         SysVar.G_SHOWFIELDNAME = True
@@ -416,6 +426,9 @@ Public Class MasterDataTests
         ' Nothing found at all: the fixed day.
         s = TR.T921Comb("C9,CX", 1, "C9", day)
         Assert.Equal(("10", "N", "07:00:00", "15:00:00"), (s.Nr, s.TagesGruppe, s.StartTime1, s.EndTime1))
+        ' Without a day record: the version valid today.
+        s = TR.T921Comb("C1,CW", 1, "C2")
+        Assert.Equal(("C1", "07:00:00"), (s.Nr, s.StartTime1))
     End Sub
 
     ' -- 11. Time types
