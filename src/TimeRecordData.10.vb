@@ -63,7 +63,7 @@ Partial Public Class TimeRecordData
         End Try
 
         If ASql_T951 Is Nothing Then
-            sqlCmd.Dispose()
+            If sqlCmd IsNot Nothing Then sqlCmd.Dispose()
         End If
         Return wRc
 
@@ -148,7 +148,7 @@ Partial Public Class TimeRecordData
         End Try
 
         If ASql_T951 Is Nothing Then
-            sqlCmd.Dispose()
+            If sqlCmd IsNot Nothing Then sqlCmd.Dispose()
         End If
 
         Return wRc
@@ -203,7 +203,7 @@ Partial Public Class TimeRecordData
                                   ex.Message & vbCrLf & wSql)
             wRc = False
         End Try
-        sqlCmd.Dispose()
+        If sqlCmd IsNot Nothing Then sqlCmd.Dispose()
         Return wRc
     End Function
 

@@ -417,7 +417,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.T906Insert", "ErrLog", Now.ToString & "  --  Fehler bei Einfügen von T906_GruppeKst Gruppe/Kst>" & AGruppe & "/" & AKst & " " & SQL & " MSG:" & Ex.Message)
             T906Insert = False
         End Try
-        SQLCmd.Dispose()
+        If SQLCmd IsNot Nothing Then SQLCmd.Dispose()
 
     End Function
 
@@ -443,7 +443,7 @@ Partial Public Class TimeRecordData
 
             T906Delete = False
         End Try
-        SQLCmd.Dispose()
+        If SQLCmd IsNot Nothing Then SQLCmd.Dispose()
 
     End Function
 

@@ -63,7 +63,7 @@ Partial Public Class TimeRecordData
             ret = False
         End Try
 
-        sqlcmd.Dispose()
+        If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
 
         ' The result is a Boolean boxed as Object: True on success, False when the update threw.
         S998UpdateTerm = ret
@@ -610,7 +610,7 @@ Partial Public Class TimeRecordData
             ret = False
         End Try
 
-        sqlcmd.Dispose()
+        If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
 
     End Sub
 
@@ -652,7 +652,7 @@ Partial Public Class TimeRecordData
             ret = False
         End Try
 
-        sqlcmd.Dispose()
+        If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
 
     End Sub
 

@@ -93,6 +93,7 @@ Partial Public Class TimeRecordData
                         If J = TableT939.Rows.Count - 1 Then ' letzter Satz
                             DatumVON = RowAlt("TS")
                             DatumBis = DatumVON
+                            DoInsert = True
                         End If
                     Else
                         ' A second pause while one is still pending closes the pending one at this

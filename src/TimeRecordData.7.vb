@@ -419,7 +419,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnErrorMsg("ks001.T949Insert", ex, "ks001.T949Insert", "MSG0029", "", "", Nothing)
         End Try
 
-        dbCmd.Dispose()
+        If dbCmd IsNot Nothing Then dbCmd.Dispose()
 
         Return ret
 

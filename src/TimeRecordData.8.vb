@@ -366,6 +366,7 @@ Partial Public Class TimeRecordData
         Dim cTable As DataTable = Nothing
         Dim Sql As String
         Dim Sort As String = "ASC"
+        Dim sMsg As String = "true"
 
         FindKgBooking = Nothing
 
@@ -392,11 +393,12 @@ Partial Public Class TimeRecordData
             Sql = Sql & " and T951_firmaNR='" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "' "
             Sql = Sql & " and T951_Satzart <> 'N'"
             Sql = Sql & " order by T951_DatumTS " & Sort
-            ' A failure here is swallowed without raising OnErrorMsg. The result is then Nothing,
+            ' A failure here is reported through OnLog or OnErrorMsg. The result is then Nothing,
             ' the same as for a day without bookings.
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, Nothing, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, Nothing, sMsg, Nothing)
+            If Tmp_Ds Is Nothing Then RaiseEvent OnLog("ks001.T951KG", "IztErrLog", Now.ToString & "  --  " & sMsg & vbCrLf & Sql)
         Catch ex As Exception
-
+            RaiseEvent OnErrorMsg("ks001.T951KG", ex, "ks001.T951KG", "", "", "", Nothing)
         End Try
 
         Try

@@ -489,7 +489,7 @@ Partial Public Class TimeRecordData
         If G_Log = 40 Or G_Log = 50 Then
             RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp END ")
         End If
-        sqlcmd.Dispose()
+        If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
         Return ret
     End Function
 
@@ -532,7 +532,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.T951Update_StatusErrP", "IztErrLog", Now.ToString & "  --  ks001.T951Update_StatusErrP - Fehler bei Update T940_Status = 'UX'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
-        sqlcmd.Dispose()
+        If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
         Return ret
     End Function
 
@@ -649,7 +649,7 @@ Partial Public Class TimeRecordData
             ret = False
         End Try
         If ASql_T951 Is Nothing Then
-            sqlcmd.Dispose()
+            If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
         End If
 
         Return ret
