@@ -46,7 +46,7 @@ Partial Public Class ContentFormatter
 				If Hilf(0) = " " Then Hilf = ""
 			End If
 		Else
-			If AVarType = VariType.vtNumeric Then
+			If AVarType = VariType.vtNumeric Or AVarType = VariType.vtInteger Or AVarType = VariType.vtDouble Then
 				Hilf = Trim(Hilf)
 				If Hilf.Length > 0 Then
 					'; Dezimalpunkt verwandeln

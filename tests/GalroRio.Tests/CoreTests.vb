@@ -309,6 +309,7 @@ Public Class CoreTests
         Assert.False(ContentFormatter.SplitOp("Abel", Nothing, Nothing))
         Assert.Equal(">=1001", ContentFormatter.AnalyseContent(">=1001", VariType.vtNumeric))
         Assert.Equal("1.5", ContentFormatter.AnalyseContent("1,5", VariType.vtNumeric))
+        Assert.Equal("<2.5", ContentFormatter.AnalyseContent("<2,5", VariType.vtDouble))
         Assert.Equal("'A%'", ContentFormatter.AnalyseContent("A*", VariType.vtString))
         Assert.Equal("'O''Brien'", ContentFormatter.AnalyseContent("O'Brien", VariType.vtString))
         Assert.Equal("1", ContentFormatter.AnalyseContent("True", VariType.vtBoolean))
@@ -435,6 +436,7 @@ Public Class CoreTests
         Assert.Equal("'O''Brien'", TimeRecordData.GetFieldValue("O''Brien", c("T945_Lohnart")))
         Assert.Equal("'05.03.2026 10:00:00'", TimeRecordData.GetFieldValue("05.03.2026 10:00", c("T945_Datum")))
         Assert.Equal("NULL", TimeRecordData.GetFieldValue("01.01.0001", c("T945_Datum")))
+        Assert.Equal("NULL", TimeRecordData.GetFieldValue("", c("T945_Datum")))
 
         Dim row As DataRow = dt.Rows(0)
         Dim cl As CollectionVars = TimeRecordData.FillDataList(row)
