@@ -25,11 +25,12 @@ Partial Public Class TimeRecordData
             ' contains DATE.
             If InStr(ADC.DataType.ToString.ToUpper(), "DATETIME") <> 0 Then
                 Try
-                    ' Date.MinValue, the default of an unset date, is written as NULL. A value
-                    ' that doesn't convert stays as given and is quoted.
+                    ' Date.MinValue, the default of an unset date, and an empty value are written
+                    ' as NULL. Another value that doesn't convert stays as given and is quoted.
                     AFieldValue = DaltetecHelper.GetDate(3, CDate(AFieldValue), SysVar.G_SepDate, SysVar.G_SepTime, True)
                     If Mid(AFieldValue, 1, 10) = "01.01.0001" Then AFieldValue = "NULL"
                 Catch ex As Exception
+                    If Trim(AFieldValue).Length = 0 Then AFieldValue = "NULL"
                 End Try
             Else
                 If InStr(ADC.DataType.ToString.ToUpper(), "DATE") <> 0 Then
@@ -38,6 +39,7 @@ Partial Public Class TimeRecordData
                         AFieldValue = DaltetecHelper.GetDate(5, CDate(AFieldValue), SysVar.G_SepDate, SysVar.G_SepTime, True)
                         If Mid(AFieldValue, 1, 10) = "01.01.0001" Then AFieldValue = "NULL"
                     Catch ex As Exception
+                        If Trim(AFieldValue).Length = 0 Then AFieldValue = "NULL"
                     End Try
                 End If
             End If
