@@ -618,7 +618,7 @@ Public Class DaltetecHelper
         End If
 
         ' Weeks above 25 are searched from 1 June instead of 1 January, which shortens the weekly
-        ' scan. The first day tested is one week after the start.
+        ' scan. The start day itself is tested first, then one day a week.
         If iKW > 25 Then
             BaseData = 6
         End If
@@ -626,7 +626,7 @@ Public Class DaltetecHelper
         'Start
 
         For snKalenderTag = 0 To 54
-            Day = Day.AddDays(7)
+            If snKalenderTag > 0 Then Day = Day.AddDays(7)
 
             If GetWeekNumber(Day, AStartWD) = iKW Then
                 'Wenn die gefundene KW die übergabeKW ist
@@ -1158,7 +1158,8 @@ ExitFunc:
 
         Dim stDatum As String
 
-        stDatum = "01.03." & AYear
+        ' SetDate puts day and month in the culture's order, so CDate reads 1 March.
+        stDatum = SetDate("01", "03", AYear.ToString, SysVar.G_SepDate, SysVar.G_SepTime, False)
         stDatum = CDate(stDatum)
 
         Dim d As Date = Nothing

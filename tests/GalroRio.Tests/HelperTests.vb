@@ -53,6 +53,8 @@ Public Class HelperTests
         Assert.Equal(7, DaltetecHelper.GetWeekDay(New Date(2026, 3, 8)))
         Assert.Equal(New Date(2026, 3, 2), DaltetecHelper.GetWeekStart(D.Date, 1))
         Assert.Equal(New Date(2026, 1, 12), DaltetecHelper.GetDayFromKW(2, 2026))
+        ' 1 January 2024 is a Monday, so week 1 starts on it.
+        Assert.Equal(New Date(2024, 1, 1), DaltetecHelper.GetDayFromKW_WD(1, 2024, 1))
 
         ' ISO weeks: 30.12.2024 is in week 1 of 2025, 31.12.2026 in week 53, 01.01.2027 still in week 53 of 2026.
         Assert.Equal(10, DaltetecHelper.GetWeekNumber(D))
@@ -71,6 +73,9 @@ Public Class HelperTests
             Threading.Thread.CurrentThread.CurrentCulture = c
             Assert.Equal(53, DaltetecHelper.GetWeekNumber(New Date(2024, 12, 30)))
             Assert.Equal(1, DaltetecHelper.GetWeekNumber(New Date(2026, 1, 1)))
+            ' Month-first dates: Easter stays in April.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Assert.Equal(New Date(2026, 4, 5), DaltetecHelper.GetDateOstern(2026))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = saved
         End Try
