@@ -584,16 +584,16 @@ Public Class SystemConfig
         ' IsDate and CDate parse with the current culture, so the first ten characters must form a
         ' date it accepts; otherwise nothing is set and False is returned.
         If IsDate(Mid(ADatum, 1, 10)) Then
-            retval = True
             lWeekday = Weekday(CDate(Mid(ADatum, 1, 10)), FirstDayOfWeek.Sunday)
             GetSystemTime(STsystime)
             STsystime.wYear = lYear
             STsystime.wMonth = lMonth
             STsystime.wDayOfWeek = lWeekday
             STsystime.wDay = lDay
-            ' Date and time are only written when the hour is above zero; an input with hour 00 or
-            ' no time part returns True without touching the clock.
-            If lHour > 0 Then
+            ' Date and time are only written when a time part is given; hour 00 counts. Without
+            ' one the clock is not touched and False is returned.
+            If IsNumeric(Mid(ADatum, 12, 2)) Then
+                retval = True
                 STsystime.wHour = lHour
                 STsystime.wMinute = lMinute
                 STsystime.wSecond = lSecond
