@@ -556,8 +556,9 @@ Partial Public Class ContentFormatter
             ADa.Fill(Ds, ATable)
 
         Catch ex As Exception
-            ' A failed Fill returns Nothing without raising OnError, so callers must check for
+            ' A failed Fill raises OnError and returns Nothing, so callers must check for
             ' Nothing.
+            RaiseEvent OnError("GetDataCSql", ex, ASql, "")
             Ds = Nothing
         End Try
 

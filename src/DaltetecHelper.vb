@@ -1364,7 +1364,7 @@ ExitFunc:
             End If
         End If
 
-        ret = Trim(ret)
+        ret = RTrim(ret)
         Return ret
     End Function
 

@@ -53,6 +53,7 @@ Public Class SpecialTimeRule
         LfdNr = 0
         Lohnart = ""
         KontoKn = ""
+        IstZeitKn = ""
         Typ = ""
         DauerVon = 0.0
         DauerBis = 0.0
