@@ -82,81 +82,84 @@ Partial Public Class TimeRecordData
         lSqlStr = lSqlStr & ",TA06_Anlage"
         lSqlStr = lSqlStr & ",TA06_Aenderung "
         lSqlStr = lSqlStr & ",TA06_User"
-        lSqlStr = lSqlStr & ") VALUES ("
-        lSqlStr = lSqlStr & "'" & SystemConfig.G_Comp.Nr & "' "
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_FA_NR") & "' "
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_FA_AGNR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_FA_SORT") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_BELEGNR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_FA_ART") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_AGBEZ") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_KOMMENTAR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_ERPNR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_PLATZ_SOLL") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_PLATZ_IST") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_STARTTERM_PLAN") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_ENDTERM_PLAN") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_GRUPPENR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_ARTIKELNR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_VAR1") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_VAR1BEZ") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_RUECKART") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_MEEINHEIT") & "'"
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_MEFAKTOR")
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_SOLL_ME"), ",", ".")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ME_MINPRO")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ME_PLUS")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_IST_ME")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_IST_ME_GUT")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_IST_ME_AUS")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_IST_PERSNR")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_ZUSART") & "'"
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE"), ",", ".")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_TE1")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_TR")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_TR1")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TRGRWECHSEL") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TRGRNR") & "'"
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ZYKLZEIT")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_QSKN") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_WERKZEUGNR") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_MAT01") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_MAT02") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_MATBUCH") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_NC_PROG") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_NC_STATUS") & "'"
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_FREIGABE")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_GEN_STAT") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_AUF_STAT") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_SYS_STAT") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_STATUS") & "'"
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE_SOLL"), ",", ".")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_STARTPERSNR")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ENDPERSNR")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_LAGERPLATZ") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_WAGENNR") & "'"
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_ISTZEIT")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_PRKN1")
-        lSqlStr = lSqlStr & "," & AClv.GetValue("TA06_PRKN2")
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TVLT") & "'"
-        lSqlStr = lSqlStr & ",'" & AClv.GetValue("TA06_TVLTGrp") & "'"
-        lSqlStr = lSqlStr & ",'AU'"
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE2"), ",", ".")
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE2ZB"), ",", ".")
-        lSqlStr = lSqlStr & "," & Replace(AClv.GetValue("TA06_TE2_Soll"), ",", ".")
-        lSqlStr = lSqlStr & ",'" & lDateTimeS & "'"
-        '' Fügen User hinzu
-
-        lSqlStr = lSqlStr & ",'" & lDateTimeS & "'"
-        lSqlStr = lSqlStr & ",'" & SysVar.Gs_User & "'"
-
-        lSqlStr = lSqlStr & ")"
-
+        ' The values go in as parameters, so the command is made first. A reused command's
+        ' parameters are cleared, and a value that is no number fails inside the Try.
         Try
             If ASqlCmd Is Nothing Then
                 ASqlCmd = SysVar.DBCon.CreateCommand
                 FLg_NewCom = True
             End If
+            ASqlCmd.Parameters.Clear()
+
+        lSqlStr = lSqlStr & ") VALUES ("
+        lSqlStr = lSqlStr & SqlPar(ASqlCmd, SystemConfig.G_Comp.Nr) & " "
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_NR")) & " "
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_AGNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_SORT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_ART"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_AGBEZ"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_KOMMENTAR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_SOLL"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_IST"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_STARTTERM_PLAN"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_ENDTERM_PLAN"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_GRUPPENR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_ARTIKELNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1BEZ"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_RUECKART"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_MEEINHEIT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_MEFAKTOR")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_SOLL_ME")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_MINPRO")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_PLUS")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_GUT")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_AUS")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_PERSNR")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_ZUSART"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE1")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR1")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRWECHSEL"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ZYKLZEIT")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_QSKN"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_WERKZEUGNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT01"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT02"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_MATBUCH"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_PROG"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_STATUS"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_FREIGABE")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_GEN_STAT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_AUF_STAT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_SYS_STAT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_STATUS"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE_SOLL")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_STARTPERSNR")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ENDPERSNR")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_LAGERPLATZ"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_WAGENNR"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ISTZEIT")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN1")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN2")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLT"))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLTGrp"))
+        lSqlStr = lSqlStr & ",'AU'"
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2ZB")))
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2_Soll")))
+        lSqlStr = lSqlStr & ",'" & lDateTimeS & "'"
+        '' Fügen User hinzu
+
+        lSqlStr = lSqlStr & ",'" & lDateTimeS & "'"
+        lSqlStr = lSqlStr & "," & SqlPar(ASqlCmd, SysVar.Gs_User)
+
+        lSqlStr = lSqlStr & ")"
 
             ASqlCmd.CommandText = lSqlStr
             ASqlCmd.ExecuteNonQuery()
@@ -175,8 +178,9 @@ Partial Public Class TimeRecordData
         End Try
 
         Try
-            TA06Insert2(AClv, ASqlCmd, Axmld_S903)
-            TA06Insert3(AClv, ASqlCmd, Axmld_S903)
+            ' A failed FAD2 or FAD3 insert makes the whole insert fail.
+            If Not TA06Insert2(AClv, ASqlCmd, Axmld_S903) Then lSqlOK = False
+            If Not TA06Insert3(AClv, ASqlCmd, Axmld_S903) Then lSqlOK = False
         Catch ex As Exception
         End Try
         Return lSqlOK

@@ -108,9 +108,11 @@ Public Class OrderTests
         Next
         clv.Put("E1P1", "TA05_FA_NR")
         clv.Put("Herkunft", "TA05_HERKUNFT")
+        clv.Put("Kunde's Schrank", "TA05_ARTIKELBEZ")
         Assert.True(TimeRecordData.TA05Insert(clv, Nothing, Nothing))
         Dim row As DataRow = TimeRecordData.TA05Get("E1P1")
         Assert.Equal("M", row("TA05_AufArt"))
+        Assert.Equal("Kunde's Schrank", row("TA05_ArtikelBez"))
         Assert.Equal("ART1", row("TA05_ArtikelNr"))
         Assert.Equal(TS, row("TA05_StartTermin"))
         Assert.Equal("demo", row("TA05_User"))
@@ -127,6 +129,7 @@ Public Class OrderTests
         Assert.Equal("neu", Q("select TA05_ArtikelBez from TA05_FAK1 where TA05_FA_Nr = 'E1P1'"))
         Assert.Equal(1.5D, CDec(Q("select TA05_Mass01 from TA05_FAK1 where TA05_FA_Nr = 'E1P1'")))
         Assert.Equal("2", Q("select TA05_Auf_Stat from TA05_FAK1 where TA05_FA_Nr = 'E1P1'"))
+        Assert.Equal("M", Q("select TA05_AufArt from TA05_FAK1 where TA05_FA_Nr = 'E1P1'"))
         Assert.Equal(5D, CDec(Q("select TA05_MengeIst from TA05_FAK1 where TA05_FA_Nr = 'E1P1'")))
         ' The same command again: its parameters are cleared first. A field that is no number fails.
         upd.Put("2", "TA05_MASS01")
@@ -219,6 +222,19 @@ Public Class OrderTests
         Assert.Equal("E9", Fad(3, "TA06_ErpNr1", "E1B4"))
         Assert.Equal(1.5D, CDec(Fad(3, "TA06_Soll_ME_MinPro", "E1B4")))
         Assert.Equal("E9", TimeRecordData.GetFaStatusRows("E1F4").Rows(0)("TA06_ErpNr1"))
+
+        ' A text with an apostrophe and a quantity with a decimal comma go into all three tables as
+        ' given. A document number already taken fails in FAD2 and FAD3, and so the insert fails.
+        Dim ins As CollectionVars = TimeRecordData.TA06_GetClv()
+        ins.Put("E1F4", "TA06_FA_NR") : ins.Put("0020", "TA06_FA_AGNR") : ins.Put("01", "TA06_FA_SORT")
+        ins.Put("E1B41", "TA06_BELEGNR") : ins.Put("O'Neil's Platte", "TA06_AGBEZ") : ins.Put("1,5", "TA06_ME_MINPRO")
+        Assert.True(TimeRecordData.TA06Insert(ins, Nothing, Nothing))
+        Assert.Equal("O'Neil's Platte", Fad(1, "TA06_AgBez", "E1B41"))
+        Assert.Equal("O'Neil's Platte", Fad(2, "TA06_AgBez", "E1B41"))
+        Assert.Equal(1.5D, CDec(Fad(1, "TA06_Soll_ME_MinPro", "E1B41")))
+        Assert.Equal(1.5D, CDec(Fad(3, "TA06_Soll_ME_MinPro", "E1B41")))
+        ins.Put("0030", "TA06_FA_AGNR")
+        Assert.False(TimeRecordData.TA06Insert(ins, Nothing, Nothing))
     End Sub
 
     <Fact>
@@ -325,13 +341,17 @@ Public Class OrderTests
         ' The split-off and planning field sets make insertable FAD2 and FAD3 rows.
         Dim c2 As CollectionVars = TimeRecordData.TA06_GetClv2()
         c2.Put("E1B90", "TA06_BELEGNR") : c2.Put("E1F9", "TA06_FA_NR") : c2.Put("0010", "TA06_FA_AGNR")
+        c2.Put("O'Neil", "TA06_AGBEZ")
         Assert.True(TimeRecordData.TA06Insert2(c2, Nothing, Nothing))
         Assert.Equal("E1F9", Fad(2, "TA06_FA_Nr", "E1B90"))
+        Assert.Equal("O'Neil", Fad(2, "TA06_AgBez", "E1B90"))
         Dim c3 As CollectionVars = TimeRecordData.TA06_GetClv3()
         c3.Put("E1B90", "TA06_BELEGNR")
         c3.Put("2", "TA06_ME_PLUS")
+        c3.Put("Kunde's Wunsch", "TA06_KOMMENTAR")
         Assert.True(TimeRecordData.TA06Insert3(c3, Nothing, Nothing))
         Assert.Equal(2D, CDec(Fad(3, "TA06_Soll_ME_Plus", "E1B90")))
+        Assert.Equal("Kunde's Wunsch", Fad(3, "TA06_Kommentar", "E1B90"))
         Assert.Equal("1", Fad(3, "TA06_MatBuch", "E1B90"))
         Dim cp As CollectionVars = TimeRecordData.TA06_CopyUpdate(TimeRecordData.TA06_GetClv())
         Assert.Null(cp.GetObject("TA06_IST_ME"))
