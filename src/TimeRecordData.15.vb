@@ -94,6 +94,11 @@ Partial Public Class TimeRecordData
                 RaiseEvent OnLog("ks001.TA06Update3", "ErrLog", ex.Message & Chr(13) & SqlStmLoc)
             End If
         End Try
+        ' Only a command created here is disposed, and the ByRef argument is reset to Nothing.
+        If OwnSqlCmds Then
+            ASqlCmd.Dispose()
+            ASqlCmd = Nothing
+        End If
         Return RetVal
     End Function
 
@@ -372,14 +377,13 @@ Partial Public Class TimeRecordData
         sSql = sSql & "  TA06_FA_Nr = '" & QuoteSqlValue(AFANr) & "'"
 
 
-        ' With Nothing, rows of every status are returned. The parentheses keep the OR chain from
-        ' escaping the company and order conditions. For {"1","2"} the filter is: and (
-        ' TA06_Auf_Stat = '1' or TA06_Auf_Stat = '2' ).
-        If ASrcStatus IsNot Nothing Then
+        ' With Nothing or an empty collection, rows of every status are returned. The parentheses
+        ' keep the OR chain from escaping the company and order conditions. For {"1","2"} the
+        ' filter is: and ( TA06_Auf_Stat = '1' or TA06_Auf_Stat = '2' ).
+        If ASrcStatus IsNot Nothing AndAlso ASrcStatus.Count > 0 Then
             Dim ic As Integer
             sSql = sSql & " and ("
-            ' Collection is 1-based, so the loop runs 1 To Count. An empty collection leaves the
-            ' parentheses empty.
+            ' Collection is 1-based, so the loop runs 1 To Count.
             For ic = 1 To ASrcStatus.Count
                 sSql = sSql & " TA06_Auf_Stat = '" & QuoteSqlValue(ASrcStatus.Item(ic)) & "' "
                 If ic < ASrcStatus.Count Then

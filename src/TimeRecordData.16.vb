@@ -487,7 +487,8 @@ Partial Public Class TimeRecordData
                     "TA06_IST_PERSNR"
                 Case "TA06_STARTTERM_IST",
                     "TA06_STARTPERSNR",
-                    "TA06_ENDTERM_IST"
+                    "TA06_ENDTERM_IST",
+                    "TA06_ENDPERSNR"
 
                 Case Else
                     lCvX.Put(lVar.Value, lVar.FieldName)

@@ -356,7 +356,7 @@ Public Class OrderTests
         Dim cp As CollectionVars = TimeRecordData.TA06_CopyUpdate(TimeRecordData.TA06_GetClv())
         Assert.Null(cp.GetObject("TA06_IST_ME"))
         Assert.Null(cp.GetObject("TA06_STARTTERM_IST"))
-        Assert.NotNull(cp.GetObject("TA06_ENDPERSNR"))
+        Assert.Null(cp.GetObject("TA06_ENDPERSNR"))
 
         Dim a As CollectionVars = TimeRecordData.TA20_GetClv()
         a.Put("E1A1", "TA20_NR") : a.Put("Schrank", "TA20_BEZ")
