@@ -21,44 +21,44 @@ Partial Public Class TimeRecordData
         sSql = ""
         ' Kopf
         sSql = "Update TA01_AUK0 Set"
-        sSql += " TA01_Kom= '" + AClv.GetValue("TA01_KOM") + "' "
-        sSql += ",TA01_Auft_Art= '" + AClv.GetValue("TA01_AUFT_ART") + "' "
-        sSql += ",TA01_Debitor= '" + AClv.GetValue("TA01_DEBITOR") + "' "
+        sSql += " TA01_Kom= ? "
+        sSql += ",TA01_Auft_Art= ? "
+        sSql += ",TA01_Debitor= ? "
 
-        sSql += ",TA01_Lief_Dat= '" + AClv.GetValue("TA01_LIEF_DAT") + "' "
-        sSql += ",TA01_Lief_Adr= " + AClv.GetValue("TA01_LIEF_ADR")
+        sSql += ",TA01_Lief_Dat= ? "
+        sSql += ",TA01_Lief_Adr= ?"
 
-        sSql += ",TA01_Volumen= " + AClv.GetValue("TA01_VOLUMEN")
+        sSql += ",TA01_Volumen= ?"
 
-        sSql += ",TA01_TourRichtung= '" + AClv.GetValue("TA01_TOURRICHTUNG") + "' "
-        sSql += ",TA01_TourNummer= '" + AClv.GetValue("TA01_TOURNUMMER") + "' "
+        sSql += ",TA01_TourRichtung= ? "
+        sSql += ",TA01_TourNummer= ? "
 
-        sSql += ",TA01_Lief_Name= '" + AClv.GetValue("TA01_LIEF_NAME") + "' "
-        sSql += ",TA01_Lief_Ort= '" + AClv.GetValue("TA01_LIEF_ORT") + "' "
-        sSql += ",TA01_Lief_Strasse= '" + AClv.GetValue("TA01_LIEF_STRASSE") + "' "
-        sSql += ",TA01_Lief_Land= '" + AClv.GetValue("TA01_LIEF_LAND") + "' "
-        sSql += ",TA01_Lief_Tel= '" + AClv.GetValue("TA01_LIEF_TEL") + "' "
-        sSql += ",TA01_AbladeNr= '" + AClv.GetValue("TA01_ABLADENR") + "' "
+        sSql += ",TA01_Lief_Name= ? "
+        sSql += ",TA01_Lief_Ort= ? "
+        sSql += ",TA01_Lief_Strasse= ? "
+        sSql += ",TA01_Lief_Land= ? "
+        sSql += ",TA01_Lief_Tel= ? "
+        sSql += ",TA01_AbladeNr= ? "
 
-        sSql += ",TA01_Gewicht= " + AClv.GetValue("TA01_GEWICHT")
-        sSql += ",TA01_ColliAnzahl= " + AClv.GetValue("TA01_COLLIANZAHL")
+        sSql += ",TA01_Gewicht= ?"
+        sSql += ",TA01_ColliAnzahl= ?"
 
-        sSql += ",TA01_lagerplatz= '" + AClv.GetValue("TA01_LAGERPLATZ") + "' "
-        sSql += ",TA01_Wagennr= '" + AClv.GetValue("TA01_WAGENNR") + "' "
-        sSql += ",TA01_Schleuse01= '" + AClv.GetValue("TA01_SCHLEUSE01") + "' "
-        sSql += ",TA01_Schleuse02= '" + AClv.GetValue("TA01_SCHLEUSE02") + "' "
-        sSql += ",TA01_Schleuse03= '" + AClv.GetValue("TA01_SCHLEUSE03") + "' "
-        sSql += ",TA01_Schleuse04= '" + AClv.GetValue("TA01_SCHLEUSE04") + "' "
-        sSql += ",TA01_Schleuse05= '" + AClv.GetValue("TA01_SCHLEUSE05") + "' "
-        sSql += ",TA01_LiefKW= " + AClv.GetValue("TA01_LIEFKW")
-        sSql += ",TA01_KdBesch= '" + AClv.GetValue("TA01_KDBESCH") + "' "
-        sSql += ",TA01_TourBesch= '" + AClv.GetValue("TA01_TOURBESCH") + "' "
-        sSql += ",TA01_Pulknr= '" + AClv.GetValue("TA01_PULKNR") + "' "
+        sSql += ",TA01_lagerplatz= ? "
+        sSql += ",TA01_Wagennr= ? "
+        sSql += ",TA01_Schleuse01= ? "
+        sSql += ",TA01_Schleuse02= ? "
+        sSql += ",TA01_Schleuse03= ? "
+        sSql += ",TA01_Schleuse04= ? "
+        sSql += ",TA01_Schleuse05= ? "
+        sSql += ",TA01_LiefKW= ?"
+        sSql += ",TA01_KdBesch= ? "
+        sSql += ",TA01_TourBesch= ? "
+        sSql += ",TA01_Pulknr= ? "
 
         sSql += " where "
         sSql += " TA01_FirmaNR = '" + SystemConfig.G_Comp.Nr + "'"
         ' Primary key
-        sSql += " and TA01_KD_AUFNR = '" + AClv.GetValue("TA01_KD_AUFNR") + "' "
+        sSql += " and TA01_KD_AUFNR = ? "
 
         Try
             If (ASqlCmd Is Nothing) Then
@@ -66,6 +66,35 @@ Partial Public Class TimeRecordData
                 bNew = True
             End If
             ASqlCmd.CommandText = sSql
+            ASqlCmd.Parameters.Clear()
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_KOM"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_AUFT_ART"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_DEBITOR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_DAT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_ADR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_VOLUMEN"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_TOURRICHTUNG"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_TOURNUMMER"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_NAME"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_ORT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_STRASSE"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_LAND"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEF_TEL"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_ABLADENR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_GEWICHT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_COLLIANZAHL"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LAGERPLATZ"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_WAGENNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_SCHLEUSE01"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_SCHLEUSE02"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_SCHLEUSE03"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_SCHLEUSE04"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_SCHLEUSE05"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_LIEFKW"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_KDBESCH"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_TOURBESCH"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_PULKNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA01_KD_AUFNR"))
             ASqlCmd.ExecuteNonQuery()
 
         Catch ex As Exception
@@ -99,7 +128,7 @@ Partial Public Class TimeRecordData
 
         Clv.Put("", "TA01_LIEF_DAT")
         Clv.Put("0", "TA01_LIEF_ADR")
-        Clv.Put("0", "TA01_LIEF_NAME")
+        Clv.Put("", "TA01_LIEF_NAME")
         Clv.Put("", "TA01_LIEF_ORT")
         Clv.Put("", "TA01_LIEF_STRASSE")
         Clv.Put("", "TA01_LIEF_LAND")
@@ -278,23 +307,27 @@ Partial Public Class TimeRecordData
                                             AStellPlatz As String, APlatzIst As String, AHerkunft As String, ByRef Axmld_S903 As XmlDocument) As Boolean
         Dim bOK As Boolean = True
         Dim sSql As String
+        Dim xSqlCmd As IDbCommand = SysVar.DBCon.CreateCommand
         ' Datum
         Dim sDat As String = DaltetecHelper.GetDate(3, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
 
         sSql = ""
         sSql = "Update TA02_Colli Set "
-        sSql += " TA02_Auf_Stat = '" + AStatus + "' "
+        sSql += " TA02_Auf_Stat = ? "
+        AddTextParameter(xSqlCmd, AStatus)
         If (AStatus = "3") Then
             ' Terminal Status
             sSql += ", TA02_DatumTS = '" + sDat + "' "
             sSql += ", TA02_PersNr = " + APersNr.ToString()
             If AHerkunft.Length > 0 Then
-                sSql += ", TA02_Herkunft = '" + AHerkunft + "' "
+                sSql += ", TA02_Herkunft = ? "
+                AddTextParameter(xSqlCmd, AHerkunft)
             End If
         End If
 
         If (AStellPlatz.Length > 0) Then
-            sSql += ", TA02_Stellplatz = '" + AStellPlatz + "' "
+            sSql += ", TA02_Stellplatz = ? "
+            AddTextParameter(xSqlCmd, AStellPlatz)
         End If
 
         sSql += ", TA02_Aenderung = '" + sDat + "' "
@@ -302,12 +335,15 @@ Partial Public Class TimeRecordData
 
         sSql += " where "
         sSql += "TA02_FirmaNR ='" + SystemConfig.G_Comp.Nr + "' "
-        sSql += "and TA02_Nr = '" + AColliNr + "' "
-        sSql += " and TA02_FA_AgNr = '" + AFAAgNr + "' "
+        sSql += "and TA02_Nr = ? "
+        sSql += " and TA02_FA_AgNr = ? "
         sSql += " and TA02_Auf_Stat = '0' " ' Kann aber immer nur für den ersten Scan sein
+        AddTextParameter(xSqlCmd, AColliNr)
+        AddTextParameter(xSqlCmd, AFAAgNr)
 
         ' FA neu oder nur Positionswechsel
-        ContentFormatter.SQLDirect(sSql, "ks001.TA02UpdateStatus", Nothing, "", False)
+        ContentFormatter.SQLDirect(sSql, "ks001.TA02UpdateStatus", xSqlCmd, "", False)
+        xSqlCmd.Dispose()
 
         ' TA06 Istzeit in den Start und Menge ins Ende
         TA02UpdateStatusTA06Start(sDat, AColliNr, APersNr, AFAAgNr, APlatzIst, Axmld_S903)
@@ -325,14 +361,19 @@ Partial Public Class TimeRecordData
         sSql = " update TA06_FAD1 set TA06_Auf_Stat = '1',TA06_Gen_Stat = '0' "
         sSql += " , TA06_StartPersNr = " + APersNr.ToString()
         sSql += " , TA06_StartTerm_Ist = '" + ADatum + "' "
-        sSql += " , TA06_Platz_Ist = '" + APlatzIst + "' "
+        sSql += " , TA06_Platz_Ist = ? "
         sSql += " from TA02_Colli"
         sSql += " inner join TA06_FAD1 on TA06_FirmaNr = TA02_FirmaNr and TA06_FA_Nr = TA02_FA_NR and TA06_FA_AgNr = TA02_FA_AgNr"
         sSql += " where TA02_FirmaNr = '" + SystemConfig.G_Comp.Nr + "' "
-        sSql += " and TA02_Nr = '" + ATA02Nr + "' "
-        sSql += " and TA02_FA_AgNr = '" + AFAAgNr + "' "
+        sSql += " and TA02_Nr = ? "
+        sSql += " and TA02_FA_AgNr = ? "
         sSql += " and TA06_Auf_Stat = '0' " ' nur einmal nehmen
-        ContentFormatter.SQLDirect(sSql, "TA02UpdateStatusTA06New", Nothing, "", False)
+        ASqlCmd = SysVar.DBCon.CreateCommand
+        AddTextParameter(ASqlCmd, APlatzIst)
+        AddTextParameter(ASqlCmd, ATA02Nr)
+        AddTextParameter(ASqlCmd, AFAAgNr)
+        ContentFormatter.SQLDirect(sSql, "TA02UpdateStatusTA06New", ASqlCmd, "", False)
+        ASqlCmd.Dispose()
 
         Return bOK
     End Function
@@ -481,7 +522,7 @@ Partial Public Class TimeRecordData
             SystemConfig.GCLV_Msg.Put(sSql, "_Msg1")
             RaiseEvent OnErrorMsg("ks001.TA03UpdateStatus", ex, "ks001.TA03UpdateStatus", "MSG0029", "", "", Nothing)
         End Try
-        Cmd.Dispose()
+        If Cmd IsNot Nothing Then Cmd.Dispose()
         Return ok
     End Function
 #End Region

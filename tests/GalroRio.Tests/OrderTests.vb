@@ -55,9 +55,11 @@ Public Class OrderTests
         Assert.Null(upd.GetObject("TA01_AUF_STAT"))
         upd.Put("T9", "TA01_TOURNUMMER")
         upd.Put("Nord", "TA01_LIEF_NAME")
+        upd.Put("O'Neil-Str. 5", "TA01_LIEF_STRASSE")
         Assert.True(TimeRecordData.TA01Update(upd, Nothing, Nothing))
         Assert.Equal("T9", Q("select TA01_TourNummer from TA01_AUK0 where TA01_KD_AufNr = 'E1T1'"))
         Assert.Equal("Nord", Q("select TA01_Lief_Name from TA01_AUK0 where TA01_KD_AufNr = 'E1T1'"))
+        Assert.Equal("O'Neil-Str. 5", Q("select TA01_Lief_Strasse from TA01_AUK0 where TA01_KD_AufNr = 'E1T1'"))
 
         ' An order with one step and two colli, a second order's step that no scan may touch.
         Exec("insert into TA05_FAK1 (TA05_FirmaNr, TA05_FA_Nr, TA05_PulkNr) values ('01', 'E1F1', 'E1PULK'), ('01', 'E1F2', 'E1PULK')")
@@ -89,6 +91,12 @@ Public Class OrderTests
         Assert.Equal(2D, CDec(Fad(1, "TA06_Ist_Me", "E1B1")))
         Assert.Equal("0", Fad(1, "TA06_Auf_Stat", "E1B2"))
         Assert.Equal("S07", TimeRecordData.TA02GetLastStellplatz("E1F1"))
+        ' A colli number with an apostrophe is scanned like any other.
+        Exec("insert into TA02_Colli (TA02_FirmaNr, TA02_Nr, TA02_FA_AgNr, TA02_FA_Nr) values ('01', 'E1C''4', '0010', 'E1F2')")
+        TimeRecordData.TA02UpdateStatus(TS, "E1C'4", "0010", "E1F2", 5003, "3", "S09", "PLY", "", Nothing)
+        Assert.Equal("3", Q("select TA02_Auf_Stat from TA02_Colli where TA02_Nr = 'E1C''4'"))
+        Assert.Equal("PLY", Fad(1, "TA06_Platz_Ist", "E1B2"))
+        Assert.Equal(1D, CDec(Fad(1, "TA06_Ist_Me", "E1B2")))
 
         Exec("insert into TA03_FAS01 (TA03_FirmaNr, TA03_FA_Nr, TA03_Schleuse) values ('01', 'E1F1', 1), ('01', 'E1F1', 2)")
         Assert.True(TimeRecordData.TA03UpdateStatus("E1F1", 2, "3"))
