@@ -453,7 +453,7 @@ Partial Public Class TimeRecordData
                    "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & SqlCmd)
             retbool = False
         End Try
-        tcmd.Dispose()
+        If tcmd IsNot Nothing Then tcmd.Dispose()
         Return retbool
     End Function
 
@@ -469,6 +469,7 @@ Partial Public Class TimeRecordData
         Dim Sqlcmd As String
         Dim DateNow As String
         Dim DateVon As String
+        Dim RetStr As String
 
         DateNow = DaltetecHelper.GetDate(5, Date.Now, SysVar.G_SepDate, SysVar.G_SepTime, True)
         DateVon = DaltetecHelper.GetDate(3, AAnfangTS, SysVar.G_SepDate, SysVar.G_SepTime, True)
@@ -484,7 +485,12 @@ Partial Public Class TimeRecordData
         Sqlcmd = Sqlcmd & " and TA51_AnfangTS = '" & DateVon & "' "
         Sqlcmd = Sqlcmd & " and TA51_Belegnr = '" & SqlStr(ABelegnr) & "' "
         Sqlcmd = Sqlcmd & " and TA51_Persnr  =" & APersNr.ToString()
-        ContentFormatter.SQLDirect(Sqlcmd, "", Nothing, "", False)
+        RetStr = ContentFormatter.SQLDirect(Sqlcmd, "", Nothing, "", False)
+        If RetStr.Length > 0 Then
+            retbool = False
+            SystemConfig.GCLV_Msg.Put(Sqlcmd, "_Msg1")
+            RaiseEvent OnErrorMsg("TimeRecordData.TA51UpdateAufStat", Nothing, "TimeRecordData.TA51UpdateAufStat", "MSG00xx", Sqlcmd, RetStr, Nothing)
+        End If
 
         Return retbool
 
@@ -519,7 +525,7 @@ Partial Public Class TimeRecordData
             ' the returned error text.
             RaiseEvent OnErrorMsg("TimeRecordData.TA51UpdateStatSys", ex, "TimeRecordData.TA51UpdateStatSys", "MSG00xx", Sqlcmd, "", Nothing)
         End Try
-        tcmd.Dispose()
+        If tcmd IsNot Nothing Then tcmd.Dispose()
         Return retbool
     End Function
 
@@ -554,7 +560,7 @@ Partial Public Class TimeRecordData
             SystemConfig.GCLV_Msg.Put(Sqlcmd, "_Msg1")
             RaiseEvent OnErrorMsg("TimeRecordData.TA51UpdateStatSysVB", ex, "TimeRecordData.TA51UpdateStatSysVB", "MSG00xx", Sqlcmd, "", Nothing)
         End Try
-        tcmd.Dispose()
+        If tcmd IsNot Nothing Then tcmd.Dispose()
         Return retbool
     End Function
 

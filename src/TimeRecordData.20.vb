@@ -129,6 +129,7 @@ Partial Public Class TimeRecordData
     Shared Function TA51GetDauerSumx(ByVal APersNr As Long, ByVal ABelegNr As String, ByVal ADayVon As Date, ByVal ADayBis As Date) As Double
         TA51GetDauerSumx = 0
         Dim dr As DataRow = Nothing
+        Dim xSqlCmd As IDbCommand = Nothing
 
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
@@ -143,9 +144,12 @@ Partial Public Class TimeRecordData
         sSql = sSql & " and TA51_TagId >=  '" & sDatumVon & "' "
         sSql = sSql & " and TA51_TagId <=  '" & sDatumBis & "' "
         sSql = sSql & " and TA51_PersNr = " & APersNr.ToString
-        sSql = sSql & " and TA51_BelegNr = '" & ABelegNr & "'"
+        sSql = sSql & " and TA51_BelegNr = ?"
 
-        ds = ContentFormatter.GetDataSql("TA51_FAB1", sSql, Nothing, Nothing, "", Nothing)
+        xSqlCmd = DBCon.CreateCommand
+        AddTextParameter(xSqlCmd, ABelegNr)
+        ds = ContentFormatter.GetDataSql("TA51_FAB1", sSql, Nothing, xSqlCmd, "", Nothing)
+        xSqlCmd.Dispose()
 
         If ds IsNot Nothing Then
             dt = ds.Tables("TA51_FAB1")
@@ -188,7 +192,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("Update ks001.TA50UpdateTS", "IztErrLog", Now.ToString & "  --  Fehler bei Update ks001.TA50UpdateTS = >" & sField & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sSql)
             TA50UpdateTS = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Function
 
     Shared Function TA50UpdateZA(ByVal APersNr As Long, ByVal ABelegNr As String, ByVal AZA As String)
@@ -201,6 +205,7 @@ Partial Public Class TimeRecordData
         sSql = sSql & "TA50_Zeitart = ?"
         sSql = sSql & " where "
         sSql = sSql & " TA50_FirmaNR = '" & SystemConfig.G_Comp.Nr & "' "
+        If APersNr <> 0 Then sSql = sSql & " and TA50_PersNr = " & APersNr.ToString
         sSql = sSql & " and TA50_BelegNr = ?"
 
         Try
@@ -213,7 +218,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.TA50UpdateZA", "IztErrLog", Now.ToString & "  --  Fehler bei Update ks001.TA50UpdateZA BelegNr = >" & ABelegNr & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sSql)
             TA50UpdateZA = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Function
 
     Shared Function TA50Write(ByVal ADate As Date, ByVal APersNr As Long, ByVal ATagId As Date, ByVal ABelegNr As String,
@@ -240,7 +245,7 @@ Partial Public Class TimeRecordData
         Dim dEnde As Date
 
         Try
-            If (G_Log = 10 Or G_Log = 50) And APlatzIst Is DBNull.Value Then
+            If (G_Log = 10 Or G_Log = 50) And String.IsNullOrEmpty(APlatzIst) Then
                 RaiseEvent OnLog("ks001.TA50Write", "ErrLog", "DBNULL - TA50_Platz_Ist! - ks001.TA50Write " & APersNr.ToString & " " & ABelegNr & " " & ATagId)
             End If
         Catch ex As Exception
@@ -399,7 +404,7 @@ Partial Public Class TimeRecordData
                     End If
                     If bOrder Then
                         If Not dr("TA50_StatusAuto") Is DBNull.Value Then
-                            If (G_Log = 10 Or G_Log = 50) And "TA50_Platz_Ist" Is DBNull.Value Then
+                            If (G_Log = 10 Or G_Log = 50) And dr("TA50_Platz_Ist") Is DBNull.Value Then
                                 RaiseEvent OnLog("ks001.TA50OrderActivate", "ErrLog", "DBNULL - TA50_Platz_Ist! - ks001.TA50OrderActivate " + dr("TA50_Persnr").ToString + " " + dr("TA50_Belegnr") + " " + ATagId)
                             End If
                             If dr("TA50_StatusAuto") = 0 Then
@@ -593,7 +598,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.TA50Delete", "IztErrLog", Now.ToString & "  --  Fehler bei Löschen von TA50_Buchung >" & ARefId.ToString & sSql & " MSG:" & ex.Message)
             bRet = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Sub
 
     Private Shared Sub AddTextParameter(ByVal ACmd As IDbCommand, ByVal AValue As String)

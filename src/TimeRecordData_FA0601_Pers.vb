@@ -417,7 +417,7 @@ Partial Public Class TimeRecordData
         ts_SQL += ", " & Replace(AMengeAus.ToString, ",", ".")
 
 
-        ContentFormatter.SQLDirect(ts_SQL, "TA06UpdateMenge", Nothing, "", False)
+        If ContentFormatter.SQLDirect(ts_SQL, "TA06UpdateMenge", Nothing, "", False).Length > 0 Then tb_Back = False
 
         Return tb_Back
     End Function

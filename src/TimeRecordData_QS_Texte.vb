@@ -15,53 +15,53 @@ Partial Public Class TimeRecordData
         xStr = ""
         'TA06_FAD1 Aufbauen
         xStr = "Update TA06_FAD1 set "
-        xStr += " TA06_BelegNr = '" + AClv.GetValue("TA06_BELEGNR") + "'"
-        xStr += ",TA06_FA_Art = '" + AClv.GetValue("TA06_FA_ART") + "'"
-        xStr += ",TA06_AgBez = '" + AClv.GetValue("TA06_AGBEZ") + "'"
-        xStr += ",TA06_Kommentar = '" + AClv.GetValue("TA06_KOMMENTAR") + "'"
-        xStr += ",TA06_ErpNR = '" + AClv.GetValue("TA06_ERPNR") + "'"
-        xStr += ",TA06_Platz_Soll = '" + AClv.GetValue("TA06_PLATZ_SOLL") + "'"
-        xStr += ",TA06_StartTerm_Plan = '" + AClv.GetValue("TA06_STARTTERM_PLAN") + "'"
-        xStr += ",TA06_EndTerm_Plan = '" + AClv.GetValue("TA06_ENDTERM_PLAN") + "'"
-        xStr += ",TA06_GruppeNr = '" + AClv.GetValue("TA06_GRUPPENR") + "'"
-        xStr += ",TA06_ArtikelNR = '" + AClv.GetValue("TA06_ARTIKELNR") + "'"
-        xStr += ",TA06_VAR1 = '" + AClv.GetValue("TA06_VAR1") + "'"
-        xStr += ",TA06_VAR1BEZ = '" + AClv.GetValue("TA06_VAR1BEZ") + "'"
-        xStr += ",TA06_RueckArt = '" + AClv.GetValue("TA06_RUECKART") + "'"
-        xStr += ",TA06_MeEinheit = '" + AClv.GetValue("TA06_MEEINHEIT") + "'"
-        xStr += ",TA06_MeFaktor = " + AClv.GetValue("TA06_MEFAKTOR")
-        xStr += ",TA06_Soll_Me = " + AClv.GetValue("TA06_SOLL_ME")
-        xStr += ",TA06_Soll_ME_MinPro = " + AClv.GetValue("TA06_ME_MINPRO")
-        xStr += ",TA06_Soll_ME_Plus = " + AClv.GetValue("TA06_ME_PLUS")
-        xStr += ",TA06_ZusArt = '" + AClv.GetValue("TA06_ZUSART") + "'"
-        xStr += ",TA06_TE = " + Replace(AClv.GetValue("TA06_TE"), ",", ".")
-        xStr += ",TA06_TE1 = " + AClv.GetValue("TA06_TE1")
-        xStr += ",TA06_TR = " + AClv.GetValue("TA06_TR")
-        xStr += ",TA06_TR1 = " + AClv.GetValue("TA06_TR1")
-        xStr += ",TA06_TrGrWechsel = '" + AClv.GetValue("TA06_TRGRWECHSEL") + "'"
-        xStr += ",TA06_TRGrNR = '" + AClv.GetValue("TA06_TRGRNR") + "'"
-        xStr += ",TA06_ZyklZeit = " + AClv.GetValue("TA06_ZYKLZEIT")
-        xStr += ",TA06_QsKN = '" + AClv.GetValue("TA06_QSKN") + "'"
-        xStr += ",TA06_WerkzeugNr = '" + AClv.GetValue("TA06_WERKZEUGNR") + "'"
-        xStr += ",TA06_Mat01 = '" + AClv.GetValue("TA06_MAT01") + "'"
-        xStr += ",TA06_Mat02 = '" + AClv.GetValue("TA06_MAT02") + "'"
-        xStr += ",TA06_MatBuch = '" + AClv.GetValue("TA06_MATBUCH") + "'"
-        xStr += ",TA06_NC_Prog = '" + AClv.GetValue("TA06_NC_PROG") + "'"
-        xStr += ",TA06_NC_Status ='" + AClv.GetValue("TA06_NC_STATUS") + "'"
+        xStr += " TA06_BelegNr = ?"
+        xStr += ",TA06_FA_Art = ?"
+        xStr += ",TA06_AgBez = ?"
+        xStr += ",TA06_Kommentar = ?"
+        xStr += ",TA06_ErpNR = ?"
+        xStr += ",TA06_Platz_Soll = ?"
+        xStr += ",TA06_StartTerm_Plan = ?"
+        xStr += ",TA06_EndTerm_Plan = ?"
+        xStr += ",TA06_GruppeNr = ?"
+        xStr += ",TA06_ArtikelNR = ?"
+        xStr += ",TA06_VAR1 = ?"
+        xStr += ",TA06_VAR1BEZ = ?"
+        xStr += ",TA06_RueckArt = ?"
+        xStr += ",TA06_MeEinheit = ?"
+        xStr += ",TA06_MeFaktor = ?"
+        xStr += ",TA06_Soll_Me = ?"
+        xStr += ",TA06_Soll_ME_MinPro = ?"
+        xStr += ",TA06_Soll_ME_Plus = ?"
+        xStr += ",TA06_ZusArt = ?"
+        xStr += ",TA06_TE = ?"
+        xStr += ",TA06_TE1 = ?"
+        xStr += ",TA06_TR = ?"
+        xStr += ",TA06_TR1 = ?"
+        xStr += ",TA06_TrGrWechsel = ?"
+        xStr += ",TA06_TRGrNR = ?"
+        xStr += ",TA06_ZyklZeit = ?"
+        xStr += ",TA06_QsKN = ?"
+        xStr += ",TA06_WerkzeugNr = ?"
+        xStr += ",TA06_Mat01 = ?"
+        xStr += ",TA06_Mat02 = ?"
+        xStr += ",TA06_MatBuch = ?"
+        xStr += ",TA06_NC_Prog = ?"
+        xStr += ",TA06_NC_Status =?"
         xStr += ",TA06_Gen_Stat ='0'"
         xStr += ",TA06_Status ='0'"
-        xStr += ",TA06_Freigabe = " + AClv.GetValue("TA06_FREIGABE")
-        xStr += ",TA06_TE_Soll = " + Replace(AClv.GetValue("TA06_TE_SOLL"), ",", ".")
-        xStr += ",TA06_LagerPlatz = '" + AClv.GetValue("TA06_LAGERPLATZ") + "'"
-        xStr += ",TA06_WagenNr = '" + AClv.GetValue("TA06_WAGENNR") + "'"
-        xStr += ",TA06_TVLT = '" + AClv.GetValue("TA06_TVLT") + "'"
-        xStr += ",TA06_TVLTGrp = '" + AClv.GetValue("TA06_TVLTGRP") + "'"
+        xStr += ",TA06_Freigabe = ?"
+        xStr += ",TA06_TE_Soll = ?"
+        xStr += ",TA06_LagerPlatz = ?"
+        xStr += ",TA06_WagenNr = ?"
+        xStr += ",TA06_TVLT = ?"
+        xStr += ",TA06_TVLTGrp = ?"
 
         xStr += " where "
         xStr += "TA06_FirmaNr = '" + SystemConfig.G_Comp.Nr + "' "
-        xStr += " and TA06_FA_NR = '" + AClv.GetValue("TA06_FA_NR") + "' "
-        xStr += " and TA06_FA_AgNr = '" + AClv.GetValue("TA06_FA_AGNR") + "'"
-        xStr += " and TA06_FA_Sort = '" + AClv.GetValue("TA06_FA_SORT") + "'"
+        xStr += " and TA06_FA_NR = ? "
+        xStr += " and TA06_FA_AgNr = ?"
+        xStr += " and TA06_FA_Sort = ?"
 
         Try
             If ASqlCmd Is Nothing Then
@@ -70,6 +70,49 @@ Partial Public Class TimeRecordData
             End If
 
             ASqlCmd.CommandText = xStr
+            ASqlCmd.Parameters.Clear()
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FA_ART"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_AGBEZ"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_KOMMENTAR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ERPNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_PLATZ_SOLL"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_STARTTERM_PLAN"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ENDTERM_PLAN"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_GRUPPENR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ARTIKELNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_VAR1"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_VAR1BEZ"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_RUECKART"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MEEINHEIT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MEFAKTOR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_SOLL_ME"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ME_MINPRO"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ME_PLUS"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ZUSART"))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TE"), ",", "."))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TE1"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TR1"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TRGRWECHSEL"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TRGRNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ZYKLZEIT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_QSKN"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_WERKZEUGNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MAT01"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MAT02"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MATBUCH"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_NC_PROG"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_NC_STATUS"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FREIGABE"))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TE_SOLL"), ",", "."))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_LAGERPLATZ"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_WAGENNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TVLT"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TVLTGRP"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FA_NR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FA_AGNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FA_SORT"))
             ASqlCmd.ExecuteNonQuery()
 
         Catch exSql As SqlException
@@ -85,6 +128,8 @@ Partial Public Class TimeRecordData
 
         Try
             TA06Update2(AClv, ASqlCmd, Axmld_S903)
+            ' TA06Update3 writes its values into the text; the parameters above must not go along.
+            ASqlCmd.Parameters.Clear()
             TA06Update3(AClv, ASqlCmd, Axmld_S903)
         Catch ex As Exception
 
@@ -104,29 +149,29 @@ Partial Public Class TimeRecordData
         xStr = ""
         'TA06_FAD2 Aufbauen
         xStr = "Update TA06_FAD2 set "
-        xStr += " TA06_BelegNr = '" + AClv.GetValue("TA06_BELEGNR") + "'"
-        xStr += ",TA06_FA_Art = '" + AClv.GetValue("TA06_FA_ART") + "'"
-        xStr += ",TA06_RueckArt = '" + AClv.GetValue("TA06_RUECKART") + "'"
-        xStr += ",TA06_AgBez = '" + AClv.GetValue("TA06_AGBEZ") + "'"
-        xStr += ",TA06_Platz_Soll = '" + AClv.GetValue("TA06_PLATZ_SOLL") + "'"
-        xStr += ",TA06_ErpNR = '" + AClv.GetValue("TA06_ERPNR") + "'"
-        xStr += ",TA06_QsKN = '" + AClv.GetValue("TA06_QSKN") + "'"
-        xStr += ",TA06_Soll_Me = " + AClv.GetValue("TA06_SOLL_ME")
-        xStr += ",TA06_MeFaktor = " + AClv.GetValue("TA06_MEFAKTOR")
-        xStr += ",TA06_TE_Soll = " + Replace(AClv.GetValue("TA06_TE_SOLL"), ",", ".")
-        xStr += ",TA06_TE = " + Replace(AClv.GetValue("TA06_TE"), ",", ".")
-        xStr += ",TA06_TEZB = " + Replace(AClv.GetValue("TA06_TEZB"), ",", ".")
-        xStr += ",TA06_TE1 = " + AClv.GetValue("TA06_TE1")
-        xStr += ",TA06_TR = " + AClv.GetValue("TA06_TR")
-        xStr += ",TA06_TRZB = " + Replace(AClv.GetValue("TA06_TRZB"), ",", ".")
-        xStr += ",TA06_TR1 = " + AClv.GetValue("TA06_TR1")
+        xStr += " TA06_BelegNr = ?"
+        xStr += ",TA06_FA_Art = ?"
+        xStr += ",TA06_RueckArt = ?"
+        xStr += ",TA06_AgBez = ?"
+        xStr += ",TA06_Platz_Soll = ?"
+        xStr += ",TA06_ErpNR = ?"
+        xStr += ",TA06_QsKN = ?"
+        xStr += ",TA06_Soll_Me = ?"
+        xStr += ",TA06_MeFaktor = ?"
+        xStr += ",TA06_TE_Soll = ?"
+        xStr += ",TA06_TE = ?"
+        xStr += ",TA06_TEZB = ?"
+        xStr += ",TA06_TE1 = ?"
+        xStr += ",TA06_TR = ?"
+        xStr += ",TA06_TRZB = ?"
+        xStr += ",TA06_TR1 = ?"
         xStr += ",TA06_Gen_Stat ='0'"
         xStr += ",TA06_Status ='0'"
-        xStr += ",TA06_Freigabe = " + AClv.GetValue("TA06_FREIGABE")
+        xStr += ",TA06_Freigabe = ?"
 
         xStr += " where "
         xStr += " TA06_FirmaNr = '" + SystemConfig.G_Comp.Nr + "' "
-        xStr += " and TA06_BelegNr = '" + AClv.GetValue("TA06_BELEGNR") + "' "
+        xStr += " and TA06_BelegNr = ? "
 
         Try
             If ASqlCmd Is Nothing Then
@@ -135,6 +180,25 @@ Partial Public Class TimeRecordData
             End If
 
             ASqlCmd.CommandText = xStr
+            ASqlCmd.Parameters.Clear()
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FA_ART"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_RUECKART"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_AGBEZ"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_PLATZ_SOLL"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_ERPNR"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_QSKN"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_SOLL_ME"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_MEFAKTOR"))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TE_SOLL"), ",", "."))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TE"), ",", "."))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TEZB"), ",", "."))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TE1"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TR"))
+            AddTextParameter(ASqlCmd, Replace(AClv.GetValue("TA06_TRZB"), ",", "."))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_TR1"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_FREIGABE"))
+            AddTextParameter(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
             ASqlCmd.ExecuteNonQuery()
 
         Catch exSql As SqlException
