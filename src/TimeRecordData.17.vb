@@ -275,6 +275,10 @@ Partial Public Class TimeRecordData
             ASqlCmd.ExecuteNonQuery()
         Catch ex As Exception
         End Try
+        If xSqlCMD Then
+            ASqlCmd.Dispose()
+            ASqlCmd = Nothing
+        End If
         Return b
     End Function
 
@@ -686,7 +690,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Sub
     ''' <summary>
     ''' Deletes the capture rows of one reference ID at the exact timestamp. Errors are logged, not
@@ -713,7 +717,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.TA50Delete", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50Delete - Fehler bei Löschen von TA50_Erfassung  RefID-Nr>" & ARefID.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Sub
 
     ''' <summary>
@@ -743,7 +747,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.TA50DeleteAutomatikCreatedx", "IztErrLog", "" & Now.ToString & "  --  ks001.TA50DeleteAutomatikCreated - Fehler bei Löschen von TA50_Erfassung  Nr>" & APersNr.ToString & " Tag: " & ts & "  " & sSql)
             b = False
         End Try
-        xSqlCmd.Dispose()
+        If xSqlCmd IsNot Nothing Then xSqlCmd.Dispose()
     End Sub
 
     ''' <summary>

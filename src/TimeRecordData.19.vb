@@ -45,7 +45,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
       Return x_ret
 
@@ -80,7 +80,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
       Return x_ret
 
@@ -112,7 +112,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
    End Sub
    ''' <summary>
@@ -144,6 +144,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
       ' This delete runs even when the TA51 delete failed. The two deletes are separate statements
       ' and are not undone together.
       Sqlx = "Delete from TA50_FAErfassung where "
@@ -161,7 +162,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
    End Sub
    Public Shared Sub TA51DeleteRefnr(ByVal ADate As System.DateTime, ByVal APersNr As Long)
@@ -190,7 +191,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
    End Sub
    Public Shared Function UA51_SaveMengenList(ByRef AClDetails As Collection) As Long
@@ -424,7 +425,7 @@ Partial Public Class TimeRecordData
          RaiseEvent OnErrorMsg("ks001.TA52Insert", ex, "ks001.TA52Insert", "MSG00xx", Sqlx, "", Axmld_S903)
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
       Return x_ret
 
@@ -455,7 +456,7 @@ Partial Public Class TimeRecordData
          x_ret = False
       End Try
 
-      SqlCmd.Dispose()
+      If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
    End Sub
    Public Shared Function TA51GetRueckNrSammel(ByRef ASqlCmd As IDbCommand, Optional ByVal ARuecknr As String = "") As String

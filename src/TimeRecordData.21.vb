@@ -125,7 +125,7 @@ Partial Public Class TimeRecordData
 			TA50PrepareDayStatus = False
 		End Try
 
-		SqlCmd.Dispose()
+		If SqlCmd IsNot Nothing Then SqlCmd.Dispose()
 
 	End Function
 
@@ -775,7 +775,7 @@ Partial Public Class TimeRecordData
 			RaiseEvent OnErrorMsg("ks001.TA60Write", ex, "ks001.TA60Write", "MSG0029", sqlText, "", Nothing)
 		End Try
 
-		SqlCmdw.Dispose()
+		If SqlCmdw IsNot Nothing Then SqlCmdw.Dispose()
 
 	End Function
 
