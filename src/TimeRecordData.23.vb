@@ -166,6 +166,7 @@ Partial Public Class TimeRecordData
         Try
             For lRowNr = 0 To ADataTable.Rows.Count - 1
                 lDataRow = ADataTable.Rows(lRowNr)
+                If lDataRow.RowState = DataRowState.Deleted Then Continue For
                 If lDataRow.Item(lTabPrefix & "Anlage") Is DBNull.Value Then
                     lDataRow.Item(lTabPrefix & "Anlage") = Now
                     lDataRow.Item(lTabPrefix & "Aenderung") = Now
@@ -201,7 +202,7 @@ Partial Public Class TimeRecordData
         Dim lDT As DataTable = Nothing
         ldataset = ContentFormatter.GetDataSql("xy",
                  AReferenz, lPar, Nothing, "", Nothing)
-        lDT = ldataset.Tables("xy")
+        If ldataset IsNot Nothing Then lDT = ldataset.Tables("xy")
         Return lDT
     End Function
 
@@ -300,6 +301,7 @@ Partial Public Class TimeRecordData
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
+            lDBComm.Dispose()
             lcreat = False
         End If
         If Not ContentFormatter.TableExists(ATabName) Then
@@ -341,9 +343,9 @@ Partial Public Class TimeRecordData
         Dim lret As Boolean = True
         Dim lsql As String
         Dim lDBComm As System.Data.IDbCommand = Nothing
+        Dim lWhere As String = " where "
         lDBComm = SysVar.DBCon.CreateCommand
         lsql = "Delete from " & ATabName
-        lsql += " where "
         If AClv_Key.Countx > 0 Then
             Dim lField As String
             Dim lValue As Object
@@ -351,14 +353,14 @@ Partial Public Class TimeRecordData
             For i = 0 To CInt(AClv_Key.Countx - 1)
                 lField = AClv_Key.GetItemKey(i)
                 lValue = AClv_Key.GetItemVal(i)
-                If lValue.length > 0 Then
+                If lValue.ToString.Length > 0 Then
                     If IsNumeric(lValue) Then
                         lValue = Replace(lValue.ToString, ",", ".")
                     Else
                         lValue = "'" + lValue + "'"
                     End If
-                    lsql += lField & "=" + lValue
-                    If i < AClv_Key.Countx - 1 Then lsql += " and "
+                    lsql += lWhere & lField & "=" + lValue
+                    lWhere = " and "
                 End If
             Next
         End If

@@ -157,6 +157,13 @@ Public Class MaintenanceTests
         Assert.Contains("Insert into FX01_Test", res)
         Assert.NotEqual("2", res)
         Assert.Equal(1L, Scalar("select count(*) from FX01_Test"))
+        ' A deadlock is tried again; the insert that then goes through is no error.
+        Exec("drop sequence if exists FX01_Lock")
+        Exec("create sequence FX01_Lock")
+        Exec("create or replace function FX01_Lock() returns trigger language plpgsql as $$ begin if nextval('FX01_Lock') = 1 then raise exception 'deadlock' using errcode = '40P01'; end if; return new; end $$")
+        Exec("create trigger FX01_Lock before insert on FX01_Test for each row execute function FX01_Lock()")
+        Assert.Equal("", TimeRecordData.XMLInsert("FX01_Test", String.Format(xml.Replace(">1<", ">3<"), "D", "4"), sql, Nothing, False, True))
+        Assert.Equal("D", Scalar("select FX01_Text from FX01_Test where FX01_Nr = 3"))
     End Sub
 
     ' --- Backup and restore of a table ---------------------------------------------------------------
@@ -204,6 +211,20 @@ Public Class MaintenanceTests
         Assert.Equal("", msg)
         ' No file: nothing to do.
         Assert.True(TimeRecordData.RestoreTable("", dir, "FX01_Keine", True, False, msg))
+        ' A row the table no longer takes: the restore fails and says so, also when the caller's
+        ' error display throws.
+        Exec("alter table FX01_Test add check (FX01_Wert < 2) not valid")
+        Assert.False(TimeRecordData.RestoreTable("", dir, "FX01_Test", True, False, msg))
+        Assert.Contains("FX01_Test - Update", msg)
+        Dim show As ContentFormatter.OnErrorEventHandler = Sub(a, ex, b, c) MsgBox(ex.Message)
+        AddHandler ContentFormatter.OnError, show
+        Try
+            msg = ""
+            Assert.False(TimeRecordData.RestoreTable("", dir, "FX01_Test", True, False, msg))
+            Assert.Contains("FX01_Test - Update", msg)
+        Finally
+            RemoveHandler ContentFormatter.OnError, show
+        End Try
     End Sub
 
     ' --- Scripts --------------------------------------------------------------------------------------
@@ -228,6 +249,10 @@ Public Class MaintenanceTests
         Assert.Equal("Fb", dt.Rows(1)("FX02_Text"))
         Assert.Equal(3L, Scalar("select count(*) from S995_Logbuch where S995_Typ = 'SQL' and S995_Text like '%FX02_%'"))
         Assert.Equal(1L, Scalar("select count(*) from S995_Logbuch where S995_Typ = 'SQL' and S995_Aktion = 'insert into FX0' and S995_Key = 'insert into FX02_Test values (1, ''Fa''), (2, ''Fb'')'"))
+        ' A statement spread over lines keeps its words apart.
+        info = Texts(TimeRecordData.ExecSql({"update FX02_Test", "set FX02_Text = 'Fc' where FX02_Nr = 2"}, ads))
+        Assert.Contains("1. (1) Rows geändert", info)
+        Assert.Equal("Fc", Scalar("select FX02_Text from FX02_Test where FX02_Nr = 2"))
     End Sub
 
     ' --- Create and delete tables -----------------------------------------------------------------------
@@ -268,6 +293,17 @@ Public Class MaintenanceTests
         keys.Put("B", "FX03_Typ")
         Assert.True(TimeRecordData.DeleteTable(name, keys))
         Assert.Equal("z", Scalar("select string_agg(FX03_Text, ',' order by FX03_Text) from FX03_Test"))
+        ' A number as key value; a key without value is not filtered on; no key empties the table.
+        Exec("insert into FX03_Test values ('x', 1, 'A'), ('y', 1, 'B'), ('w', 3, 'A')")
+        keys.Put(3, "FX03_Nr")
+        keys.Put("A", "FX03_Typ")
+        Assert.True(TimeRecordData.DeleteTable(name, keys))
+        keys.Put("1", "FX03_Nr")
+        keys.Put("", "FX03_Typ")
+        Assert.True(TimeRecordData.DeleteTable(name, keys))
+        Assert.Equal("z", Scalar("select string_agg(FX03_Text, ',' order by FX03_Text) from FX03_Test"))
+        Assert.True(TimeRecordData.CreateTable(name, fields, New CollectionVars, False))
+        Assert.Equal(0L, Scalar("select count(*) from FX03_Test"))
     End Sub
 
     ' --- Key check, raw select, row fields, audit columns, hours status ------------------------------------
@@ -321,5 +357,14 @@ Public Class MaintenanceTests
         Assert.Equal(Today, CDate(dt.Rows(2)("FX04_Anlage")).Date)
         Assert.Equal(Today, CDate(dt.Rows(2)("FX04_Aenderung")).Date)
         Assert.Equal("demo", dt.Rows(2)("FX04_User"))
+        ' A row deleted before saving is passed over; the rows after it are still stamped.
+        dt.Rows(1)("FX04_Aenderung") = #1/1/2020#
+        dt.Rows(1)("FX04_User") = "alt"
+        dt.AcceptChanges()
+        dt.Rows(0).Delete()
+        dt.Rows(1)("FX04_Nr") = 21
+        TimeRecordData.Setdbdate(dt)
+        Assert.Equal(Today, CDate(dt.Rows(1)("FX04_Aenderung")).Date)
+        Assert.Equal("demo", dt.Rows(1)("FX04_User"))
     End Sub
 End Class
