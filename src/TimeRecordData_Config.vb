@@ -21,6 +21,7 @@ Partial Public Class TimeRecordData
         lsSql = lsSql & " where T990_FirmaNR='" & SystemConfig.G_Comp.Nr & "' and"
         lsSql = lsSql & " T990_Nr = '" & Replace(ATagGrp, "'", "''") & "'"
         lds = ContentFormatter.GetDataSql("T990_Tagesgruppen", lsSql, lobjTA, Nothing, "", Nothing)
+        If lds Is Nothing Then Return ldrT990
         ldt = lds.Tables("T990_Tagesgruppen")
         If ldt.Rows.Count > 0 Then
             ldrT990 = ldt.Rows(0)
@@ -41,6 +42,7 @@ Partial Public Class TimeRecordData
         lsSql = lsSql & " where T990_FirmaNR='" & SystemConfig.G_Comp.Nr & "' and"
         lsSql = lsSql & " T990_Nr = '" & Replace(ATagGrp, "'", "''") & "'"
         lds = ContentFormatter.GetDataSql("T990_Tagesgruppen", lsSql, lobjTA, Nothing, "", Nothing)
+        If lds Is Nothing Then Return lbOK
         ldt = lds.Tables("T990_Tagesgruppen")
         If ldt.Rows.Count > 0 Then
             ldrT990 = ldt.Rows(0)
@@ -175,10 +177,14 @@ Partial Public Class TimeRecordData
                     Try
                         lsSQLErr = ContentFormatter.UpdateData(ldt, lobjTa)
                     Catch ex As Exception
-
+                        lsSQLErr = ex.Message
                     End Try
                     If lsSQLErr.Length > 0 Then
                         RaiseEvent OnLog("ks001.RestoreTable", "XMLImp", "Protokoll Checdk " & ATableName & ".xml   ")
+                        If Mid(lsSQLErr, 1, 4) <> "2627" Then
+                            lbOk = False
+                            AMsgError = AMsgError & vbCr & ATableName & " - Update -  " & lsSQLErr
+                        End If
                         If IsNumeric(Mid(lsSQLErr, 1, 4)) = True Then
                             If CInt(Mid(lsSQLErr, 1, 4)) = 2627 Then
                                 If AInsertOnly = False Then
@@ -239,10 +245,10 @@ Partial Public Class TimeRecordData
                     lclInfo.Add(Chr(13))
                     lsSqlCom = ""
                 Else
-                    lsSqlCom = lsSqlCom & lsSql
+                    lsSqlCom = lsSqlCom & If(lsSqlCom.Length > 0, vbCrLf, "") & lsSql
                 End If
             Else
-                lsSqlCom = lsSqlCom & lsSql
+                lsSqlCom = lsSqlCom & If(lsSqlCom.Length > 0, vbCrLf, "") & lsSql
             End If
         Next
 
@@ -473,10 +479,11 @@ Partial Public Class TimeRecordData
                 lsResinsert = XML_Insert(ldr, lnode, liMsg, ASql, ASqlCmd)
                 If lsResinsert.Length > 0 Then
                     If lsResinsert = "2" Then
-                        lsError = lsResinsert
+                        If AOverwrite = False Then lsError = lsResinsert
                         If AOverwrite = True Then
-                            lsError = XML_Update(ldr, lnode, ASql, ASqlCmd)
-                            If lsError.Length > 0 Then
+                            lsResinsert = XML_Update(ldr, lnode, ASql, ASqlCmd)
+                            If lsResinsert.Length > 0 Then
+                                lsError = lsResinsert
                                 RaiseEvent OnLog("ks001.XMLInsert", "XMLImp", lsError)
                             End If
                         End If
@@ -487,6 +494,7 @@ Partial Public Class TimeRecordData
                 End If
             End If
         Next
+        If Not lobjTa Is Nothing Then lobjTa.dispose()
 
         lnodelist = Nothing
         ldoc.RemoveAll()
@@ -593,6 +601,7 @@ Partial Public Class TimeRecordData
                                     lsResinsert = "Deadlock-Error"
                                 Else
                                     liTry = liTry + 1
+                                    lsResinsert = ""
                                     liWait = lrnd.Next(1000, 3000)
                                     System.Threading.Thread.Sleep(liWait)
                                 End If
