@@ -264,7 +264,7 @@ Partial Public Class TimeRecordData
         sSql += "," & "'" & SysVar.Gs_User & "'"
         sSql += ")"
 
-        ' Insert errors are swallowed, and the result is True whatever happens.
+        ' A failed insert is logged and gives False.
         Try
             If ASqlCmd Is Nothing Then
                 ' DB-Objekt erzeugen
@@ -274,6 +274,8 @@ Partial Public Class TimeRecordData
             ASqlCmd.CommandText = sSql
             ASqlCmd.ExecuteNonQuery()
         Catch ex As Exception
+            RaiseEvent OnLog("ks001.TA20Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.TA20Insert " & ex.Message & vbNewLine & sSql)
+            b = False
         End Try
         If xSqlCMD Then
             ASqlCmd.Dispose()

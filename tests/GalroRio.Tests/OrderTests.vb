@@ -373,7 +373,7 @@ Public Class OrderTests
         Dim a2 As CollectionVars = TimeRecordData.TA20_CopyUpdate(a)
         Assert.Null(a2.GetObject("TA20_ANLAGE"))
         a2.Put("Tisch", "TA20_BEZ")
-        Assert.True(TimeRecordData.TA20Insert(a2, Nothing, Nothing))
+        Assert.False(TimeRecordData.TA20Insert(a2, Nothing, Nothing))
         Assert.Equal("Schrank", TimeRecordData.TA20Get("E1A1")("TA20_Bez"))
         Assert.Null(TimeRecordData.TA20Get("E1A2"))
 
