@@ -66,52 +66,52 @@ Partial Public Class TimeRecordData
             End If
             ASqlCmd.Parameters.Clear()
 
-        ls_SQL = ls_SQL & ") VALUES ("
-        ls_SQL = ls_SQL & SqlPar(ASqlCmd, SystemConfig.G_Comp.Nr) & " "
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
+            ls_SQL = ls_SQL & ") VALUES ("
+            ls_SQL = ls_SQL & SqlPar(ASqlCmd, SystemConfig.G_Comp.Nr) & " "
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
 
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_NR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_AGNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_SORT"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_ART"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_RUECKART"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_NR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_AGNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_SORT"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_FA_ART"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_RUECKART"))
 
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_AGBEZ"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_SOLL"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_AGBEZ"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_SOLL"))
 
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_QSKN"))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_SOLL_ME")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_MEFAKTOR")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_QSKN"))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_SOLL_ME")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_MEFAKTOR")))
 
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_IST"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_GUT")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_AUS")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_PLATZ_IST"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_GUT")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_ME_AUS")))
 
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE_SOLL")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TEZB")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE1")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TRZB")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR1")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE_SOLL")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TEZB")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE1")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TRZB")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TR1")))
 
 
-        'Systemfelder
-        ls_SQL = ls_SQL & ",'AU'"
-        ls_SQL = ls_SQL & ",0"
+            'Systemfelder
+            ls_SQL = ls_SQL & ",'AU'"
+            ls_SQL = ls_SQL & ",0"
 
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_GEN_STAT"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_STATUS"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_FREIGABE")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_AUF_STAT"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_SYS_STAT"))
-        ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Anlage
-        ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Aenderung
-        ls_SQL = ls_SQL & "," + SqlPar(ASqlCmd, SysVar.Gs_User)
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_GEN_STAT"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_STATUS"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_FREIGABE")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_AUF_STAT"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_SYS_STAT"))
+            ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Anlage
+            ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Aenderung
+            ls_SQL = ls_SQL & "," + SqlPar(ASqlCmd, SysVar.Gs_User)
 
-        ls_SQL = ls_SQL & ")"
+            ls_SQL = ls_SQL & ")"
 
             ASqlCmd.CommandText = ls_SQL
             ASqlCmd.ExecuteNonQuery()
@@ -198,52 +198,52 @@ Partial Public Class TimeRecordData
             End If
             ASqlCmd.Parameters.Clear()
 
-        ls_SQL = ls_SQL & ") VALUES ("
-        ls_SQL = ls_SQL & SqlPar(ASqlCmd, SystemConfig.G_Comp.Nr) & " "
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR1"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR2"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_STARTTERM_PLAN"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ENDTERM_PLAN"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_PERSNR")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ISTZEIT")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_STARTPERSNR")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ENDPERSNR")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_GRUPPENR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ARTIKELNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1BEZ"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MEEINHEIT"))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2ZB")))
-        ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2_Soll")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_MINPRO")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_PLUS")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRWECHSEL"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLT"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLTGrp"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ZUSART"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_LOHNGRP"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN1")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN2")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MATBUCH"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT01"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT02"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_LAGERPLATZ"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_WAGENNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_WERKZEUGNR"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ZYKLZEIT")))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_PROG"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_STATUS"))
-        ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_KOMMENTAR"))
+            ls_SQL = ls_SQL & ") VALUES ("
+            ls_SQL = ls_SQL & SqlPar(ASqlCmd, SystemConfig.G_Comp.Nr) & " "
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_BELEGNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR1"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ERPNR2"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_STARTTERM_PLAN"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ENDTERM_PLAN"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_IST_PERSNR")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ISTZEIT")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_STARTPERSNR")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ENDPERSNR")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_GRUPPENR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ARTIKELNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_VAR1BEZ"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MEEINHEIT"))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2ZB")))
+            ls_SQL = ls_SQL & "," & SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_TE2_Soll")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_MINPRO")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ME_PLUS")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRWECHSEL"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TRGRNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLT"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_TVLTGrp"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_ZUSART"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_LOHNGRP"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN1")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_PRKN2")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MATBUCH"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT01"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_MAT02"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_LAGERPLATZ"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_WAGENNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_WERKZEUGNR"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, SqlNum(AClv.GetValue("TA06_ZYKLZEIT")))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_PROG"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_NC_STATUS"))
+            ls_SQL = ls_SQL + "," + SqlPar(ASqlCmd, AClv.GetValue("TA06_KOMMENTAR"))
 
-        ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Anlage
-        ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Aenderung
+            ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Anlage
+            ls_SQL = ls_SQL & ",'" + ls_Tim + "'"   'Aenderung
 
-        ls_SQL = ls_SQL & "," + SqlPar(ASqlCmd, SysVar.Gs_User)
+            ls_SQL = ls_SQL & "," + SqlPar(ASqlCmd, SysVar.Gs_User)
 
-        ls_SQL = ls_SQL & ")"
+            ls_SQL = ls_SQL & ")"
 
             ASqlCmd.CommandText = ls_SQL
             ASqlCmd.ExecuteNonQuery()
