@@ -74,6 +74,8 @@ Partial Public Class TimeRecordData
                 ASqlCmd = SysVar.DBCon.CreateCommand
                 OwnSqlCmds = True
             End If
+            ' The values stand in the text, so a reused command's parameters must not go along.
+            ASqlCmd.Parameters.Clear()
             ASqlCmd.CommandText = SqlStmLoc
             ' If no row has this company and document number, nothing is changed and the function
             ' still returns True.

@@ -128,8 +128,6 @@ Partial Public Class TimeRecordData
 
         Try
             TA06Update2(AClv, ASqlCmd, Axmld_S903)
-            ' TA06Update3 writes its values into the text; the parameters above must not go along.
-            ASqlCmd.Parameters.Clear()
             TA06Update3(AClv, ASqlCmd, Axmld_S903)
         Catch ex As Exception
 
