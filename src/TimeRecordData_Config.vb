@@ -479,13 +479,14 @@ Partial Public Class TimeRecordData
                 lsResinsert = XML_Insert(ldr, lnode, liMsg, ASql, ASqlCmd)
                 If lsResinsert.Length > 0 Then
                     If lsResinsert = "2" Then
-                        If AOverwrite = False Then lsError = lsResinsert
                         If AOverwrite = True Then
                             lsResinsert = XML_Update(ldr, lnode, ASql, ASqlCmd)
                             If lsResinsert.Length > 0 Then
                                 lsError = lsResinsert
                                 RaiseEvent OnLog("ks001.XMLInsert", "XMLImp", lsError)
                             End If
+                        Else
+                            lsError = lsResinsert
                         End If
                     Else
                         lsError = lsResinsert
