@@ -1,6 +1,6 @@
 -- Master data and configuration: texts, people, print settings, groups, holidays, time models,
 -- time types, wage types, calendars, periods, order masters, help texts, leave accounts, day groups.
--- Each table: key columns first (order of ContentFormatter.4.vb GetWhereFields), then the other
+-- Each table: key columns first (order of ContentFormatter.WhereFields.vb GetWhereFields), then the other
 -- columns one by one, so that another file may create the same table first.
 SET client_min_messages TO warning;
 SET search_path TO dbo, public;
