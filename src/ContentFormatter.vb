@@ -342,23 +342,23 @@ Partial Public Class ContentFormatter
             ' keywords are matched anywhere in the text, so a column name such as UPDATED_AT also
             ' counts.
             Select Case SysVar.G_LogSql
-                Case 0
+                Case SysVar.cLogSqlNone
                     'No Logging
-                Case 30
+                Case SysVar.cLogSqlWrite
                     If InStr(ASql.ToUpper, "INSERT") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "UPDATE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "DELETE") > 0 Then logSql = True
-                Case 10
+                Case SysVar.cLogSqlRead
                     If InStr(ASql.ToUpper, "SELECT") > 0 Then
                         logSql = True
                         retdaten = True
                     End If
-                Case 50
+                Case SysVar.cLogSqlRW
                     If InStr(ASql.ToUpper, "INSERT") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "UPDATE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "DELETE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "SELECT") > 0 Then logSql = True
-                Case 100
+                Case SysVar.cLogSqlAll
                     logSql = True
             End Select
             ' Only the first 8 characters are checked, so a DROP that comes after a leading
@@ -498,20 +498,20 @@ Partial Public Class ContentFormatter
 
         ' Levels 10, 20, 50 and 100 log the query, while 0 and 30 do not.
         Select Case SysVar.G_LogSql
-            Case 20
+            Case SysVar.cLogSqlParam
                 LogSql = True
-            Case 100
+            Case SysVar.cLogSqlAll
                 LogSql = True
         End Select
         Select Case SysVar.G_LogSql
-            Case 0
+            Case SysVar.cLogSqlNone
                 'No Logging
-            Case 30
-            Case 10
+            Case SysVar.cLogSqlWrite
+            Case SysVar.cLogSqlRead
                 LogSql = True
-            Case 50
+            Case SysVar.cLogSqlRW
                 LogSql = True
-            Case 100
+            Case SysVar.cLogSqlAll
                 LogSql = True
         End Select
 
