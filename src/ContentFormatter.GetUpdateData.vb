@@ -230,10 +230,7 @@ Partial Public Class ContentFormatter
 
          GetParamByView(AViewType, ASortType, AWhereType, ClTabs, ClWhereField, ClOrder)
          ''' Liest die Daten aus der Datenbank
-         Dim DS As DataSet = GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, ClWhereField, AClWhereVal, AClWhereOpt, Nothing, ClOrder)
-
-
-         Return DS
+         Return GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, ClWhereField, AClWhereVal, AClWhereOpt, Nothing, ClOrder)
       End Function
       ''' <summary>
       ''' Updated alle veränderten Datenzeilen

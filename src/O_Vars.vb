@@ -13,8 +13,7 @@ Public Class Vars
         ' full type name in upper case, e.g. "SYSTEM.INT32".
         If AValue IsNot Nothing Then
             Value = AValue
-            Dim tp As Type = AValue.GetType
-            DataType = tp.ToString.ToUpper
+            DataType = AValue.GetType.ToString.ToUpper
         End If
     End Sub
 End Class

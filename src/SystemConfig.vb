@@ -59,8 +59,7 @@ Public Class SystemConfig
     Public Shared G_MsgSuppress As MsgSuppress = MsgSuppress.NoSuppress
 
     Private Shared Function GetSystemVariable(AVarname As String) As String
-        Dim AValue As String = Environment.GetEnvironmentVariable(AVarname)
-        Return AValue
+        Return Environment.GetEnvironmentVariable(AVarname)
     End Function
 
     ' Umgebung setzen
