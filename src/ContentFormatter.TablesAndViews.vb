@@ -565,7 +565,7 @@ Partial Public Class ContentFormatter
   '   TableList:
   '*******************************************************************************************
   Public Shared Function TableList(ByVal AFullDB As Boolean, ByVal ATabName As String) As Collection
-    Dim colora As Collection = New Collection
+    Dim tableNames As Collection = New Collection
     Dim tkey As Object = Nothing
     Dim RetVal As DataSet
     Dim atable As DataTable = Nothing
@@ -574,7 +574,7 @@ Partial Public Class ContentFormatter
     Dim i, j As Integer
     Dim aTabBez As String
     '----------------------------------------------------------------------------------------------
-    colora.Clear()
+    tableNames.Clear()
     Dim f As Collection = GetWhiteTables()
     Dim AstrSql = "Select table_name from information_schema.tables"
     If ATabName.Length > 0 And Not AFullDB Then
@@ -611,7 +611,7 @@ Partial Public Class ContentFormatter
           End If
           '-------------------------------------------------------------
           If aWrite Then
-            colora.Add(Drow("table_name"))
+            tableNames.Add(Drow("table_name"))
           End If
         Next
         atable.Dispose()
@@ -620,7 +620,7 @@ Partial Public Class ContentFormatter
       RetVal.Dispose()
       RetVal = Nothing
     End If
-    Return colora
+    Return tableNames
   End Function
 
 #End Region

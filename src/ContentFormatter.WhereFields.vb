@@ -11,14 +11,14 @@ Partial Public Class ContentFormatter
     Public Shared Function GetWhereFields(AWhereType As String, AWithAI As Boolean) As Collection
 
         Dim coll As Collection = Nothing
-        Dim mandantStr As String
+        Dim whereTypeUpper As String
         ' Reused for every entry. Each Add stores the string held at that moment, so reassigning
         ' it afterwards does not change entries already added.
         Dim fieldname As String
 
         'Suche im colle PrimaryKey, wieviele Felder gehören zum PrimaryKey
         'Dann aufsplitten auf mehrere Einträge
-        mandantStr = AWhereType.ToUpper()
+        whereTypeUpper = AWhereType.ToUpper()
 
         ' AWhereType is passed here in its original case; only the fixed-list match below works on
         ' the upper-cased code.
@@ -40,7 +40,7 @@ Partial Public Class ContentFormatter
         ' new labels have to be written in upper case to match. If a label is ever listed twice,
         ' only the first matching Case runs. Within a Case the Add order is the order the caller
         ' gets, since a VB Collection keeps insertion order and is indexed from 1.
-        Select Case AWhereType.ToUpper()
+        Select Case whereTypeUpper
             Case "C952"
                 fieldname = "C952_FirmaNr"
                 coll.Add(fieldname)

@@ -610,7 +610,7 @@ Public Class SystemConfig
 
     ''' <summary>5 Woche nach DIN gem. Format date based on wikipedia</summary>
     Public Shared Sub SetWeekRule()
-        Dim AWeekRule As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ARet As DataSet
         Dim dt As DataTable
         Dim r As DataRow
@@ -620,7 +620,7 @@ Public Class SystemConfig
 
         ' Single quotes in the company number are doubled to keep the SQL literal intact.
         s_Select = "select ksmaster.dbo.ksfc_T900GetValue('" + Replace(G_Comp.Nr, "'", "''") + "','CALWEEKRULE')"
-        ARet = ContentFormatter.GetDataSql("T900", s_Select, AWeekRule, Nothing, "", Nothing)
+        ARet = ContentFormatter.GetDataSql("T900", s_Select, Da, Nothing, "", Nothing)
         If Not ARet Is Nothing Then
             dt = ARet.Tables("T900")
             If Not dt Is Nothing Then
