@@ -34,7 +34,6 @@ Partial Public Class ContentFormatter
 		If ValueConverter.CheckVtDate(AVarType) Then
 			If Hilf.Length <= 19 Then
 				If Trim(Hilf).Length > 4 Then
-					Hilf = Hilf
 					' A 10-character date is padded to 19 characters with a midnight time, using
 					' SysVar.G_SepTime as the separator.
 					If Hilf.Length = 10 Then Hilf += " 00" & SysVar.G_SepTime & "00" & SysVar.G_SepTime & "00"
@@ -53,12 +52,6 @@ Partial Public Class ContentFormatter
 					Hilf = Replace(Hilf, ",", ".")
 
 					If Hilf(0) = "." Then Hilf = ""
-				End If
-			Else
-				If AVarType = VariType.vtBoolean Then
-					Hilf = Hilf
-				Else
-					Hilf = Hilf
 				End If
 			End If
 		End If

@@ -42,7 +42,7 @@ Partial Public Class TimeRecordData
             AddParam(cmd, "@Aktion", AAction)
             AddParam(cmd, "@Key", AKey)
             AddParam(cmd, "@Text", AText)
-            AddParam(cmd, "@DatumImport", If(ADateImport, "").ToString)
+            AddParam(cmd, "@DatumImport", If(ADateImport, ""))
             cmd.ExecuteNonQuery()
             cmd.Dispose()
         Catch ex As Exception
