@@ -20,12 +20,10 @@ Partial Public Class ContentFormatter
                                        ByVal AWithAI As Boolean) As Collection
     Dim i As Integer
     Dim Key As Collection = Nothing
-    Dim h As String
     Dim aLogtable As String = ATable
     Dim A As Object = Nothing
     Dim RetVal As DataSet = Nothing
     Dim t As DataTable = Nothing
-    Dim r As DataRow
     '---------------------------------------------------------------------------------------
     Dim tabcol As Collection
     Dim AstrSel As String
@@ -327,7 +325,6 @@ Partial Public Class ContentFormatter
   Private Shared Function GetTVW_AdminGl(ByVal ATyp As String, ByVal ADateBis As Object) As String
     Dim AstrSelect As String = ""
     Dim aDateFrom As String
-    Dim aDateTo As String
     Dim MeDate As Date
     Dim MeDateBis As Date
     Dim aShowDate As String
@@ -395,7 +392,6 @@ Partial Public Class ContentFormatter
   Private Shared Function GetTVW_AdminKto(ByVal ADatum As String) As String
     Dim MeDate As Date
     Dim AstrSelect As String = ""
-    Dim aDateFrom As String
     Dim aDateTo As String
     Dim MeMonth As String
     Dim MeYear As String
@@ -530,7 +526,6 @@ Partial Public Class ContentFormatter
   '                    True=exists
   '*****************************************************************************************
   Public Shared Function TableExists(ByRef ATableName As Object) As Boolean
-    Dim aName As String = "sysobjects"
     Dim A As Object = Nothing
     Dim aText As String
     '------------------------------------------------------------------------------------

@@ -491,7 +491,6 @@ Partial Public Class ContentFormatter
         Dim Ds As System.Data.DataSet
         Dim ASql As String
         Dim i As Integer
-        Dim LogCommand As String = ""
         Dim LogSql As Boolean = False
 
         ASql = GetSql("SELECT", AClTable, AClFields, AClValues, AClWhereField, AClWhereVal, AClWhereOpt, AClWhereLog, AClOrder)

@@ -663,7 +663,6 @@ Public Class SystemConfig
         Dim AppDir As DirectoryInfo
         Dim FileStr As FileStream
         Dim LogStr As StreamWriter
-        Dim ALastDatei As String
 
         lDate = DaltetecHelper.GetDate(2, SysVar.G_DATESTART, "_", "_", False)
         lDate = Replace(lDate, " ", "_")
@@ -671,7 +670,6 @@ Public Class SystemConfig
         ' gives "l_<date>\ErrLog_<date>.txt" with blanks replaced by "_".
         LogPath = SysVar.Gs_LOGPATH + "l_" + lDate
         LogDatei = LogPath + "\" + AMsgGrp + "_" + lDate + ".txt"
-        ALastDatei = ""
 
         'Wenn nicht vorhanden, create LogPath
         AppDir = New DirectoryInfo(LogPath)
