@@ -279,9 +279,7 @@ Partial Public Class ContentFormatter
             Fehler = ex.Message
 
             If TypeOf ex Is SqlClient.SqlException Then
-               Dim sqlex As System.Data.SqlClient.SqlException
-               sqlex = DirectCast(ex, SqlException)
-               Fehler = sqlex.Number.ToString & ", " & ex.Message
+               Fehler = DirectCast(ex, SqlException).Number.ToString & ", " & ex.Message
             End If
             If TypeOf ex Is AdsException Then Fehler = DirectCast(ex, AdsException).Number.ToString & ", " & ex.Message
 

@@ -521,11 +521,6 @@ Partial Public Class ContentFormatter
 
         Call CreateDataAdapterSql(CmdSql, ADa, ASql)
 
-        If Not AClFields Is Nothing Then
-            For i = 1 To AClFields.Count
-            Next
-        End If
-
         If Not AClWhereField Is Nothing Then
             For i = 1 To AClWhereField.Count
                 If AClWhereVal.Count >= i Then
