@@ -392,7 +392,7 @@ Partial Public Class ContentFormatter
   Private Shared Function GetTVW_AdminKto(ByVal ADatum As String) As String
     Dim MeDate As Date
     Dim AstrSelect As String = ""
-    Dim aDateTo As String
+    Dim aDateFrom As String
     Dim MeMonth As String
     Dim MeYear As String
     Dim aShowDate As String
@@ -413,11 +413,11 @@ Partial Public Class ContentFormatter
       MeMonth = DaltetecHelper.GetDate(12, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
       aFirstDate = DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False)
     End If
-    ' aDateTo holds the first of the month and serves as the lower bound of the range.
+    ' The range runs from the first of the month to aShowDate.
     MeMonth = DaltetecHelper.GetDate(12, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
     MeYear = DaltetecHelper.GetDate(13, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-    aDateTo = CDate(DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False))
-    aDateTo = DaltetecHelper.GetDate(5, CDate(aDateTo), SysVar.G_SepDate, SysVar.G_SepTime, True)
+    aDateFrom = CDate(DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False))
+    aDateFrom = DaltetecHelper.GetDate(5, CDate(aDateFrom), SysVar.G_SepDate, SysVar.G_SepTime, True)
     aShowDate = DaltetecHelper.GetDate(5, CDate(aShowDate), SysVar.G_SepDate, SysVar.G_SepTime, True)
     '=============================================================================================
     AstrSelect = "Select T910_Nr,T910_Vorname,T910_Name,T910_Zuordnung"
@@ -426,7 +426,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'FLEX'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= ")"
     AstrSelect &= ", T945V_VHZ = (Select Sum(T945_Stunde) from "
@@ -434,7 +434,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'VHZ'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= " ) "
     AstrSelect &= ",T945V_UEB = (Select Sum(T945_Stunde) from "
@@ -442,7 +442,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'UEB'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= " ) "
     AstrSelect &= " from T910_Personalliste"

@@ -306,7 +306,7 @@ Partial Public Class ContentFormatter
         Dim logSql As Boolean = False
         Dim sqlex As Object
         Dim RetryCount = 0
-        Dim Executing As Boolean = False
+        Dim Finished As Boolean = False
 
         Dim myRandom As New Random
         Dim RandomWait As Integer = 0
@@ -384,7 +384,7 @@ Partial Public Class ContentFormatter
             ' Each pass runs the statement once. Deadlock errors 1204 and 1205 are retried after a
             ' random wait until RetryCount passes 5, so a statement runs at most 7 times before
             ' "Deadlock-Error" is returned. Any other error ends the loop at once.
-            Do Until Executing
+            Do Until Finished
                 Try
                     LocCmd.ExecuteNonQuery()
                     ' At log level 10 a SELECT runs twice: once without a result and once through
@@ -402,7 +402,7 @@ Partial Public Class ContentFormatter
                             End If
                         End If
                     End If
-                    Executing = True
+                    Finished = True
                 Catch ex As Exception
                     retcode = ""
                     'Important: DeadLock -> frequent updates/DELETE would cause a Deadlock in the Program (if the SAP-Programms are working in parallel .... 
@@ -421,7 +421,7 @@ Partial Public Class ContentFormatter
                         If sqlex.Number = 1204 Or sqlex.Number = 1205 Then
                             ' DeadLock
                             If RetryCount > 5 Then
-                                Executing = True
+                                Finished = True
                                 retcode = "Deadlock-Error"
                                 RaiseEvent OnLog(ex, "ErrDeadLock", ASender & vbCrLf & ex.Message & vbCrLf & ASql)
 
@@ -435,7 +435,7 @@ Partial Public Class ContentFormatter
 
                             End If
                         Else
-                            Executing = True
+                            Finished = True
                             retcode = "Error"
                             retcode &= " " & sqlex.Number.ToString & " " & sqlex.Message
 
@@ -447,7 +447,7 @@ Partial Public Class ContentFormatter
                     Else
                         retcode = "Error"
                         retcode &= " " & ex.Message
-                        Executing = True
+                        Finished = True
                         If LogShowError Then
                             RaiseEvent OnError(ASender & " SqlDirect", ex, ASql, "")
                         End If
