@@ -561,7 +561,7 @@ Partial Public Class ContentFormatter
   '*******************************************************************************************
   Public Shared Function TableList(ByVal AFullDB As Boolean, ByVal ATabName As String) As Collection
     Dim tableNames As Collection = New Collection
-    Dim tkey As Object = Nothing
+    Dim aDa As Object = Nothing
     Dim RetVal As DataSet
     Dim atable As DataTable = Nothing
     Dim Drow As DataRow = Nothing
@@ -578,7 +578,7 @@ Partial Public Class ContentFormatter
     End If
     '-- besser ist es, nicht jede Tabelle einzeln zu überprüfen
     AstrSql &= " order by table_name"
-    RetVal = GetDataSql("informschema", AstrSql, tkey)
+    RetVal = GetDataSql("informschema", AstrSql, aDa)
     If RetVal IsNot Nothing Then
       atable = RetVal.Tables("informschema")
       If atable IsNot Nothing Then

@@ -17,7 +17,7 @@ Partial Public Class ContentFormatter
         HReturn = ""
 
         Dim mySql As String
-        Dim myDB As Object = Nothing
+        Dim myDa As Object = Nothing
         Dim myDs As DataSet = Nothing
         Dim myDt As DataTable = Nothing
         Dim myRow As DataRow = Nothing
@@ -32,7 +32,7 @@ Partial Public Class ContentFormatter
         ' ----------------------------------------------------
         ' Daten von der SQL-Tabelle lesen
         ' ----------------------------------------------------
-        myDs = GetDataSql("SysTab", mySql, myDB, Nothing, "", Nothing)
+        myDs = GetDataSql("SysTab", mySql, myDa, Nothing, "", Nothing)
 
         ' ----------------------------------------------------
         ' Tabelle lesen
