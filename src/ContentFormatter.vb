@@ -306,7 +306,7 @@ Partial Public Class ContentFormatter
         Dim logSql As Boolean = False
         Dim sqlex As Object
         Dim RetryCount = 0
-        Dim Executing As Boolean = False
+        Dim Finished As Boolean = False
 
         Dim myRandom As New Random
         Dim RandomWait As Integer = 0
@@ -342,23 +342,23 @@ Partial Public Class ContentFormatter
             ' keywords are matched anywhere in the text, so a column name such as UPDATED_AT also
             ' counts.
             Select Case SysVar.G_LogSql
-                Case 0
+                Case SysVar.cLogSqlNone
                     'No Logging
-                Case 30
+                Case SysVar.cLogSqlWrite
                     If InStr(ASql.ToUpper, "INSERT") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "UPDATE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "DELETE") > 0 Then logSql = True
-                Case 10
+                Case SysVar.cLogSqlRead
                     If InStr(ASql.ToUpper, "SELECT") > 0 Then
                         logSql = True
                         retdaten = True
                     End If
-                Case 50
+                Case SysVar.cLogSqlRW
                     If InStr(ASql.ToUpper, "INSERT") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "UPDATE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "DELETE") > 0 Then logSql = True
                     If InStr(ASql.ToUpper, "SELECT") > 0 Then logSql = True
-                Case 100
+                Case SysVar.cLogSqlAll
                     logSql = True
             End Select
             ' Only the first 8 characters are checked, so a DROP that comes after a leading
@@ -384,7 +384,7 @@ Partial Public Class ContentFormatter
             ' Each pass runs the statement once. Deadlock errors 1204 and 1205 are retried after a
             ' random wait until RetryCount passes 5, so a statement runs at most 7 times before
             ' "Deadlock-Error" is returned. Any other error ends the loop at once.
-            Do Until Executing
+            Do Until Finished
                 Try
                     LocCmd.ExecuteNonQuery()
                     ' At log level 10 a SELECT runs twice: once without a result and once through
@@ -402,7 +402,7 @@ Partial Public Class ContentFormatter
                             End If
                         End If
                     End If
-                    Executing = True
+                    Finished = True
                 Catch ex As Exception
                     retcode = ""
                     'Important: DeadLock -> frequent updates/DELETE would cause a Deadlock in the Program (if the SAP-Programms are working in parallel .... 
@@ -421,7 +421,7 @@ Partial Public Class ContentFormatter
                         If sqlex.Number = 1204 Or sqlex.Number = 1205 Then
                             ' DeadLock
                             If RetryCount > 5 Then
-                                Executing = True
+                                Finished = True
                                 retcode = "Deadlock-Error"
                                 RaiseEvent OnLog(ex, "ErrDeadLock", ASender & vbCrLf & ex.Message & vbCrLf & ASql)
 
@@ -435,7 +435,7 @@ Partial Public Class ContentFormatter
 
                             End If
                         Else
-                            Executing = True
+                            Finished = True
                             retcode = "Error"
                             retcode &= " " & sqlex.Number.ToString & " " & sqlex.Message
 
@@ -447,7 +447,7 @@ Partial Public Class ContentFormatter
                     Else
                         retcode = "Error"
                         retcode &= " " & ex.Message
-                        Executing = True
+                        Finished = True
                         If LogShowError Then
                             RaiseEvent OnError(ASender & " SqlDirect", ex, ASql, "")
                         End If
@@ -491,27 +491,26 @@ Partial Public Class ContentFormatter
         Dim Ds As System.Data.DataSet
         Dim ASql As String
         Dim i As Integer
-        Dim LogCommand As String = ""
         Dim LogSql As Boolean = False
 
         ASql = GetSql("SELECT", AClTable, AClFields, AClValues, AClWhereField, AClWhereVal, AClWhereOpt, AClWhereLog, AClOrder)
 
         ' Levels 10, 20, 50 and 100 log the query, while 0 and 30 do not.
         Select Case SysVar.G_LogSql
-            Case 20
+            Case SysVar.cLogSqlParam
                 LogSql = True
-            Case 100
+            Case SysVar.cLogSqlAll
                 LogSql = True
         End Select
         Select Case SysVar.G_LogSql
-            Case 0
+            Case SysVar.cLogSqlNone
                 'No Logging
-            Case 30
-            Case 10
+            Case SysVar.cLogSqlWrite
+            Case SysVar.cLogSqlRead
                 LogSql = True
-            Case 50
+            Case SysVar.cLogSqlRW
                 LogSql = True
-            Case 100
+            Case SysVar.cLogSqlAll
                 LogSql = True
         End Select
 
@@ -521,11 +520,6 @@ Partial Public Class ContentFormatter
 
 
         Call CreateDataAdapterSql(CmdSql, ADa, ASql)
-
-        If Not AClFields Is Nothing Then
-            For i = 1 To AClFields.Count
-            Next
-        End If
 
         If Not AClWhereField Is Nothing Then
             For i = 1 To AClWhereField.Count

@@ -59,8 +59,7 @@ Public Class SystemConfig
     Public Shared G_MsgSuppress As MsgSuppress = MsgSuppress.NoSuppress
 
     Private Shared Function GetSystemVariable(AVarname As String) As String
-        Dim AValue As String = Environment.GetEnvironmentVariable(AVarname)
-        Return AValue
+        Return Environment.GetEnvironmentVariable(AVarname)
     End Function
 
     ' Umgebung setzen
@@ -611,7 +610,7 @@ Public Class SystemConfig
 
     ''' <summary>5 Woche nach DIN gem. Format date based on wikipedia</summary>
     Public Shared Sub SetWeekRule()
-        Dim AWeekRule As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ARet As DataSet
         Dim dt As DataTable
         Dim r As DataRow
@@ -621,7 +620,7 @@ Public Class SystemConfig
 
         ' Single quotes in the company number are doubled to keep the SQL literal intact.
         s_Select = "select ksmaster.dbo.ksfc_T900GetValue('" + Replace(G_Comp.Nr, "'", "''") + "','CALWEEKRULE')"
-        ARet = ContentFormatter.GetDataSql("T900", s_Select, AWeekRule, Nothing, "", Nothing)
+        ARet = ContentFormatter.GetDataSql("T900", s_Select, Da, Nothing, "", Nothing)
         If Not ARet Is Nothing Then
             dt = ARet.Tables("T900")
             If Not dt Is Nothing Then
@@ -664,7 +663,6 @@ Public Class SystemConfig
         Dim AppDir As DirectoryInfo
         Dim FileStr As FileStream
         Dim LogStr As StreamWriter
-        Dim ALastDatei As String
 
         lDate = DaltetecHelper.GetDate(2, SysVar.G_DATESTART, "_", "_", False)
         lDate = Replace(lDate, " ", "_")
@@ -672,7 +670,6 @@ Public Class SystemConfig
         ' gives "l_<date>\ErrLog_<date>.txt" with blanks replaced by "_".
         LogPath = SysVar.Gs_LOGPATH + "l_" + lDate
         LogDatei = LogPath + "\" + AMsgGrp + "_" + lDate + ".txt"
-        ALastDatei = ""
 
         'Wenn nicht vorhanden, create LogPath
         AppDir = New DirectoryInfo(LogPath)

@@ -20,12 +20,10 @@ Partial Public Class ContentFormatter
                                        ByVal AWithAI As Boolean) As Collection
     Dim i As Integer
     Dim Key As Collection = Nothing
-    Dim h As String
     Dim aLogtable As String = ATable
     Dim A As Object = Nothing
     Dim RetVal As DataSet = Nothing
     Dim t As DataTable = Nothing
-    Dim r As DataRow
     '---------------------------------------------------------------------------------------
     Dim tabcol As Collection
     Dim AstrSel As String
@@ -327,7 +325,6 @@ Partial Public Class ContentFormatter
   Private Shared Function GetTVW_AdminGl(ByVal ATyp As String, ByVal ADateBis As Object) As String
     Dim AstrSelect As String = ""
     Dim aDateFrom As String
-    Dim aDateTo As String
     Dim MeDate As Date
     Dim MeDateBis As Date
     Dim aShowDate As String
@@ -396,7 +393,6 @@ Partial Public Class ContentFormatter
     Dim MeDate As Date
     Dim AstrSelect As String = ""
     Dim aDateFrom As String
-    Dim aDateTo As String
     Dim MeMonth As String
     Dim MeYear As String
     Dim aShowDate As String
@@ -417,11 +413,11 @@ Partial Public Class ContentFormatter
       MeMonth = DaltetecHelper.GetDate(12, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
       aFirstDate = DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False)
     End If
-    ' aDateTo holds the first of the month and serves as the lower bound of the range.
+    ' The range runs from the first of the month to aShowDate.
     MeMonth = DaltetecHelper.GetDate(12, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
     MeYear = DaltetecHelper.GetDate(13, aFirstDate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-    aDateTo = CDate(DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False))
-    aDateTo = DaltetecHelper.GetDate(5, CDate(aDateTo), SysVar.G_SepDate, SysVar.G_SepTime, True)
+    aDateFrom = CDate(DaltetecHelper.SetDate("01", MeYear, MeMonth, SysVar.G_SepDate, SysVar.G_SepTime, False))
+    aDateFrom = DaltetecHelper.GetDate(5, CDate(aDateFrom), SysVar.G_SepDate, SysVar.G_SepTime, True)
     aShowDate = DaltetecHelper.GetDate(5, CDate(aShowDate), SysVar.G_SepDate, SysVar.G_SepTime, True)
     '=============================================================================================
     AstrSelect = "Select T910_Nr,T910_Vorname,T910_Name,T910_Zuordnung"
@@ -430,7 +426,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'FLEX'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= ")"
     AstrSelect &= ", T945V_VHZ = (Select Sum(T945_Stunde) from "
@@ -438,7 +434,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'VHZ'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= " ) "
     AstrSelect &= ",T945V_UEB = (Select Sum(T945_Stunde) from "
@@ -446,7 +442,7 @@ Partial Public Class ContentFormatter
     AstrSelect &= " where T945_persnr = T910_nr "
     AstrSelect &= " and T945_LAKonto = 'UEB'"
     AstrSelect &= " and T945_Inaktiv = 0"
-    AstrSelect &= " and T945_Datum >= '" & aDateTo & "'"
+    AstrSelect &= " and T945_Datum >= '" & aDateFrom & "'"
     AstrSelect &= " and T945_Datum <= '" & aShowDate & "'"
     AstrSelect &= " ) "
     AstrSelect &= " from T910_Personalliste"
@@ -530,7 +526,6 @@ Partial Public Class ContentFormatter
   '                    True=exists
   '*****************************************************************************************
   Public Shared Function TableExists(ByRef ATableName As Object) As Boolean
-    Dim aName As String = "sysobjects"
     Dim A As Object = Nothing
     Dim aText As String
     '------------------------------------------------------------------------------------
@@ -565,8 +560,8 @@ Partial Public Class ContentFormatter
   '   TableList:
   '*******************************************************************************************
   Public Shared Function TableList(ByVal AFullDB As Boolean, ByVal ATabName As String) As Collection
-    Dim colora As Collection = New Collection
-    Dim tkey As Object = Nothing
+    Dim tableNames As Collection = New Collection
+    Dim aDa As Object = Nothing
     Dim RetVal As DataSet
     Dim atable As DataTable = Nothing
     Dim Drow As DataRow = Nothing
@@ -574,7 +569,7 @@ Partial Public Class ContentFormatter
     Dim i, j As Integer
     Dim aTabBez As String
     '----------------------------------------------------------------------------------------------
-    colora.Clear()
+    tableNames.Clear()
     Dim f As Collection = GetWhiteTables()
     Dim AstrSql = "Select table_name from information_schema.tables"
     If ATabName.Length > 0 And Not AFullDB Then
@@ -583,7 +578,7 @@ Partial Public Class ContentFormatter
     End If
     '-- besser ist es, nicht jede Tabelle einzeln zu überprüfen
     AstrSql &= " order by table_name"
-    RetVal = GetDataSql("informschema", AstrSql, tkey)
+    RetVal = GetDataSql("informschema", AstrSql, aDa)
     If RetVal IsNot Nothing Then
       atable = RetVal.Tables("informschema")
       If atable IsNot Nothing Then
@@ -611,7 +606,7 @@ Partial Public Class ContentFormatter
           End If
           '-------------------------------------------------------------
           If aWrite Then
-            colora.Add(Drow("table_name"))
+            tableNames.Add(Drow("table_name"))
           End If
         Next
         atable.Dispose()
@@ -620,7 +615,7 @@ Partial Public Class ContentFormatter
       RetVal.Dispose()
       RetVal = Nothing
     End If
-    Return colora
+    Return tableNames
   End Function
 
 #End Region

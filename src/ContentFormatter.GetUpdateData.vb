@@ -230,10 +230,7 @@ Partial Public Class ContentFormatter
 
          GetParamByView(AViewType, ASortType, AWhereType, ClTabs, ClWhereField, ClOrder)
          ''' Liest die Daten aus der Datenbank
-         Dim DS As DataSet = GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, ClWhereField, AClWhereVal, AClWhereOpt, Nothing, ClOrder)
-
-
-         Return DS
+         Return GetDataCSql(AViewType, ADa, ClTabs, Nothing, Nothing, ClWhereField, AClWhereVal, AClWhereOpt, Nothing, ClOrder)
       End Function
       ''' <summary>
       ''' Updated alle veränderten Datenzeilen
@@ -282,9 +279,7 @@ Partial Public Class ContentFormatter
             Fehler = ex.Message
 
             If TypeOf ex Is SqlClient.SqlException Then
-               Dim sqlex As System.Data.SqlClient.SqlException
-               sqlex = DirectCast(ex, SqlException)
-               Fehler = sqlex.Number.ToString & ", " & ex.Message
+               Fehler = DirectCast(ex, SqlException).Number.ToString & ", " & ex.Message
             End If
             If TypeOf ex Is AdsException Then Fehler = DirectCast(ex, AdsException).Number.ToString & ", " & ex.Message
 
