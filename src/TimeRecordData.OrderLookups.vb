@@ -188,18 +188,18 @@ Partial Public Class TimeRecordData
     Public Shared Function TA18GetTable(ByVal ATA18Nr As String, ByRef ASqlCmd As System.Data.IDbCommand) As DataTable
         Dim tbl_TA18_Verfahren As DataTable = Nothing
 
-        Dim xErrMsg As String
-        Dim oErrMsg As Object = Nothing
+        Dim sSql As String
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim sTbl As String = "TA18_Verfahren"
 
-        xErrMsg = "Select * from " & sTbl
-        xErrMsg += " where "
-        xErrMsg += " TA18_FirmaNr " & "='" & SystemConfig.G_Comp.Nr & "'"
-        xErrMsg += " and TA18_Nr = " & "'" & QuoteSqlText(ATA18Nr) & "'"
+        sSql = "Select * from " & sTbl
+        sSql += " where "
+        sSql += " TA18_FirmaNr " & "='" & SystemConfig.G_Comp.Nr & "'"
+        sSql += " and TA18_Nr = " & "'" & QuoteSqlText(ATA18Nr) & "'"
 
 
-        ds = ContentFormatter.GetDataSql(sTbl, xErrMsg, oErrMsg, ASqlCmd, "", Nothing)
+        ds = ContentFormatter.GetDataSql(sTbl, sSql, oDA, ASqlCmd, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA18_Verfahren = ds.Tables(sTbl)
         End If
@@ -212,16 +212,16 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA20Get(ByVal AArtikelNr As String, Optional ByRef ADA As Object = Nothing) As DataRow
         Dim row_TA20_Artikel As DataRow = Nothing
-        Dim xErrMsg As String
+        Dim sSql As String
         Dim ds As DataSet = Nothing
         Dim tbl_TA20_Artikel As DataTable = Nothing
         Dim oRow As DataRow = Nothing
 
-        xErrMsg = "Select * from TA20_Artikel where "
-        xErrMsg += " TA20_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
-        xErrMsg += " TA20_Nr = " & "'" & QuoteSqlText(AArtikelNr) & "'"
+        sSql = "Select * from TA20_Artikel where "
+        sSql += " TA20_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
+        sSql += " TA20_Nr = " & "'" & QuoteSqlText(AArtikelNr) & "'"
 
-        ds = ContentFormatter.GetDataSql("TA20_Artikel", xErrMsg, ADA, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA20_Artikel", sSql, ADA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA20_Artikel = ds.Tables("TA20_Artikel")
             If Not tbl_TA20_Artikel Is Nothing Then
@@ -290,16 +290,16 @@ Partial Public Class TimeRecordData
     Public Shared Function TA21Get(ByRef ANr As String) As DataRow
         Dim row_TA21_AuArt As DataRow = Nothing
 
-        Dim xErrMsg As String
-        Dim oErrMsg As Object = Nothing
+        Dim sSql As String
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA21_AuArt As DataTable = Nothing
 
-        xErrMsg = "Select * from TA21_AuArt where "
-        xErrMsg += " TA21_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
-        xErrMsg += " TA21_Nr = " & "'" & QuoteSqlText(ANr) & "'"
+        sSql = "Select * from TA21_AuArt where "
+        sSql += " TA21_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
+        sSql += " TA21_Nr = " & "'" & QuoteSqlText(ANr) & "'"
 
-        ds = ContentFormatter.GetDataSql("TA21_AuArt", xErrMsg, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA21_AuArt", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA21_AuArt = ds.Tables("TA21_AuArt")
             If Not tbl_TA21_AuArt Is Nothing Then
@@ -318,7 +318,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA21GetZ(ByVal AAuArt As String, ByVal AEntlForm As String) As String
         Dim ret As String = ""
-        Dim oErrMsg As Object = Nothing
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA21_AuArt As DataTable = Nothing
         Dim row_TA21_AuArt As DataRow = Nothing
@@ -377,16 +377,16 @@ Partial Public Class TimeRecordData
     Public Shared Function TA22Get(ByRef ANr As String) As DataRow
         Dim row_TA22_AuRueck As DataRow = Nothing
 
-        Dim xErrMsg As String
-        Dim oErrMsg As Object = Nothing
+        Dim sSql As String
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA22__AuRueck As DataTable = Nothing
 
-        xErrMsg = "Select * from TA22_AuRueck where "
-        xErrMsg += " TA22_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
-        xErrMsg += " TA22_Nr = " & "'" & QuoteSqlText(ANr) & "'"
+        sSql = "Select * from TA22_AuRueck where "
+        sSql += " TA22_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' and "
+        sSql += " TA22_Nr = " & "'" & QuoteSqlText(ANr) & "'"
 
-        ds = ContentFormatter.GetDataSql("TA22_AuRueck", xErrMsg, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA22_AuRueck", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA22__AuRueck = ds.Tables("TA22_AuRueck")
             If Not tbl_TA22__AuRueck Is Nothing Then
@@ -404,19 +404,19 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA25Get(ByVal AAuTyp As String, ByVal AEntlForm As String) As String
         Dim ret As String = ""
-        Dim xErrMsg As String
-        Dim oErrMsg As Object = Nothing
+        Dim sSql As String
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA25_Zeitartermittlung As DataTable = Nothing
         Dim row_TA25_Zeitartermittlung As DataRow = Nothing
         Dim x As String = ""
 
-        xErrMsg = "Select * from TA25_Zeitartermittlung where "
-        xErrMsg += " TA25_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "'"
-        xErrMsg += " and TA25_AuArt = " & "'" & QuoteSqlText(AAuTyp) & "'"
-        xErrMsg += " and TA25_EntlForm = " & "'" & QuoteSqlText(AEntlForm) & "'"
+        sSql = "Select * from TA25_Zeitartermittlung where "
+        sSql += " TA25_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "'"
+        sSql += " and TA25_AuArt = " & "'" & QuoteSqlText(AAuTyp) & "'"
+        sSql += " and TA25_EntlForm = " & "'" & QuoteSqlText(AEntlForm) & "'"
 
-        ds = ContentFormatter.GetDataSql("TA25_Zeitartermittlung", xErrMsg, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA25_Zeitartermittlung", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA25_Zeitartermittlung = ds.Tables("TA25_Zeitartermittlung")
             If Not tbl_TA25_Zeitartermittlung Is Nothing Then
@@ -437,17 +437,17 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA27GetBez(ByVal AZusArt As String) As String
         Dim bez As String = ""
-        Dim xErrMsg As String
-        Dim oErrMsg As Object = Nothing
+        Dim sSql As String
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA27_Zuschlaege As DataTable = Nothing
         Dim row_TA27_Zuschlaege As DataRow = Nothing
 
-        xErrMsg = "Select * from TA27_Zuschlaege where "
-        xErrMsg += " TA27_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "'"
-        xErrMsg += " and TA27_Nr = " & "'" & QuoteSqlText(AZusArt) & "'"
+        sSql = "Select * from TA27_Zuschlaege where "
+        sSql += " TA27_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "'"
+        sSql += " and TA27_Nr = " & "'" & QuoteSqlText(AZusArt) & "'"
 
-        ds = ContentFormatter.GetDataSql("TA27_Zuschlaege", xErrMsg, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA27_Zuschlaege", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA27_Zuschlaege = ds.Tables("TA27_Zuschlaege")
             If Not tbl_TA27_Zuschlaege Is Nothing Then
@@ -466,7 +466,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA28GetBez(ByVal AAusGrund As String) As String
         Dim ret As String = ""
-        Dim oErrMsg As Object = Nothing
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA28_AusGrund As DataTable = Nothing
         Dim row_TA28_AusGrund As DataRow
@@ -477,7 +477,7 @@ Partial Public Class TimeRecordData
         sSql += " where TA28_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' "
         sSql += " and TA28_NR = " & "'" & QuoteSqlText(AAusGrund) & "' "
 
-        ds = ContentFormatter.GetDataSql("TA28_AusGrund", sSql, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA28_AusGrund", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA28_AusGrund = ds.Tables("TA28_AusGrund")
             If Not tbl_TA28_AusGrund Is Nothing Then
@@ -496,7 +496,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA29GetZeitart(ByVal ATA29Nr As String) As String
         Dim ret As String = ""
-        Dim oErrMsg As Object = Nothing
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tbl_TA29_Taetigkeit As DataTable = Nothing
         Dim row_TA29_Taetigkeit As DataRow
@@ -507,7 +507,7 @@ Partial Public Class TimeRecordData
         sSql += " where TA29_FirmaNr = " & "'" & SystemConfig.G_Comp.Nr & "' "
         sSql += " and TA29_NR = " & "'" & QuoteSqlText(ATA29Nr) & "' "
 
-        ds = ContentFormatter.GetDataSql("TA29_Taetigkeit", sSql, oErrMsg, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA29_Taetigkeit", sSql, oDA, Nothing, "", Nothing)
         If Not ds Is Nothing Then
             tbl_TA29_Taetigkeit = ds.Tables("TA29_Taetigkeit")
             If Not tbl_TA29_Taetigkeit Is Nothing Then
@@ -609,7 +609,7 @@ Partial Public Class TimeRecordData
     Public Shared Function TA40GetTage(ByVal ADate As [DateTime], ByVal APersNr As System.Int64) As Collection
         Dim ret As Collection = Nothing
 
-        Dim oErrMsg As Object = Nothing
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tblT940 As DataTable = Nothing
         Dim sSql As String = ""
@@ -622,7 +622,7 @@ Partial Public Class TimeRecordData
         sSql += "TA40_datum = '" & sDatum & "' and "
         sSql += " TA40_Nr = " & APersNr.ToString & ""
 
-        If GetSqlRef("TA40_Planung_01", sSql, ds, oErrMsg, Nothing) Then
+        If GetSqlRef("TA40_Planung_01", sSql, ds, oDA, Nothing) Then
             tblT940 = ds.Tables("TA40_Planung_01")
             If tblT940.Rows.Count > 0 Then
                 ret = New Collection
@@ -640,7 +640,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function TA40GetTag(ByVal ADate As [DateTime], ByVal APersNr As System.Int64, ByVal AMaschNr As String, ByVal ASchicht As String) As DataRow
         Dim Row As DataRow = Nothing
-        Dim oErrMsg As Object = Nothing
+        Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tblT952 As DataTable = Nothing
         Dim sSql As String = ""
@@ -658,7 +658,7 @@ Partial Public Class TimeRecordData
             sSql += " and TA40_ArbMasch = '" & QuoteSqlText(AMaschNr) & "' "
         End If
         sSql += " order by TA40_Datum,TA40_Schicht"
-        If GetSqlRef("TA40_Planung_01", sSql, ds, oErrMsg, Nothing) Then
+        If GetSqlRef("TA40_Planung_01", sSql, ds, oDA, Nothing) Then
             tblT952 = ds.Tables("TA40_Planung_01")
             If tblT952.Rows.Count > 0 Then
                 Row = tblT952.Rows(0)
