@@ -540,17 +540,17 @@ Partial Public Class TimeRecordData
                             ByRef Axmld_S903 As XmlDocument) As Boolean
         TA50_Update_Zus = True
         Dim sSql As String
-        Dim sMsg As String = ""
+        Dim sNow As String = ""
         Dim sDatumTS As String
         Dim bDel As Boolean = False
 
         sDatumTS = DaltetecHelper.GetDate(3, ADateTS, G_SepDate, G_SepTime, True)
-        sMsg = DaltetecHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
+        sNow = DaltetecHelper.GetDate(3, Now, G_SepDate, G_SepTime, True)
 
         sSql = "Update  TA50_FAErfassung Set "
         sSql = sSql & " TA50_ZusArt = ?"
         sSql = sSql & " ,TA50_Zuschlag =" & Replace(ASollZus, ",", ".").ToString
-        sSql = sSql & " ,TA50_Aenderung = '" & sMsg & "'"
+        sSql = sSql & " ,TA50_Aenderung = '" & sNow & "'"
         sSql = sSql & " ,TA50_User = '" & Gs_User & "'"
         sSql = sSql & " where "
         sSql = sSql & "TA50_FirmaNR = '" & SystemConfig.G_Comp.Nr & "'"

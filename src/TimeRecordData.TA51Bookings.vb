@@ -461,7 +461,7 @@ Partial Public Class TimeRecordData
    End Sub
    Public Shared Function TA51GetRueckNrSammel(ByRef ASqlCmd As IDbCommand, Optional ByVal ARuecknr As String = "") As String
       Dim Sqlx As String
-      Dim ErrId As Object = Nothing
+      Dim lDA As Object = Nothing
       Dim DsRef As DataSet = Nothing
       Dim DtTmp As DataTable = Nothing
       Dim RowTmp As DataRow = Nothing
@@ -497,7 +497,7 @@ Partial Public Class TimeRecordData
 
          ' The lookup runs on the caller's command. A failed query, a missing table or no matching
          ' row all fall through to counter 1.
-         If GetSqlRef("TA51_FAB1", Sqlx, DsRef, ErrId, ASqlCmd) Then
+         If GetSqlRef("TA51_FAB1", Sqlx, DsRef, lDA, ASqlCmd) Then
             If Not DsRef Is Nothing Then
                DtTmp = DsRef.Tables("TA51_FAB1")
                If Not DtTmp Is Nothing Then

@@ -155,7 +155,7 @@ Partial Public Class TimeRecordData
 		Dim TabX As DataTable
 		Dim RowX As DataRow
 		Dim PersCheck As Long = 0
-		Dim TA11Row As DataRow = Nothing
+		Dim T951Row As DataRow = Nothing
 
 		' Draws the next TA55_REFID value from kspr_Getcounter on its own command, not on ASqlCmd.
 		' If the call returns no row, the record is written with RefId 0.
@@ -185,8 +185,8 @@ Partial Public Class TimeRecordData
 
 		' The day id comes from the T951_TagId of the row T951LastSa finds for the person at the
 		' start time. Without such a row it falls back to the start timestamp.
-		If T951LastSa(APersNr, AAnfangTS, TA11Row, ktBuchung.CostCenter, ASqlCmd) Then
-			TsBuchung = DaltetecHelper.GetDate(5, TA11Row.Item("T951_TagId"), SysVar.G_SepDate, SysVar.G_SepTime, True)
+		If T951LastSa(APersNr, AAnfangTS, T951Row, ktBuchung.CostCenter, ASqlCmd) Then
+			TsBuchung = DaltetecHelper.GetDate(5, T951Row.Item("T951_TagId"), SysVar.G_SepDate, SysVar.G_SepTime, True)
 		Else
 			TsBuchung = DaltetecHelper.GetDate(5, TsAnfang, SysVar.G_SepDate, SysVar.G_SepTime, True)
 		End If
@@ -256,7 +256,7 @@ Partial Public Class TimeRecordData
 
 		Dim CLV_Create As New CollectionVars("")
 		Dim TsAnfang As Date
-		Dim TsEnde As Date
+		Dim TsBuchung As Date
 		Dim xrefid As Long = 0
 		Dim XMLTA55 As String
 		Dim XMLTA55_SAVE As String
@@ -267,7 +267,7 @@ Partial Public Class TimeRecordData
 		Dim SqlCmdd As Object = Nothing
 		Dim TabX As DataTable
 		Dim RowX As DataRow
-		Dim TA11Row As DataRow = Nothing
+		Dim T951Row As DataRow = Nothing
 
 
 		sqlText = "declare @cnt bigint"
@@ -293,17 +293,16 @@ Partial Public Class TimeRecordData
 
 		TsAnfang = DaltetecHelper.GetDate(3, ADate, SysVar.G_SepDate, SysVar.G_SepTime, True)
 
-		' TsEnde holds the day id here, not an end time.
-		If T951LastSa(APersNr, ADate, TA11Row, ktBuchung.CostCenter, ASqlCmd) Then
-			TsEnde = DaltetecHelper.GetDate(5, TA11Row.Item("T951_TagId"), SysVar.G_SepDate, SysVar.G_SepTime, True)
+		If T951LastSa(APersNr, ADate, T951Row, ktBuchung.CostCenter, ASqlCmd) Then
+			TsBuchung = DaltetecHelper.GetDate(5, T951Row.Item("T951_TagId"), SysVar.G_SepDate, SysVar.G_SepTime, True)
 		Else
-			TsEnde = DaltetecHelper.GetDate(5, TsAnfang, SysVar.G_SepDate, SysVar.G_SepTime, True)
+			TsBuchung = DaltetecHelper.GetDate(5, TsAnfang, SysVar.G_SepDate, SysVar.G_SepTime, True)
 		End If
 
 
 		CLV_Create.Put(SystemConfig.G_Comp.Nr, "TA55_FirmaNR")
 		CLV_Create.Put(TsAnfang, "TA55_DatumTS")
-		CLV_Create.Put(TsEnde, "TA55_TagId")
+		CLV_Create.Put(TsBuchung, "TA55_TagId")
 		CLV_Create.Put(AFANr, "TA55_FA_Nr")
 		CLV_Create.Put(AFAAgNr, "TA55_FA_AgNr")
 		CLV_Create.Put(AFASort, "TA55_FA_Sort")

@@ -16,7 +16,7 @@ Partial Public Class TimeRecordData
                                           ByRef Axml_S903 As XmlDocument, ByRef ASql_Cmd As IDbCommand)
 
 
-        Dim Axml_Dest As Object = Nothing ' Für GetDataSQL
+        Dim ts_DA As Object = Nothing ' Für GetDataSQL
 
         Dim ts_DS_S As DataSet
         Dim ts_DT_S As DataTable
@@ -36,7 +36,7 @@ Partial Public Class TimeRecordData
         ts_SQL += " and TA50_BelegNr = '" & TA06SqlText(ABelegNr) & "'"
         ts_SQL += " order by TA50_DatumTS"
         Dim ts_MName As String = "TA50_FAErfassung"
-        ts_DS_S = ContentFormatter.GetDataSql(ts_MName, ts_SQL, Axml_Dest, Nothing, "", Nothing)
+        ts_DS_S = ContentFormatter.GetDataSql(ts_MName, ts_SQL, ts_DA, Nothing, "", Nothing)
 
         If Not ts_DS_S Is Nothing Then
 
