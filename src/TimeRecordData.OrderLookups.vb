@@ -611,7 +611,7 @@ Partial Public Class TimeRecordData
 
         Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
-        Dim tblT940 As DataTable = Nothing
+        Dim tblTA40 As DataTable = Nothing
         Dim sSql As String = ""
         Dim sDatum As String = ""
         Dim i As Integer
@@ -623,12 +623,12 @@ Partial Public Class TimeRecordData
         sSql += " TA40_Nr = " & APersNr.ToString & ""
 
         If GetSqlRef("TA40_Planung_01", sSql, ds, oDA, Nothing) Then
-            tblT940 = ds.Tables("TA40_Planung_01")
-            If tblT940.Rows.Count > 0 Then
+            tblTA40 = ds.Tables("TA40_Planung_01")
+            If tblTA40.Rows.Count > 0 Then
                 ret = New Collection
             End If
-            For i = 0 To tblT940.Rows.Count - 1
-                ret.Add(tblT940.Rows(i))
+            For i = 0 To tblTA40.Rows.Count - 1
+                ret.Add(tblTA40.Rows(i))
             Next
         End If
 
@@ -642,7 +642,7 @@ Partial Public Class TimeRecordData
         Dim Row As DataRow = Nothing
         Dim oDA As Object = Nothing
         Dim ds As DataSet = Nothing
-        Dim tblT952 As DataTable = Nothing
+        Dim tblTA40 As DataTable = Nothing
         Dim sSql As String = ""
         Dim sDatum As String = ""
 
@@ -659,9 +659,9 @@ Partial Public Class TimeRecordData
         End If
         sSql += " order by TA40_Datum,TA40_Schicht"
         If GetSqlRef("TA40_Planung_01", sSql, ds, oDA, Nothing) Then
-            tblT952 = ds.Tables("TA40_Planung_01")
-            If tblT952.Rows.Count > 0 Then
-                Row = tblT952.Rows(0)
+            tblTA40 = ds.Tables("TA40_Planung_01")
+            If tblTA40.Rows.Count > 0 Then
+                Row = tblTA40.Rows(0)
             End If
         End If
         Return Row
