@@ -327,8 +327,8 @@ Partial Public Class TimeRecordData
         Dim RetBln As Boolean = False
         Dim SqlCmd As Object = Nothing
         Dim DsSql As DataSet = Nothing
-        Dim T250 As DataTable = Nothing
-        Dim RowT250 As DataRow = Nothing
+        Dim TableT940 As DataTable = Nothing
+        Dim RowT940 As DataRow = Nothing
         Try
             Dim ATag, PTag As String
             ATag = DaltetecHelper.GetDate(5, ATagId, SysVar.G_SepDate, SysVar.G_SepTime, True)
@@ -351,11 +351,11 @@ Partial Public Class TimeRecordData
         End Try
         Try
             If Not DsSql Is Nothing Then
-                T250 = DsSql.Tables("T940_Kalender")
-                If Not T250 Is Nothing Then
-                    If T250.Rows.Count > 0 Then
-                        RowT250 = T250.Rows(0)
-                        If RowT250("cnt") > 0 Then
+                TableT940 = DsSql.Tables("T940_Kalender")
+                If Not TableT940 Is Nothing Then
+                    If TableT940.Rows.Count > 0 Then
+                        RowT940 = TableT940.Rows(0)
+                        If RowT940("cnt") > 0 Then
                             RetBln = True
                         End If
                     End If
@@ -365,8 +365,8 @@ Partial Public Class TimeRecordData
         Catch ex As Exception
             RaiseEvent OnErrorMsg("TimeRecordData.T940PruefStatusFehler", ex, "TimeRecordData.T940PruefStatusFehler", "", "", "", Nothing)
         End Try
-        If Not T250 Is Nothing Then
-            T250.Dispose()
+        If Not TableT940 Is Nothing Then
+            TableT940.Dispose()
         End If
         If Not DsSql Is Nothing Then
             DsSql.Dispose()
