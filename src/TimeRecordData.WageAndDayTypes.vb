@@ -9,7 +9,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function S998Read(ByRef ATerminal As String) As DataRow
         S998Read = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet
         Dim dt As DataTable
         Dim sql As String
@@ -19,7 +19,7 @@ Partial Public Class TimeRecordData
         sql = sql & " where S998_FirmaNr ='" & SystemConfig.G_Comp.Nr & "' "
         sql = sql & " and S998_Nr = '" & Replace(ATerminal, "'", "''") & "' "
 
-        ds = ContentFormatter.GetDataSql("S998_ConfigTerm", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("S998_ConfigTerm", sql, da, Nothing, "", Nothing)
 
         If Not (ds Is Nothing) Then
             dt = ds.Tables("S998_ConfigTerm")
@@ -71,7 +71,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function T914Get(ByRef ALohnart As String) As WageTypeRecord
         T914Get = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -81,7 +81,7 @@ Partial Public Class TimeRecordData
         sql = sql & " T914_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         sql = sql & " T914_Nr = '" & Replace(ALohnart, "'", "''") & "'"
 
-        ds = ContentFormatter.GetDataSql("T914_Lohnarten", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T914_Lohnarten", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T914_Lohnarten")
             If Not (dt Is Nothing) Then
@@ -116,7 +116,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T915FindLohnart(ByRef AZeitart As String, ByRef AArg As String, Optional ByRef ALaZa As String = "") As WageTypeRecord
         T915FindLohnart = Nothing
         Dim LA As String = ""
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -127,7 +127,7 @@ Partial Public Class TimeRecordData
         sql = sql & " T915_Zeitart = '" & Replace(AZeitart, "'", "''") & "'"
         sql = sql & " and T915_Arg = '" & Replace(AArg, "'", "''") & "'"
 
-        ds = ContentFormatter.GetDataSql("T915_LAErmittlung", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T915_LAErmittlung", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T915_LAErmittlung")
             If Not (dt Is Nothing) Then
@@ -156,7 +156,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function T917Get(ByRef ATagesTyp As String) As DataRow
         T917Get = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -170,7 +170,7 @@ Partial Public Class TimeRecordData
         ' lies in the future.
         sql = sql & " order by T917_GueltigAb DESC "
 
-        ds = ContentFormatter.GetDataSql("T917_Tagestyp", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T917_Tagestyp", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T917_Tagestyp")
             If Not (dt Is Nothing) Then
@@ -201,7 +201,7 @@ Partial Public Class TimeRecordData
         Dim col As Collection = Nothing
         Dim tmp As New SpecialTimeRule
         Dim dr As DataRow = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable
         Dim sql As String = ""
@@ -220,7 +220,7 @@ Partial Public Class TimeRecordData
 
         ' The dataset table is named T918_Tagestypen although the query reads T944, and the next
         ' line looks it up under that same name. Both names must stay equal.
-        If GetSqlRef("T918_Tagestypen", sql, ds, Params, Nothing) Then
+        If GetSqlRef("T918_Tagestypen", sql, ds, da, Nothing) Then
             dt = ds.Tables("T918_Tagestypen")
             ' col is created only when rows exist, so an empty result comes back as Nothing and
             ' lets T918Get fall back to T918GetTypen.
@@ -276,7 +276,7 @@ Partial Public Class TimeRecordData
         Dim col As New Collection
         Dim tmp As New SpecialTimeRule
         Dim dr As DataRow = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable
         Dim sql As String = ""
@@ -293,7 +293,7 @@ Partial Public Class TimeRecordData
 
         DatumVon = DaltetecHelper.GetDate(5, AGueltigAb, SysVar.G_SepDate, SysVar.G_SepTime, True)
 
-        If GetSqlRef("T918_Tagestypen", sql, ds, Params, Nothing) Then
+        If GetSqlRef("T918_Tagestypen", sql, ds, da, Nothing) Then
             dt = ds.Tables("T918_Tagestypen")
             For i = 0 To dt.Rows.Count - 1
                 dr = dt.Rows(i)
@@ -353,7 +353,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function T928KstZulageLA(APersNr As Long, AKst As String, AZeitart As String) As WageTypeRecord
         T928KstZulageLA = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -368,7 +368,7 @@ Partial Public Class TimeRecordData
         sql = sql & " and T928_Zeitart = '" & Replace(AZeitart, "'", "''") & "'"
 
 
-        ds = ContentFormatter.GetDataSql("T928_KstZulagen", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T928_KstZulagen", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T928_KstZulagen")
             If Not (dt Is Nothing) Then
@@ -387,7 +387,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function T930Read(AKst As String, AAbDatum As Date) As DataRow
         T930Read = Nothing
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -404,7 +404,7 @@ Partial Public Class TimeRecordData
         sql = sql & " And ((T930_AbDat) <= '" & DatumVon & "')) "
         sql = sql & " ORDER BY T930_AbDat DESC"
 
-        ds = ContentFormatter.GetDataSql("T930_PraStamGauss", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T930_PraStamGauss", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T930_PraStamGauss")
             If Not (dt Is Nothing) Then
@@ -419,7 +419,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T939CheckBuchung(ByRef APersNr As Long, ByRef ADate As Date) As Boolean
         T939CheckBuchung = False
 
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -434,7 +434,7 @@ Partial Public Class TimeRecordData
         sql = sql & " and T939_PersNr = " & APersNr.ToString
         sql = sql & " and T939_Datum = '" & DatVon & "' "
 
-        ds = ContentFormatter.GetDataSql("T939_PauseDyn", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T939_PauseDyn", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T939_PauseDyn")
 
@@ -449,7 +449,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function T940_CheckKalender(ByRef ATableView As String, ByRef ANr As Long, ByRef AYear As String) As Boolean
         Dim sql As String = ""
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow
@@ -484,7 +484,7 @@ Partial Public Class TimeRecordData
         sql = sql & ft & "_Datum >= '" & datvon & "' and "
         sql = sql & ft & "_Datum <= '" & datbis & "'"
 
-        ds = ContentFormatter.GetDataSql(tbl, sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql(tbl, sql, da, Nothing, "", Nothing)
         If ds Is Nothing Then
             ReturnValue = False
         Else
@@ -509,7 +509,7 @@ Partial Public Class TimeRecordData
     ''' <param name="ABis">Datum bis</param>
     Public Shared Function T940GetAT(ByRef APersNr As Long, ByRef AVon As Date, ByRef ABis As Date) As Integer
         T940GetAT = 0
-        Dim Params As Object = Nothing
+        Dim da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -541,7 +541,7 @@ Partial Public Class TimeRecordData
         sql = sql & " and T940_TagKn < 6"
 
         ' The result is 0 when nothing matches or no dataset comes back.
-        ds = ContentFormatter.GetDataSql("T940_Kalender", sql, Params, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T940_Kalender", sql, da, Nothing, "", Nothing)
         If Not (ds Is Nothing) Then
             dt = ds.Tables("T940_Kalender")
             If Not (dt Is Nothing) Then
