@@ -30,7 +30,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Sub T939SetDay(ByVal ADate As Date, ByVal APersNr As Long, ByRef ASqlCmd As Object)
 
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT939 As DataTable = Nothing
         Dim RowT939 As DataRow = Nothing
@@ -69,7 +69,7 @@ Partial Public Class TimeRecordData
         ' sequence. Changing this sort changes which row ends a pause.
         Sql = Sql & " order by ts"
 
-        DsSql = ContentFormatter.GetDataSql("T939_PauseDyn", Sql, SqlCmd, ASqlCmd, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T939_PauseDyn", Sql, Da, ASqlCmd, "", Nothing)
         If Not DsSql Is Nothing Then
             TableT939 = DsSql.Tables("T939_PauseDyn")
             ' A result without the expected table ends processing before the loop.
@@ -171,7 +171,7 @@ Partial Public Class TimeRecordData
 
         ' Returns the first calendar row for the company, date and employee, or Nothing.
         Dim RetRow As DataRow = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT940 As DataTable = Nothing
         Dim Sql As String = ""
@@ -181,7 +181,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & "T940_datum = '" & Datum & "' and "
         Sql = Sql & " T940_Nr = " & APersNr.ToString & ""
 
-        If GetSqlRef("T940_Kalender", Sql, DsSql, SqlCmd, Nothing) Then
+        If GetSqlRef("T940_Kalender", Sql, DsSql, Da, Nothing) Then
             TableT940 = DsSql.Tables("T940_Kalender")
             If TableT940.Rows.Count > 0 Then
                 RetRow = TableT940.Rows(0)
@@ -197,7 +197,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T940GetTage(ByVal ASrc As String, ByVal APersNr As Long, ByVal ADateVon As Date, ByVal ADateBis As Date) As DataTable
 
         Dim RetTable As DataTable = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim Sql As String = ""
         Dim TabName As String
@@ -222,7 +222,7 @@ Partial Public Class TimeRecordData
         ' The result is requested and read under the name "T940_Kalender" even when T942_BasKal is
         ' queried, so both names here must stay identical. APersNr is matched against the _Nr
         ' column, so for T942 it is a base calendar number. Both range ends are inclusive.
-        If GetSqlRef("T940_Kalender", Sql, DsSql, SqlCmd, Nothing) Then
+        If GetSqlRef("T940_Kalender", Sql, DsSql, Da, Nothing) Then
             RetTable = DsSql.Tables("T940_Kalender")
 
         End If
@@ -236,7 +236,7 @@ Partial Public Class TimeRecordData
                                             ByVal AFTSelect As FTSelect) As DataTable
 
         Dim RetTable As DataTable = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim Sql As String = ""
         Dim TabName As String
@@ -306,7 +306,7 @@ Partial Public Class TimeRecordData
 
 
 
-        If GetSqlRef("T940_Kalender", Sql, DsSql, SqlCmd, Nothing) Then
+        If GetSqlRef("T940_Kalender", Sql, DsSql, Da, Nothing) Then
             RetTable = DsSql.Tables("T940_Kalender")
 
         End If
@@ -325,7 +325,7 @@ Partial Public Class TimeRecordData
 
         Dim sql As String
         Dim RetBln As Boolean = False
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT940 As DataTable = Nothing
         Dim RowT940 As DataRow = Nothing
@@ -345,7 +345,7 @@ Partial Public Class TimeRecordData
             sql = sql & " and (T940_PruefStatus = '70' "
             sql = sql & " or T940_PruefStatus = '80')"
 
-            DsSql = ContentFormatter.GetDataSql("T940_Kalender", sql, SqlCmd, Nothing, "", Nothing)
+            DsSql = ContentFormatter.GetDataSql("T940_Kalender", sql, Da, Nothing, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("TimeRecordData.T940PruefStatusFehler", ex, "TimeRecordData.T940PruefStatusFehler", "", "", "", Nothing)
         End Try
@@ -371,8 +371,8 @@ Partial Public Class TimeRecordData
         If Not DsSql Is Nothing Then
             DsSql.Dispose()
         End If
-        If Not SqlCmd Is Nothing Then
-            SqlCmd.dispose()
+        If Not Da Is Nothing Then
+            Da.dispose()
         End If
         Return RetBln
 
@@ -430,7 +430,7 @@ Partial Public Class TimeRecordData
 
         Dim AnzAT As Integer = 0
         Dim Sql As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TabT942 As DataTable = Nothing
         Dim RowT942 As DataRow = Nothing
@@ -454,7 +454,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & " and T942_TagKn < 6"
 
 
-        DsSql = ContentFormatter.GetDataSql("T942_BasKal", Sql, SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T942_BasKal", Sql, Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TabT942 = DsSql.Tables("T942_BasKal")
@@ -478,11 +478,11 @@ Partial Public Class TimeRecordData
     Public Shared Function T941Read(ByVal ANR As Long) As DataRow
 
         Dim RetRow As DataRow = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TabT941 As DataTable = Nothing
 
-        DsSql = ContentFormatter.GetDataSql("T941_BasKalKopf", "Select * from T941_BasKalKopf where t941_nr =" & ANR & " and T941_firmaNR='" & SystemConfig.G_Comp.Nr & "' ", SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T941_BasKalKopf", "Select * from T941_BasKalKopf where t941_nr =" & ANR & " and T941_firmaNR='" & SystemConfig.G_Comp.Nr & "' ", Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TabT941 = DsSql.Tables("T941_BasKalKopf")
@@ -501,8 +501,8 @@ Partial Public Class TimeRecordData
             DsSql.Dispose()
         End If
 
-        If Not SqlCmd Is Nothing Then
-            SqlCmd.dispose()
+        If Not Da Is Nothing Then
+            Da.dispose()
         End If
 
         Return RetRow
@@ -516,7 +516,7 @@ Partial Public Class TimeRecordData
 
         ' Same lookup as T940GetTag, but in the base calendar, keyed by base calendar number.
         Dim RetRow As DataRow = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT942 As DataTable = Nothing
         Dim Sql As String = ""
@@ -526,7 +526,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & "T942_datum = '" & Datum & "' and "
         Sql = Sql & " T942_Nr = " & ANr.ToString & ""
 
-        If GetSqlRef("T942_BasKal", Sql, DsSql, SqlCmd, Nothing) Then
+        If GetSqlRef("T942_BasKal", Sql, DsSql, Da, Nothing) Then
             TableT942 = DsSql.Tables("T942_BasKal")
             If TableT942.Rows.Count > 0 Then
                 RetRow = TableT942.Rows(0)
@@ -740,7 +740,7 @@ Partial Public Class TimeRecordData
 
         Dim RowRet As DataRow = Nothing
         Dim sql As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT943 As DataTable = Nothing
         Dim RowT943 As DataRow = Nothing
@@ -749,7 +749,7 @@ Partial Public Class TimeRecordData
         sql = sql & " T943_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         sql = sql & " T943_Nr = '" & SqlLiteral(APerioID) & "'"
 
-        DsSql = ContentFormatter.GetDataSql("T943_Periodenstamm", sql, SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T943_Periodenstamm", sql, Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TableT943 = DsSql.Tables("T943_Periodenstamm")
@@ -773,7 +773,7 @@ Partial Public Class TimeRecordData
         Dim Retbln As Boolean = True
         Dim rowT943 As DataRow = Nothing
         Dim sql As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT943 As DataTable = Nothing
 
@@ -781,7 +781,7 @@ Partial Public Class TimeRecordData
         sql = sql & " T943_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         sql = sql & " T943_Nr = '" & SqlLiteral(APerioID) & "'"
 
-        DsSql = ContentFormatter.GetDataSql("T943_Periodenstamm", sql, SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T943_Periodenstamm", sql, Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TableT943 = DsSql.Tables("T943_Periodenstamm")
@@ -808,7 +808,7 @@ Partial Public Class TimeRecordData
         Dim RetClass As TimeEntry = Nothing
 
         Dim sql As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT945 As DataTable = Nothing
         Dim RowT945 As DataRow = Nothing
@@ -852,7 +852,7 @@ Partial Public Class TimeRecordData
             sql = sql & " and T945_Vorgang = '" & SqlLiteral(AVorgang) & "' "
         End If
 
-        DsSql = ContentFormatter.GetDataSql("T945_Gleitzeitkonto", sql, SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T945_Gleitzeitkonto", sql, Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TableT945 = DsSql.Tables("T945_Gleitzeitkonto")
@@ -884,7 +884,7 @@ Partial Public Class TimeRecordData
         Dim RetStd As Double = 0
 
         Dim sql As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim DsSql As DataSet = Nothing
         Dim TableT945 As DataTable = Nothing
         Dim RowT945 As DataRow = Nothing
@@ -898,7 +898,7 @@ Partial Public Class TimeRecordData
         sql = sql & " T945_PersNr = " & APersNr.ToString & " and "
         sql = sql & " T945_Datum = '" & Datum & "' "
 
-        DsSql = ContentFormatter.GetDataSql("T945_Gleitzeitkonto", sql, SqlCmd, Nothing, "", Nothing)
+        DsSql = ContentFormatter.GetDataSql("T945_Gleitzeitkonto", sql, Da, Nothing, "", Nothing)
 
         If Not DsSql Is Nothing Then
             TableT945 = DsSql.Tables("T945_Gleitzeitkonto")

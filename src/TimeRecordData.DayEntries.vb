@@ -320,7 +320,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T947Get(ByRef AGlMinMax As String) As DataRow
         Dim dataRow As System.Data.DataRow = Nothing
         Dim dbName As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim drow As DataRow = Nothing
@@ -329,7 +329,7 @@ Partial Public Class TimeRecordData
         dbName = dbName & " T947_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         dbName = dbName & " T947_Nr = '" & SqlText(AGlMinMax) & "'"
 
-        ds = ContentFormatter.GetDataSql("T947_GleitMinMax", dbName, SqlCmd, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T947_GleitMinMax", dbName, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T947_GleitMinMax")
             If myTabl IsNot Nothing Then
@@ -349,7 +349,7 @@ Partial Public Class TimeRecordData
 
         Dim dataRow As System.Data.DataRow = Nothing
         Dim dbName As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim drow As DataRow = Nothing
@@ -358,7 +358,7 @@ Partial Public Class TimeRecordData
         dbName = dbName & " T948_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         dbName = dbName & " T948_Nr = '" & SqlText(AGlStdGehalt) & "'"
 
-        ds = ContentFormatter.GetDataSql("T948_GleitStdGehalt", dbName, SqlCmd, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T948_GleitStdGehalt", dbName, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T948_GleitStdGehalt")
             If myTabl IsNot Nothing Then
@@ -377,7 +377,7 @@ Partial Public Class TimeRecordData
 
         Dim ret As Boolean = True
         Dim dbName As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dTable As DataTable = Nothing
         Dim NowTxt As String
@@ -432,7 +432,7 @@ Partial Public Class TimeRecordData
                                Optional ByRef ASqlCmd As System.Data.IDbCommand = Nothing) As System.Data.DataRow
 
         Dim dataRow As System.Data.DataRow = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim dbName As String
@@ -450,7 +450,7 @@ Partial Public Class TimeRecordData
         dbName &= " and TA50_firmaNR='" & SystemConfig.G_Comp.Nr & "' "
         dbName &= " order by TA50_DatumTS desc"
 
-        ds = ContentFormatter.GetDataSql("TA50_FAErfassung", dbName, SqlCmd, ASqlCmd, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA50_FAErfassung", dbName, Da, ASqlCmd, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("TA50_FAErfassung")
             If myTabl IsNot Nothing Then
@@ -460,7 +460,7 @@ Partial Public Class TimeRecordData
         End If
         If myTabl IsNot Nothing Then myTabl.Dispose()
         If ds IsNot Nothing Then ds.Dispose()
-        If SqlCmd IsNot Nothing Then SqlCmd.dispose()
+        If Da IsNot Nothing Then Da.dispose()
         Return dataRow
     End Function
 
@@ -479,7 +479,7 @@ Partial Public Class TimeRecordData
         '******************************************
         Dim Ret As Boolean = False
         Dim dbName As String
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim dataRow As System.Data.DataRow = Nothing
@@ -499,7 +499,7 @@ Partial Public Class TimeRecordData
         dbName = dbName & " and T951_TagId = '" & ATagIdTxt & "'"
         dbName = dbName & " and T951_Satzart <>'N'"
 
-        ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, SqlCmd, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T951_Buchungsdaten")
             If myTabl IsNot Nothing Then
@@ -690,7 +690,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T951LastBuchungTag(ByVal P_NR As Long, ByVal ATagId As Date, ByVal AType As ktBuchung) As DataRow
 
         Dim dataRow As System.Data.DataRow = Nothing
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dTable As DataTable = Nothing
         Dim dbName As String
@@ -710,7 +710,7 @@ Partial Public Class TimeRecordData
             ' none exists or the query fails, and errors are reported through OnErrorMsgEvent.
             dbName &= " and T951_Satzart <> 'N'"
             dbName &= " order by T951_DatumTS desc"
-            ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, SqlCmd, Nothing, "", Nothing)
+            ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, Da, Nothing, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951LastBuchungTag", ex, "ks001.T951LastBuchungTag", "", "", "", Nothing)
         End Try
@@ -728,7 +728,7 @@ Partial Public Class TimeRecordData
         End Try
         If dTable IsNot Nothing Then dTable.Dispose()
         If ds IsNot Nothing Then ds.Dispose()
-        If SqlCmd IsNot Nothing Then SqlCmd.dispose()
+        If Da IsNot Nothing Then Da.dispose()
         Return dataRow
 
     End Function

@@ -11,7 +11,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T951LastSa(ByVal P_NR As Long, ByVal ADatumTS As DateTime, ByRef Adr_t951 As DataRow,
                               ByVal AType As ktBuchung, Optional ByRef ASqlCmd As IDbCommand = Nothing) As Boolean
         T951LastSa = False
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim cTable As DataTable = Nothing
         Dim i As Integer
@@ -33,7 +33,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & " and T951_firmaNR='" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "' "
             Sql = Sql & " and T951_Satzart <> 'N'"
             Sql = Sql & " order by T951_DatumTS desc"
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, ASqlCmd, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, Da, ASqlCmd, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951LasSA", ex, "ks001.T951LasSA", "", "", "", Nothing)
         End Try
@@ -79,7 +79,7 @@ Partial Public Class TimeRecordData
 
         If Not cTable Is Nothing Then cTable.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
@@ -94,7 +94,7 @@ Partial Public Class TimeRecordData
                               ByVal AType As ktBuchung, Optional ByRef ASqlCmd As IDbCommand = Nothing) As Boolean
         ' Same search as T951LastSa but on T951_BD1. The result is never set explicitly, so it
         ' stays False unless a row matches.
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim cTable As DataTable = Nothing
         Dim i As Integer
@@ -114,7 +114,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & " and T951_firmaNR='" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "' "
             Sql = Sql & " and T951_Satzart <> 'N'"
             Sql = Sql & " order by T951_DatumTS desc"
-            Tmp_Ds = ContentFormatter.GetDataSql(VTab, Sql, SqlCmd, ASqlCmd, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql(VTab, Sql, Da, ASqlCmd, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951LasSA", ex, "ks001.T951LasSA", "", "", "", Nothing)
         End Try
@@ -155,7 +155,7 @@ Partial Public Class TimeRecordData
 
         If Not cTable Is Nothing Then cTable.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
@@ -170,7 +170,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T951LastSaInfo(ByVal P_NR As Long, ByVal ADatumTS As DateTime, ByRef Adr_t951 As DataRow,
                               ByVal AType As ktBuchung, Optional ByRef ASqlCmd As IDbCommand = Nothing) As Boolean
         T951LastSaInfo = False
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim cTable As DataTable = Nothing
         Dim i As Integer
@@ -188,7 +188,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & ",'" & Replace(VDatum, "'", "''") & "' "
             Sql = Sql + ")"
 
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, ASqlCmd, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, Da, ASqlCmd, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951LasSA", ex, "ks001.T951LasSA", "", "", "", Nothing)
         End Try
@@ -229,7 +229,7 @@ Partial Public Class TimeRecordData
 
         If Not cTable Is Nothing Then cTable.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
@@ -242,7 +242,7 @@ Partial Public Class TimeRecordData
     '***************************************************************************************************************************
 
     Public Shared Function T951KGCount(ByVal APersNr As Long, ByVal ATagId As DateTime) As Integer
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim Tmp_Dt As DataTable = Nothing
         Dim Tmp_Dr As DataRow = Nothing
@@ -264,7 +264,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & " and T951_firmaNR='" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "' "
             Sql = Sql & " and (T951_Satzart = 'K' or T951_Satzart = 'G')"
 
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, Nothing, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, Da, Nothing, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951KGCountA", ex, "ks001.T951KGCount", "", "", "", Nothing)
         End Try
@@ -291,7 +291,7 @@ Partial Public Class TimeRecordData
 
         If Not Tmp_Dt Is Nothing Then Tmp_Dt.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
@@ -304,7 +304,7 @@ Partial Public Class TimeRecordData
     '***************************************************************************************************************************
 
     Public Shared Function T951BD1KGCount(ByVal APersNr As Long, ByVal ATagId As DateTime) As Integer
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim Tmp_Dt As DataTable = Nothing
         Dim Tmp_Dr As DataRow = Nothing
@@ -323,7 +323,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & "," & APersNr.ToString
             Sql = Sql & ",'" & Replace(VDatum, "'", "''") & "' "
             Sql = Sql & ")"
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_BD1", Sql, SqlCmd, Nothing, "", Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_BD1", Sql, Da, Nothing, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951BD1KGCountA", ex, "ks001.T951BD1KGCount", "", "", "", Nothing)
         End Try
@@ -348,7 +348,7 @@ Partial Public Class TimeRecordData
 
         If Not Tmp_Dt Is Nothing Then Tmp_Dt.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
@@ -361,7 +361,7 @@ Partial Public Class TimeRecordData
     '***************************************************************************************************************************
     Public Shared Function FindKgBooking(ByVal P_NR As Long, ByVal ATagId As DateTime, AType As GroupKind) As DataRow
 
-        Dim SqlCmd As Object = Nothing
+        Dim Da As Object = Nothing
         Dim Tmp_Ds As DataSet = Nothing
         Dim cTable As DataTable = Nothing
         Dim Sql As String
@@ -395,7 +395,7 @@ Partial Public Class TimeRecordData
             Sql = Sql & " order by T951_DatumTS " & Sort
             ' A failure here is reported through OnLog or OnErrorMsg. The result is then Nothing,
             ' the same as for a day without bookings.
-            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, SqlCmd, Nothing, sMsg, Nothing)
+            Tmp_Ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", Sql, Da, Nothing, sMsg, Nothing)
             If Tmp_Ds Is Nothing Then RaiseEvent OnLog("ks001.T951KG", "IztErrLog", Now.ToString & "  --  " & sMsg & vbCrLf & Sql)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951KG", ex, "ks001.T951KG", "", "", "", Nothing)
@@ -418,7 +418,7 @@ Partial Public Class TimeRecordData
 
         If Not cTable Is Nothing Then cTable.Dispose()
         If Not Tmp_Ds Is Nothing Then Tmp_Ds.Dispose()
-        If Not SqlCmd Is Nothing Then SqlCmd.dispose()
+        If Not Da Is Nothing Then Da.dispose()
 
     End Function
 
