@@ -122,8 +122,8 @@ Partial Public Class TimeRecordData
     ''' <param name="ADate">Stand</param>
     ''' <returns>Tabelle</returns>
     Public Shared Function S903Export(ByVal ADate As DateTime, Optional ByVal ASprachkn As String = "") As DataTable
-        Dim byRet As DataTable = Nothing
-        Dim myCommand As Object = Nothing
+        Dim myTable As DataTable = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myErstRec As DataRow = Nothing
         Dim aSql As String
@@ -143,23 +143,23 @@ Partial Public Class TimeRecordData
         ' The descending order puts the newest change in row 0, which the date check below relies
         ' on.
         aSql &= " order by a.S903_Aenderung desc"
-        myData = ContentFormatter.GetDataSql("S903_Sprache", aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("S903_Sprache", aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
-            byRet = myData.Tables("S903_Sprache")
-            If byRet.Rows.Count > 0 Then
-                myErstRec = byRet.Rows(0)
+            myTable = myData.Tables("S903_Sprache")
+            If myTable.Rows.Count > 0 Then
+                myErstRec = myTable.Rows(0)
                 ' Row 0 holds the newest change because of the descending sort. If ADate is
                 ' strictly later than it, there is nothing new and Nothing is returned. An equal
                 ' date still returns the full table. Callers get Nothing both here and when the
                 ' query itself fails.
                 If ADate > myErstRec("S903_Aenderung") Then
-                    byRet = Nothing
+                    myTable = Nothing
                 End If
             End If
         End If
         If myData IsNot Nothing Then myData.Dispose()
-        If myCommand IsNot Nothing Then myCommand.dispose()
-        Return byRet
+        If myAdapter IsNot Nothing Then myAdapter.dispose()
+        Return myTable
     End Function
 
     ''' <summary>
@@ -244,7 +244,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function S935Table() As DataTable
         Dim myTable As DataTable = Nothing
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myRow As DataRow = Nothing
         Dim aSql As String = ""
@@ -257,12 +257,12 @@ Partial Public Class TimeRecordData
         aSql &= " S935_FirmaNr = '" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "'"
         aSql &= " order by S935_Sort"
 
-        myData = ContentFormatter.GetDataSql("S935_Schichten", aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("S935_Schichten", aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables("S935_Schichten")
         End If
         If myData IsNot Nothing Then myData.Dispose()
-        If myCommand IsNot Nothing Then myCommand.dispose()
+        If myAdapter IsNot Nothing Then myAdapter.dispose()
         Return myTable
 
     End Function
@@ -270,7 +270,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S984Read(ByVal ATyp As String, ByVal ARefId As String) As DataRow
         Dim myRow As DataRow = Nothing
         Dim aSql As String
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myTable As DataTable = Nothing
         Dim myFirst As DataRow = Nothing
@@ -281,7 +281,7 @@ Partial Public Class TimeRecordData
         ' Nothing if none match.
         aSql &= " S984_Typ = '" & Replace(ATyp, "'", "''") & "'"
         aSql &= " and S984_RefId = '" & Replace(ARefId, "'", "''") & "'"
-        myData = ContentFormatter.GetDataSql("S984_Referenz", aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("S984_Referenz", aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables("S984_Referenz")
             If myTable IsNot Nothing Then
@@ -301,7 +301,7 @@ Partial Public Class TimeRecordData
     ''' <param name="ADate">Stand</param>
     ''' <returns>Tabelle</returns>
     Public Shared Function S993Export(ByVal ADate As DateTime) As DataTable
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myTable As DataTable = Nothing
         Dim myFirst As DataRow = Nothing
@@ -312,7 +312,7 @@ Partial Public Class TimeRecordData
         ' S993_Aenderung of this company.
         mySql &= "S993_FirmaNr = '" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "' "
         mySql &= " order by S993_Aenderung desc"
-        If GetSqlRef("S993_TerminalGroups", mySql, myData, myCommand, Nothing) Then
+        If GetSqlRef("S993_TerminalGroups", mySql, myData, myAdapter, Nothing) Then
             myTable = myData.Tables("S993_TerminalGroups")
             If myTable IsNot Nothing Then
                 If myTable.Rows.Count > 0 Then
@@ -334,7 +334,7 @@ Partial Public Class TimeRecordData
     ''' <param name="ATerminal">Terminal</param>
     Public Shared Function S993Get(ByVal AGrpNr As String, ByVal ATerminal As String) As DataRow
         Dim myRow As DataRow = Nothing
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myTable As DataTable
         Dim mySql As String = ""
@@ -345,7 +345,7 @@ Partial Public Class TimeRecordData
         mySql &= "S993_FirmaNr = '" & Replace(SystemConfig.G_Comp.Nr, "'", "''") & "'"
         mySql &= " and S993_NR = '" & Replace(AGrpNr, "'", "''") & "' "
         mySql &= " and S993_Terminal = '" & Replace(ATerminal, "'", "''") & "' "
-        If GetSqlRef("S993_TerminalGroups", mySql, myData, myCommand, Nothing) Then
+        If GetSqlRef("S993_TerminalGroups", mySql, myData, myAdapter, Nothing) Then
             myTable = myData.Tables("S993_TerminalGroups")
             If myTable IsNot Nothing Then
                 If myTable.Rows.Count > 0 Then
@@ -366,7 +366,7 @@ Partial Public Class TimeRecordData
     Public Shared Function SAGetAll(ByVal ATable As String) As DataTable
         Dim myTable As DataTable = Nothing
         Dim aSql As String
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim aTabNam As String = ""
 
@@ -381,7 +381,7 @@ Partial Public Class TimeRecordData
                 aTabNam = ATable
         End Select
         aSql = "Select * from " & aTabNam
-        myData = ContentFormatter.GetDataSql(aTabNam, aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql(aTabNam, aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables(aTabNam)
         End If
@@ -396,13 +396,13 @@ Partial Public Class TimeRecordData
     Public Shared Function SA00GetAll() As DataTable
         Dim myTable As DataTable = Nothing
         Dim aSql As String
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
 
         ' Loads every status definition without a company filter. The result is Nothing when the
         ' query returns no dataset.
         aSql = "Select * from SA00_AufStat"
-        myData = ContentFormatter.GetDataSql("SA00_AufStat", aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("SA00_AufStat", aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables("SA00_AufStat")
         End If
@@ -416,13 +416,13 @@ Partial Public Class TimeRecordData
     Public Shared Function SA01GetAll() As DataTable
         Dim myTable As DataTable = Nothing
         Dim aSql As String
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
 
         ' Loads every step definition without a company filter. The result is Nothing when the
         ' query returns no dataset.
         aSql = "Select * from SA01_AufStatErf"
-        myData = ContentFormatter.GetDataSql("SA01_AufStatErf", aSql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("SA01_AufStatErf", aSql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables("SA01_AufStatErf")
         End If
@@ -435,7 +435,7 @@ Partial Public Class TimeRecordData
     ''' <returns>Ref-Id</returns>
     Public Shared Function SL00_Insert(ByVal AName As String, ByVal ABez As String, ByVal AHost As String, ByVal APlan As Integer) As Long
         Dim myRet As Long = 0
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myTable As DataTable = Nothing
         Dim myRow As DataRow = Nothing
@@ -450,7 +450,7 @@ Partial Public Class TimeRecordData
         mySql &= ",@RefId = @RefId output"
         mySql &= " select @RefId as xret"
 
-        myData = ContentFormatter.GetDataSql("SL00", mySql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("SL00", mySql, myAdapter, Nothing, "", Nothing)
         ' The result is 0 when the query returns no dataset, no row or a NULL Ref-Id.
         If myData IsNot Nothing Then
             myTable = myData.Tables("SL00")
@@ -467,7 +467,7 @@ Partial Public Class TimeRecordData
             End If
             myData.Dispose()
         End If
-        myCommand = Nothing
+        myAdapter = Nothing
         Return myRet
     End Function
 
@@ -517,7 +517,7 @@ Partial Public Class TimeRecordData
     ''' <returns>Ref-Id</returns>
     Public Shared Function SL00_LogInsert(ByVal AName As String, ByVal ABez As String, ByVal AHost As String, ByVal APlan As Integer) As Long
         Dim myRet As Long = 0
-        Dim myCommand As Object = Nothing
+        Dim myAdapter As Object = Nothing
         Dim myData As DataSet = Nothing
         Dim myTable As DataTable = Nothing
         Dim myRow As DataRow = Nothing
@@ -530,7 +530,7 @@ Partial Public Class TimeRecordData
         mySql &= ",@RefId = @RefId output"
         mySql &= " select @RefId as xret"
 
-        myData = ContentFormatter.GetDataSql("SL00", mySql, myCommand, Nothing, "", Nothing)
+        myData = ContentFormatter.GetDataSql("SL00", mySql, myAdapter, Nothing, "", Nothing)
         If myData IsNot Nothing Then
             myTable = myData.Tables("SL00")
             If myTable IsNot Nothing Then
@@ -545,7 +545,7 @@ Partial Public Class TimeRecordData
             End If
             myData.Dispose()
         End If
-        myCommand = Nothing
+        myAdapter = Nothing
         Return myRet
     End Function
 
