@@ -14,7 +14,7 @@ Partial Public Class TimeRecordData
         ' treats an empty Nr as "not found".
         Dim R_T921 As New ShiftDefinition
         Dim Drow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDataSet As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -33,7 +33,7 @@ Partial Public Class TimeRecordData
         ' AGueltig. With versions valid from day 10 and day 40, a query for day 55 returns the
         ' day-40 row.
         Sql = Sql & " order by T921_GueltigAb DESC"
-        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, aCom, Nothing) Then
+        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, Da, Nothing) Then
             MyDataTable = MyDataSet.Tables("T921_Zeitmodell_Details")
 
             For I = 0 To MyDataTable.Rows.Count - 1
@@ -92,7 +92,7 @@ Partial Public Class TimeRecordData
         ' Unlike T921Get, this returns Nothing when no row is accepted.
         Dim R_T921 As ShiftDefinition = Nothing
         Dim Drow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDataSet As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -109,7 +109,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & "and T921_Schicht = '" & ASchicht.ToString & "'"
         Sql = Sql & "and T921_GueltigAb <= '" & sGueltig & "'"
         Sql = Sql & " order by T921_GueltigAb DESC"
-        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, aCom, Nothing) Then
+        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, Da, Nothing) Then
             MyDataTable = MyDataSet.Tables("T921_Zeitmodell_Details")
             For I = 0 To MyDataTable.Rows.Count - 1
                 Drow = MyDataTable.Rows(I)
@@ -170,9 +170,9 @@ Partial Public Class TimeRecordData
         ' AGueltig, whatever its TagesGruppe.
         Dim Result As New Collection
         Dim R_T921 As ShiftDefinition = Nothing
-        Dim R_T2201 As ShiftDefinition
+        Dim R_Existing As ShiftDefinition
         Dim Drow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDataSet As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -190,7 +190,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & " and T921_NR = '" & Replace(AZM, "'", "''") & "'"
         Sql = Sql & " and T921_GueltigAb <= '" & sGueltig & "'"
         Sql = Sql & " order by T921_GueltigAb DESC"
-        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, aCom, Nothing) Then
+        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, Da, Nothing) Then
             MyDataTable = MyDataSet.Tables("T921_Zeitmodell_Details")
             For I = 0 To MyDataTable.Rows.Count - 1
                 Drow = MyDataTable.Rows(I)
@@ -198,8 +198,8 @@ Partial Public Class TimeRecordData
                 ' Linear scan of the collection, which is 1-based. A shift already present marks
                 ' the row as superseded.
                 For J = 1 To Result.Count
-                    R_T2201 = Result(J)
-                    If R_T2201.Schicht = Drow("T921_Schicht") Then
+                    R_Existing = Result(J)
+                    If R_Existing.Schicht = Drow("T921_Schicht") Then
                         ChkBest = True
                     End If
                 Next
@@ -245,7 +245,7 @@ Partial Public Class TimeRecordData
         Dim Result As New Collection
         Dim I As Integer
         Dim Drow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDataSet As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -260,7 +260,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & " and T921_TagesGruppe = '" & Replace(ATagGrp, "'", "''") & "'"
         Sql = Sql & " and T921_GueltigAb <= '" & sGueltig & "'"
         Sql = Sql & " order by T921_GueltigAb DESC"
-        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, aCom, Nothing) Then
+        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, Da, Nothing) Then
             MyDataTable = MyDataSet.Tables("T921_Zeitmodell_Details")
             ' DtLast is the GueltigAb of the newest row. With no rows the loop below does not run
             ' and an empty collection is returned.
@@ -362,7 +362,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T921CheckUsed(ByRef AZM As String, ByVal ATagKz As String, ByVal ASchicht As Integer, ByVal AGueltigBis As Date) As Boolean
         Dim RetValue As Boolean = True
         Dim Drow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDataSet As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -376,7 +376,7 @@ Partial Public Class TimeRecordData
         Sql = Sql & " and T921_TagesGruppe = '" & Replace(ATagKz, "'", "''") & "'"
         Sql = Sql & " and T921_Schicht = " & ASchicht.ToString
         Sql = Sql & " order by T921_GueltigAb DESC"
-        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, aCom, Nothing) Then
+        If GetSqlRef("T921_Zeitmodell_Details", Sql, MyDataSet, Da, Nothing) Then
             MyDataTable = MyDataSet.Tables("T921_Zeitmodell_Details")
             For I = 0 To MyDataTable.Rows.Count - 1
                 Drow = MyDataTable.Rows(I)
@@ -522,7 +522,7 @@ Partial Public Class TimeRecordData
     ''' <returns>Datarow</returns>
     Private Shared Function T925_Get(ByRef AZeitart As String) As DataRow
         Dim R_Datarow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDatas As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -530,7 +530,7 @@ Partial Public Class TimeRecordData
         Sql = "Select * from T925_Zeitarten where "
         Sql = Sql & "T925_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         Sql = Sql & "T925_NR = '" & Replace(AZeitart, "'", "''") & "' "
-        If GetSqlRef("T925_Zeitarten", Sql, MyDatas, aCom, Nothing) Then
+        If GetSqlRef("T925_Zeitarten", Sql, MyDatas, Da, Nothing) Then
             MyDataTable = MyDatas.Tables("T925_Zeitarten")
             ' Only the first row is used. Nothing is returned when no row matches or the query
             ' does not succeed.
@@ -544,24 +544,24 @@ Partial Public Class TimeRecordData
     ''' <returns>Collection Zeitarten</returns>
     Public Shared Function LoadTimeTypes() As CollectionVars
         Dim Cls As New CollectionVars("")
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDatas As DataSet
         Dim MyDataTable As DataTable
         Dim Drow As DataRow
         ' Reads rows without a company filter. Each Nr is then resolved through T925GetZeitart,
         ' which reads T925_Get filtered by the current company.
         Dim Sql As String = "Select *  from T925_Zeitarten ORDER BY T925_Gruppe,T925_NR"
-        Dim ZM As CLA_T925Zeitart
+        Dim ZA As CLA_T925Zeitart
         Dim I As Integer
-        ZM = New CLA_T925Zeitart
+        ZA = New CLA_T925Zeitart
         ' One cache for the whole loop, so each Nr is read from the table once.
         Dim Cl_T925Zeitart As New Collection
-        MyDatas = ContentFormatter.GetDataSql("T925_Zeitarten", Sql, aCom, Nothing, "", Nothing)
+        MyDatas = ContentFormatter.GetDataSql("T925_Zeitarten", Sql, Da, Nothing, "", Nothing)
         MyDataTable = MyDatas.Tables("T925_Zeitarten")
         For I = 0 To MyDataTable.Rows.Count - 1
             Drow = MyDataTable.Rows(I)
-            ZM = T925GetZeitart(Drow("T925_Nr"), Cl_T925Zeitart)
-            Cls.Put(ZM, ZM.Nr)
+            ZA = T925GetZeitart(Drow("T925_Nr"), Cl_T925Zeitart)
+            Cls.Put(ZA, ZA.Nr)
         Next
         Return Cls
     End Function
@@ -572,7 +572,7 @@ Partial Public Class TimeRecordData
     ''' <returns>Datarow</returns>
     Private Shared Function T926_Get(ByRef AZAGruppe As String) As DataRow
         Dim R_Datarow As DataRow = Nothing
-        Dim aCom As Object = Nothing
+        Dim Da As Object = Nothing
         Dim MyDatas As DataSet = Nothing
         Dim MyDataTable As DataTable
         Dim Sql As String = ""
@@ -580,7 +580,7 @@ Partial Public Class TimeRecordData
         Sql = "Select * from T926_Zeitarten_GR where "
         Sql = Sql & "T926_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
         Sql = Sql & "T926_NR = '" & Replace(AZAGruppe, "'", "''") & "' "
-        If GetSqlRef("T926_Zeitarten_GR", Sql, MyDatas, aCom, Nothing) Then
+        If GetSqlRef("T926_Zeitarten_GR", Sql, MyDatas, Da, Nothing) Then
             MyDataTable = MyDatas.Tables("T926_Zeitarten_GR")
             ' Only the first row is used. Nothing means no group defaults exist for that group.
             If MyDataTable.Rows.Count > 0 Then R_Datarow = MyDataTable.Rows(0)
