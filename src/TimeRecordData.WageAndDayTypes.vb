@@ -520,7 +520,7 @@ Partial Public Class TimeRecordData
         Dim anfBis As String
         Dim cntAT As Integer = 0
 
-        zaArbeit = CStr(T900GetValue("ZeitartArbeit"))
+        zaArbeit = T900GetValue("ZeitartArbeit")
 
         anfvon = DaltetecHelper.GetDate(5, AVon, SysVar.G_SepDate, SysVar.G_SepTime, True)
         anfBis = DaltetecHelper.GetDate(5, ABis, SysVar.G_SepDate, SysVar.G_SepTime, True)
