@@ -20,7 +20,7 @@ Partial Public Class TimeRecordData
         wTimeUpd = DaltetecHelper.GetDate(3, ADatumTS, G_SepDate, G_SepTime, True)
         wTagIdm = DaltetecHelper.GetDate(5, ATagId, G_SepDate, G_SepTime, True)
 
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             wProt = "PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString &
                 " Satzart = " & ASA
             RaiseEvent OnLog("ks001.T951Update_SA", "IztProt", wProt)
@@ -87,7 +87,7 @@ Partial Public Class TimeRecordData
         wTimeUpd = DaltetecHelper.GetDate(3, ADatumTS, G_SepDate, G_SepTime, True)
         wTagIdm = DaltetecHelper.GetDate(5, ATagId, G_SepDate, G_SepTime, True)
 
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             wProt = "ks001.T951Update_ZAKst " & " PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString &
                 " Zeitart = "
             If AZA IsNot Nothing Then
@@ -187,7 +187,7 @@ Partial Public Class TimeRecordData
         ' ADatevon 08:00 and ADateNach 07:45 moves every block of this person that starts at 08:00
         ' to 07:45.
         wSql = wSql & " and " & wField & " = '" & wTimeFrom & "'"
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             RaiseEvent OnLog("ks001.TA51UpdateTS", "IztProt", "Zeit im Block ändern " & wField & " von " &
                                   wTimeFrom & " nach " & wTimeTo)
         End If

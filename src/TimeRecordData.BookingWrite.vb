@@ -460,7 +460,7 @@ Partial Public Class TimeRecordData
 
         ' The start message is logged from level 40 upward; the trace lines below appear only at
         ' exactly 40 or 50.
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", "Status von " & AStatusUE & " auf " & AStatusTmp & " setzen ")
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
@@ -476,7 +476,7 @@ Partial Public Class TimeRecordData
         sqlUpd = sqlUpd & " and T951_Status = '" & SqlLiteralText(AStatusUE) & "'"
 
         Try
-            If G_Log = 40 Or G_Log = 50 Then
+            If G_Log = cDebugIzt Or G_Log = cDebugAll Then
                 RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp ")
             End If
             sqlcmd = DBCon.CreateCommand
@@ -486,7 +486,7 @@ Partial Public Class TimeRecordData
             RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", Now.ToString & "  --  Fehler bei Update T951_Status = '" & AStatusTmp & "'>" & G_HostName & "< Tag >" & Now.ToString & "<" & vbNewLine & ex.Message & vbNewLine & sqlUpd)
             ret = False
         End Try
-        If G_Log = 40 Or G_Log = 50 Then
+        If G_Log = cDebugIzt Or G_Log = cDebugAll Then
             RaiseEvent OnLog("ks001.T951Update_StatusTmp", "IztProt", G_HostName & "--  ks001.T951Update_StatusTmp END ")
         End If
         If sqlcmd IsNot Nothing Then sqlcmd.Dispose()
@@ -505,7 +505,7 @@ Partial Public Class TimeRecordData
         Dim sqlcmd As IDbCommand = Nothing
         Dim cNow As String
 
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             RaiseEvent OnLog("ks001.T951Update_StatusErrP", "IztProt", "Status von UE auf " & AStatusUE & " setzen ")
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
@@ -562,7 +562,7 @@ Partial Public Class TimeRecordData
         End If
 
         Try
-            If G_Log >= 40 Then
+            If G_Log >= cDebugIzt Then
                 RaiseEvent OnLog("ks001.T951Update_StatusDay", "IztProt", "Status für die Person " & APersnr.ToString & " an dem Tag " & dat_T951_Tagid & " auf " & AStatusTmp & " setzen ")
             End If
 
@@ -616,7 +616,7 @@ Partial Public Class TimeRecordData
         Dim cNow As String
         Dim psp As String = GetDate(3, ADatumTS, G_SepDate, G_SepTime, True)
 
-        If G_Log >= 40 Then
+        If G_Log >= cDebugIzt Then
             RaiseEvent OnLog("ks001.T951Update_RueckNr", "IztProt", "PersNr = " & APersNr.ToString & " DatumTS = " & ADatumTS.ToString & " RueckNr = " & ARuecknr)
         End If
         cNow = GetDate(3, Now, G_SepDate, G_SepTime, True)
