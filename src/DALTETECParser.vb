@@ -10,11 +10,11 @@ Public Class DALTETECParser
   Public ReadOnly Property CompilerErrors() As CompilerErrorCollection
     Get
       'Gets the errors found during compilation
-      Return CECl_CE
+      Return CErrors
     End Get
   End Property
 
-  Private CECl_CE As CompilerErrorCollection
+  Private CErrors As CompilerErrorCollection
   Private CParams As New CompilerParameters()
   Private sb_FrameWork As New StringBuilder("")
 
@@ -25,7 +25,7 @@ Public Class DALTETECParser
 
   Public Sub Close()
     ' After Close, CompilerErrors returns Nothing.
-    CECl_CE = Nothing
+    CErrors = Nothing
     sb_FrameWork = Nothing
 
     MyBase.Finalize()
@@ -71,7 +71,7 @@ Public Class DALTETECParser
         CResults = CodeProvider.CompileAssemblyFromSource(CParams, sb_FrameWork.ToString)
         ' // Check any Compilation Errors and Return the Result
         If CResults.Errors.Count <> 0 Then
-          CECl_CE = CResults.Errors
+          CErrors = CResults.Errors
           ' // concat all errors found in a string
           TempErrorEnumerator = CResults.Errors.GetEnumerator
           While TempErrorEnumerator.MoveNext
