@@ -592,7 +592,7 @@ Public Class DaltetecHelper
 
         ' The result is the default Date when the arguments fail the checks or no tested day has
         ' the week number.
-        Dim BaseData As Integer = 1
+        Dim iStartMonth As Integer = 1
         'zum Anfang der Kalenderwoche
         Dim Day As Date
         Dim snKalenderTag As Integer
@@ -620,9 +620,9 @@ Public Class DaltetecHelper
         ' Weeks above 25 are searched from 1 June instead of 1 January, which shortens the weekly
         ' scan. The start day itself is tested first, then one day a week.
         If iKW > 25 Then
-            BaseData = 6
+            iStartMonth = 6
         End If
-        Day = SetDate("01", BaseData.ToString, iYear.ToString, SysVar.G_SepDate, SysVar.G_SepTime, False)
+        Day = SetDate("01", iStartMonth.ToString, iYear.ToString, SysVar.G_SepDate, SysVar.G_SepTime, False)
         'Start
 
         For snKalenderTag = 0 To 54
@@ -674,17 +674,17 @@ ExitFunc:
 
         Dim dtStart As Date = ADay
         Dim iKW As Integer
-        Dim iTaghits As Integer
-        Dim iahr As Integer
+        Dim iWD As Integer
+        Dim iLoop As Integer
         Dim dtTesttag As Date = ADay
 
         If ADay = Nothing Then Exit Function
 
         iKW = GetWeekNumber(ADay)
-        iTaghits = GetWeekDay(ADay)
+        iWD = GetWeekDay(ADay)
         'gefundenen tag vergleichen als KaleonderJahrGesamt
 
-        For iahr = 1 To 7
+        For iLoop = 1 To 7
             ' Steps back day by day until the culture week number changes. The day after that is
             ' the first day of the culture week.
             dtTesttag = dtTesttag.AddDays(-1)
@@ -703,7 +703,7 @@ ExitFunc:
                 Exit For
             Else
                 ' Ends early when ADay itself is already on the requested weekday.
-                If iTaghits = AStartWeekDay Then
+                If iWD = AStartWeekDay Then
                     dtStart = ADay
                     Exit For
                 End If
@@ -918,7 +918,7 @@ ExitFunc:
     Public Shared Function CheckTimeValid(ATime As String,
                                           ByRef AMask As String) As String
 
-        Dim ierror As Integer
+        Dim iWert As Integer
         Dim erg As String = ""
 
         If AMask.Length > 0 Then
@@ -931,12 +931,12 @@ ExitFunc:
 
         Do While ATime.Length > 1
             Try
-                ierror = CInt(Mid(ATime, 1, 2))
+                iWert = CInt(Mid(ATime, 1, 2))
             Catch ex As Exception
                 erg = "Muss numerischer Wert sein"
             End Try
             If erg.Length = 0 Then
-                If ierror < 0 Or ierror > 60 Then
+                If iWert < 0 Or iWert > 60 Then
                     erg = "Nicht im gültigen bereich"
                 End If
             End If
@@ -994,7 +994,7 @@ ExitFunc:
 
         Dim strwk As String
         Dim time, r As String
-        Dim stmin, sthour, intmin, intwert, first, uebertrag As Integer
+        Dim stmin, sthour, intsec, intwert, first, uebertrag As Integer
         strwk = GetDate(3, ADate, SysVar.G_SepDate, ":")
         'Uhrzeit checken 00:00:00
         If ARound = 0 Then
@@ -1015,12 +1015,11 @@ ExitFunc:
             End If
         End If
         ' These positions assume CStr(ADate) has the layout dd.MM.yyyy HH:mm:ss: the date is in
-        ' chars 1-10, the hour at 12, the minute at 15 and the second at 18. intmin holds the
-        ' seconds.
+        ' chars 1-10, the hour at 12, the minute at 15 and the second at 18.
         strwk = Mid(ADate, 1, 10)
         sthour = CInt(Mid(ADate, 12, 2))
         stmin = CInt(Mid(ADate, 15, 2))
-        intmin = CInt(Mid(ADate, 18, 2))
+        intsec = CInt(Mid(ADate, 18, 2))
         If AAuf Then
             If ((stmin + ARound) > 60) Then
                 uebertrag = 1
@@ -1029,10 +1028,10 @@ ExitFunc:
             End If
             ' Rounding up, a minute already on the step with zero seconds stays: 10:15:00 with
             ' step 15 stays 10:15.
-            If (stmin Mod ARound = 0) And intmin = 0 Then
+            If (stmin Mod ARound = 0) And intsec = 0 Then
                 intwert = 0
             Else
-                If intmin = 0 And stmin Mod ARound = 0 Then
+                If intsec = 0 And stmin Mod ARound = 0 Then
                     intwert = 0
                 Else
                     If ((stmin + ARound) = 60) Then
@@ -1233,7 +1232,7 @@ ExitFunc:
         ' starting with & pads the integer part with zeros. With ',' as the culture's decimal
         ' separator, 12,5 and "&&&&&.&&&" give "00012,500". AValue is ByRef and comes back
         ' normalized.
-        Dim snz8 As String      'Zahl vor den Kommastellen
+        Dim snZahl As String    'Zahl vor den Kommastellen
         Dim snStell As String   'Kommastellen
         Dim snCount As Integer  'Schleifenzähler
         Dim snOK As Integer     'In Ordnung Flag
@@ -1266,7 +1265,7 @@ ExitFunc:
         Dim dbl As Double = AValue
 
         'Finde die Zahl vor den Kommastellen
-        snz8 = Format(dbl, "f20")
+        snZahl = Format(dbl, "f20")
         frmVorz = ","
         snStr0 = ""
         snStell = ""
@@ -1274,17 +1273,17 @@ ExitFunc:
 
         Dim ix As Integer
 
-        For ix = 0 To snz8.Length - 1
-            snStr = snz8(ix)
+        For ix = 0 To snZahl.Length - 1
+            snStr = snZahl(ix)
 
             If snCount = 0 And (snStr = "0" Or snStr = "+") Then
                 Continue For
             End If
-            snStell = snStell & snz8(ix)
+            snStell = snStell & snZahl(ix)
             snCount = 1
         Next
 
-        snz8 = snStell
+        snZahl = snStell
 
         ' Scans the mask from the right for the last '.' or ','. For "&&&&&.&&&", ix = 5, so
         ' snKomma = 3 decimals and snPos = 5 integer places. With no separator, ix ends at -1 and
@@ -1314,19 +1313,19 @@ ExitFunc:
         If frmAuto Then
             snOK = -1
 
-            For ix = 0 To snz8.Length - 1
-                snStr = snz8(ix)
+            For ix = 0 To snZahl.Length - 1
+                snStr = snZahl(ix)
                 If snStr = "," Or snStr = "." Then
                     snOK = ix
                 End If
             Next
 
             If snOK = -1 Then
-                snOK = snz8.Length
+                snOK = snZahl.Length
             End If
             If dbl < 0 Then
                 ret = "-"
-                snz8 = Mid(snz8, 2, snz8.Length - 1)
+                snZahl = Mid(snZahl, 2, snZahl.Length - 1)
             End If
 
             ' Pads zeros until the integer part fills snPos places. It then appends snKomma + 1
@@ -1335,9 +1334,9 @@ ExitFunc:
                 For ix = 1 To snPos - snOK
                     ret = ret & "0"
                 Next
-                ret = ret & snz8
+                ret = ret & snZahl
             Else
-                ret = snz8
+                ret = snZahl
             End If
             For ix = 0 To snKomma
                 ret = ret & "0"
@@ -1356,11 +1355,11 @@ ExitFunc:
         If ret.Length < AFormat.Length Then
             If snStr0 <> "&" Then
                 snBlank = AFormat.Length - ret.Length
-                snz8 = ""
+                snZahl = ""
                 For ix = 0 To snBlank - 1
-                    snz8 = snz8 & " "
+                    snZahl = snZahl & " "
                 Next
-                ret = snz8 & ret
+                ret = snZahl & ret
             End If
         End If
 
