@@ -119,7 +119,7 @@ Public Class CLA_Zeitmodell
         Dim myAll As String = ""
 
         For Ix = 0 To 6
-            myAll = myAll & Ix.ToString & " = " & Ar_ZM(Ix) & ChrW(13)
+            myAll = myAll & Ix.ToString & " = " & Ar_ZM(Ix) & vbCr
         Next
 
         GetAll = myAll

@@ -324,15 +324,13 @@ Public Class DaltetecHelper
     ''' </summary>
     Public Shared Function ConvertDate(ByVal AValue As String) As Date
         Dim sDatum As String
-        Dim ret As Date
         sDatum = SetDate(Mid(AValue, 1, 2),
                          Mid(AValue, 4, 2),
                          Mid(AValue, 7, 4),
                          SysVar.G_SepDate,
                          SysVar.G_SepTime,
                          False)
-        ret = CType(sDatum, Date)
-        Return ret
+        Return CType(sDatum, Date)
     End Function
 
     ''' <summary>
@@ -465,7 +463,7 @@ Public Class DaltetecHelper
     End Function
 
     Public Shared Function GetMonth(ADay As Date) As Integer
-        GetMonth = CInt(DateAndTime.Month(ADay))
+        GetMonth = DateAndTime.Month(ADay)
     End Function
 
     ''' <summary>
@@ -1122,12 +1120,9 @@ ExitFunc:
                                     Optional ByRef ADigit As Integer = 2) As Double
 
         Dim quotient As Integer
-        Dim dbinter As Double
 
         quotient = 10 ^ ADigit
-        dbinter = Round(AValue * quotient, MidpointRounding.AwayFromZero) / quotient
-
-        RoundKfm = dbinter
+        RoundKfm = Round(AValue * quotient, MidpointRounding.AwayFromZero) / quotient
     End Function
 
     'Ostern Berechnung (immer Sonntag)
@@ -1165,14 +1160,11 @@ ExitFunc:
         d = CDate(stDatum)
         Dim D2 As Double
         D2 = d.ToOADate
-        Dim endresult As System.DateTime
-        D2 = d.ToOADate
         ' Whole days are added to the OLE date of 1 March, so the result has no time part and
         ' month ends need no handling.
         D2 = D2 + UHRS
-        endresult = Date.FromOADate(D2)
 
-        GetDateOstern = endresult
+        GetDateOstern = Date.FromOADate(D2)
 
     End Function
 

@@ -291,8 +291,7 @@ Public Class ValueConverter
 
   Public Shared Function CheckFile(ByRef AFileName As String) As Boolean
     Dim fe As New FileInfo(AFileName)
-    Dim RetExist As Boolean = fe.Exists
-    Return RetExist
+    Return fe.Exists
   End Function
 
   Public Shared Function ComparePath(ByRef ASrcpath As String, AFile As String, Optional ACopyByFalse As Boolean = False) As Boolean
