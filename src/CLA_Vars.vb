@@ -83,11 +83,5 @@ Public Class WorkTimeRule
         Diff_K = 0
         Diff_G = 0
         TMinPrz = 0.0
-
-        Number = ""
-        Description = ""
-        Diff_K = 0
-        Diff_G = 0
-        TMinPrz = 0.0
     End Sub
 End Class
