@@ -1,6 +1,6 @@
 -- Maintenance: version records, the hours status, and the
--- bookings table the message counter counts (TimeRecordData.22.vb, TimeRecordData_Config.vb,
--- TimeRecordData.23.vb, ClassCollection.vb ISN_Pers).
+-- bookings table the message counter counts (TimeRecordData.Maintenance.vb, TimeRecordData_Config.vb,
+-- TimeRecordData.HelpTablesLeave.vb, ClassCollection.vb ISN_Pers).
 SET client_min_messages TO warning;
 SET search_path TO dbo, public;
 

@@ -1,5 +1,5 @@
 ' Part of the stand-in database client: the rewrites that the maintenance helpers need
-' (TimeRecordData.23.vb CreateTableTmp/CreateTable).
+' (TimeRecordData.HelpTablesLeave.vb CreateTableTmp/CreateTable).
 Imports System.Text.RegularExpressions
 
 Namespace Advantage.Data.Provider
