@@ -139,7 +139,7 @@ Partial Public Class TimeRecordData
         Dim lsSql As String = ""
         Dim ldbcmd As IDbCommand = Nothing
         Dim lbOk As Boolean = True
-        Dim lbInsographic As Boolean = False
+        Dim lbOverwrite As Boolean = False
         Dim lsSQLErr As String = ""
 
         If IO.File.Exists(APath & ATableName & ".xml") = False Then
@@ -156,9 +156,9 @@ Partial Public Class TimeRecordData
         lsSql = "Select * from " & ATableName
         If ADeleteAll = False And AInsertOnly = False Then
             If AInsertOnly = False Then
-                lbInsographic = True
+                lbOverwrite = True
             End If
-            XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+            XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
         Else
             RaiseEvent OnLog("ks001.Restore", "XMLImp", "SQL: " & lsSql)
             lds = ContentFormatter.GetDataSql(ATableName, lsSql, lobjTa, ldbcmd, "", Nothing)
@@ -188,9 +188,9 @@ Partial Public Class TimeRecordData
                         If IsNumeric(Mid(lsSQLErr, 1, 4)) = True Then
                             If CInt(Mid(lsSQLErr, 1, 4)) = 2627 Then
                                 If AInsertOnly = False Then
-                                    lbInsographic = True
+                                    lbOverwrite = True
                                 End If
-                                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+                                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
                             End If
                         End If
                     End If
@@ -201,9 +201,9 @@ Partial Public Class TimeRecordData
             Else
                 RaiseEvent OnLog("ks001.Restore", "XMLImp", "no Records selected " & lsSql)
                 If AInsertOnly = False Then
-                    lbInsographic = True
+                    lbOverwrite = True
                 End If
-                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
             End If
         End If
 
