@@ -425,7 +425,7 @@ Partial Public Class TimeRecordData
         Dim llDR As DataRow = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
                                                SysVar.G_SepDate, SysVar.G_SepTime, True)
-        Dim lToDay As String = DaltetecHelper.GetDate(12, ADay,
+        Dim lJahr As String = DaltetecHelper.GetDate(12, ADay,
                               SysVar.G_SepDate, SysVar.G_SepTime, True)
 
         Lsql = "Select T910_Nr,T910_Vorname,T910_Name,"
@@ -436,7 +436,7 @@ Partial Public Class TimeRecordData
         Lsql &= " and T946_FirmaNr=T966_Firmanr"
         Lsql &= " and T946_persnr = T910_nr "
         Lsql &= " and T946_Ulart=T966_nr "
-        Lsql &= " and T946_Jahr = " & lToDay
+        Lsql &= " and T946_Jahr = " & lJahr
         Lsql &= " and T946_Datum > '" & lFromDay & "'"
         Lsql &= " and T966_BuArt ='" & T945GetBuArt(BookingKind.Buchung) & "'"
         Lsql &= " and T946_Kategorie not in (  '" & T967GetKat(LeaveCategory.ulkSonder) &
@@ -449,7 +449,7 @@ Partial Public Class TimeRecordData
         Lsql &= " and T946_FirmaNr=T966_Firmanr"
         Lsql &= " and T946_persnr = T910_nr "
         Lsql &= " and T946_Ulart=T966_nr "
-        Lsql &= " and T946_Jahr = " & lToDay
+        Lsql &= " and T946_Jahr = " & lJahr
         Lsql &= " and T946_Datum > '" & lFromDay & "'"
         Lsql &= " and T966_BuArt ='" & T945GetBuArt(BookingKind.Buchung) & "'"
         Lsql &= " and T946_Kategorie not in (  '" & T967GetKat(LeaveCategory.ulkSonder) &

@@ -212,9 +212,9 @@ Partial Public Class TimeRecordData
 
     Public Shared Function GetPerioId(ByRef ADate As Date) As String
         Dim lsPeriodId As String = ""
-        Dim lsDay As String = DaltetecHelper.GetDate(13, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-        Dim lsMonat As String = DaltetecHelper.GetDate(12, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-        lsPeriodId = lsMonat & lsDay
+        Dim lsMonat As String = DaltetecHelper.GetDate(13, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
+        Dim lsJahr As String = DaltetecHelper.GetDate(12, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
+        lsPeriodId = lsJahr & lsMonat
         Return lsPeriodId
     End Function
 
