@@ -196,7 +196,6 @@ Partial Public Class TimeRecordData
         End Try
     End Function
     Public Shared Function GetDataSource(ByVal AReferenz As String) As DataTable
-        Dim ldatatable As DataTable = Nothing
         Dim lPar As Object = Nothing
         Dim ldataset As DataSet = Nothing
         Dim lDT As DataTable = Nothing
@@ -395,7 +394,6 @@ Partial Public Class TimeRecordData
         Dim lPar As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
-        Dim llDR As DataRow = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
                                     SysVar.G_SepDate, SysVar.G_SepTime, True)
         Lsql = "Select * from T946_Urlaubskonto where "
@@ -422,7 +420,6 @@ Partial Public Class TimeRecordData
         Dim lPar As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
-        Dim llDR As DataRow = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
                                                SysVar.G_SepDate, SysVar.G_SepTime, True)
         Dim lJahr As String = DaltetecHelper.GetDate(12, ADay,

@@ -224,7 +224,6 @@ Partial Public Class TimeRecordData
         Dim iRet As Boolean = True
         Dim iSqlStmt As String
         Dim cmdDel As IDbCommand = Nothing
-        Dim ErrMsg As String = ""
 
         iSqlStmt = "Delete from TA71_MaPraemienGrp where "
         iSqlStmt = iSqlStmt & " TA71_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "

@@ -211,11 +211,9 @@ Partial Public Class TimeRecordData
     End Function
 
     Public Shared Function GetPerioId(ByRef ADate As Date) As String
-        Dim lsPeriodId As String = ""
         Dim lsMonat As String = DaltetecHelper.GetDate(13, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
         Dim lsJahr As String = DaltetecHelper.GetDate(12, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-        lsPeriodId = lsJahr & lsMonat
-        Return lsPeriodId
+        Return lsJahr & lsMonat
     End Function
 
 #Region "Exec Sql Direct"
