@@ -650,7 +650,6 @@ Partial Public Class TimeRecordData
         Dim ldc As DataColumn
         Dim ldcKey As DataColumn
         Dim lsValue As String
-        Dim lsError As String = ""
         Dim lsChanged As String
         Dim lxnd As XmlNode
 
