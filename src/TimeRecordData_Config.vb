@@ -139,7 +139,7 @@ Partial Public Class TimeRecordData
         Dim lsSql As String = ""
         Dim ldbcmd As IDbCommand = Nothing
         Dim lbOk As Boolean = True
-        Dim lbInsographic As Boolean = False
+        Dim lbOverwrite As Boolean = False
         Dim lsSQLErr As String = ""
 
         If IO.File.Exists(APath & ATableName & ".xml") = False Then
@@ -156,9 +156,9 @@ Partial Public Class TimeRecordData
         lsSql = "Select * from " & ATableName
         If ADeleteAll = False And AInsertOnly = False Then
             If AInsertOnly = False Then
-                lbInsographic = True
+                lbOverwrite = True
             End If
-            XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+            XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
         Else
             RaiseEvent OnLog("ks001.Restore", "XMLImp", "SQL: " & lsSql)
             lds = ContentFormatter.GetDataSql(ATableName, lsSql, lobjTa, ldbcmd, "", Nothing)
@@ -188,9 +188,9 @@ Partial Public Class TimeRecordData
                         If IsNumeric(Mid(lsSQLErr, 1, 4)) = True Then
                             If CInt(Mid(lsSQLErr, 1, 4)) = 2627 Then
                                 If AInsertOnly = False Then
-                                    lbInsographic = True
+                                    lbOverwrite = True
                                 End If
-                                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+                                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
                             End If
                         End If
                     End If
@@ -201,9 +201,9 @@ Partial Public Class TimeRecordData
             Else
                 RaiseEvent OnLog("ks001.Restore", "XMLImp", "no Records selected " & lsSql)
                 If AInsertOnly = False Then
-                    lbInsographic = True
+                    lbOverwrite = True
                 End If
-                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbInsographic)
+                XMLInsert(ATableName, APath & ATableName & ".xml", lsSql, Nothing, lbOverwrite)
             End If
         End If
 
@@ -211,11 +211,9 @@ Partial Public Class TimeRecordData
     End Function
 
     Public Shared Function GetPerioId(ByRef ADate As Date) As String
-        Dim lsPeriodId As String = ""
-        Dim lsDay As String = DaltetecHelper.GetDate(13, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-        Dim lsMonat As String = DaltetecHelper.GetDate(12, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
-        lsPeriodId = lsMonat & lsDay
-        Return lsPeriodId
+        Dim lsMonat As String = DaltetecHelper.GetDate(13, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
+        Dim lsJahr As String = DaltetecHelper.GetDate(12, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
+        Return lsJahr & lsMonat
     End Function
 
 #Region "Exec Sql Direct"
@@ -652,7 +650,6 @@ Partial Public Class TimeRecordData
         Dim ldc As DataColumn
         Dim ldcKey As DataColumn
         Dim lsValue As String
-        Dim lsError As String = ""
         Dim lsChanged As String
         Dim lxnd As XmlNode
 

@@ -196,7 +196,6 @@ Partial Public Class TimeRecordData
         End Try
     End Function
     Public Shared Function GetDataSource(ByVal AReferenz As String) As DataTable
-        Dim ldatatable As DataTable = Nothing
         Dim lPar As Object = Nothing
         Dim ldataset As DataSet = Nothing
         Dim lDT As DataTable = Nothing
@@ -395,7 +394,6 @@ Partial Public Class TimeRecordData
         Dim lPar As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
-        Dim llDR As DataRow = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
                                     SysVar.G_SepDate, SysVar.G_SepTime, True)
         Lsql = "Select * from T946_Urlaubskonto where "
@@ -422,10 +420,9 @@ Partial Public Class TimeRecordData
         Dim lPar As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
-        Dim llDR As DataRow = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
                                                SysVar.G_SepDate, SysVar.G_SepTime, True)
-        Dim lToDay As String = DaltetecHelper.GetDate(12, ADay,
+        Dim lJahr As String = DaltetecHelper.GetDate(12, ADay,
                               SysVar.G_SepDate, SysVar.G_SepTime, True)
 
         Lsql = "Select T910_Nr,T910_Vorname,T910_Name,"
@@ -436,7 +433,7 @@ Partial Public Class TimeRecordData
         Lsql &= " and T946_FirmaNr=T966_Firmanr"
         Lsql &= " and T946_persnr = T910_nr "
         Lsql &= " and T946_Ulart=T966_nr "
-        Lsql &= " and T946_Jahr = " & lToDay
+        Lsql &= " and T946_Jahr = " & lJahr
         Lsql &= " and T946_Datum > '" & lFromDay & "'"
         Lsql &= " and T966_BuArt ='" & T945GetBuArt(BookingKind.Buchung) & "'"
         Lsql &= " and T946_Kategorie not in (  '" & T967GetKat(LeaveCategory.ulkSonder) &
@@ -449,7 +446,7 @@ Partial Public Class TimeRecordData
         Lsql &= " and T946_FirmaNr=T966_Firmanr"
         Lsql &= " and T946_persnr = T910_nr "
         Lsql &= " and T946_Ulart=T966_nr "
-        Lsql &= " and T946_Jahr = " & lToDay
+        Lsql &= " and T946_Jahr = " & lJahr
         Lsql &= " and T946_Datum > '" & lFromDay & "'"
         Lsql &= " and T966_BuArt ='" & T945GetBuArt(BookingKind.Buchung) & "'"
         Lsql &= " and T946_Kategorie not in (  '" & T967GetKat(LeaveCategory.ulkSonder) &
