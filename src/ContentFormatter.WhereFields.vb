@@ -12,9 +12,6 @@ Partial Public Class ContentFormatter
 
         Dim coll As Collection = Nothing
         Dim whereTypeUpper As String
-        ' Reused for every entry. Each Add stores the string held at that moment, so reassigning
-        ' it afterwards does not change entries already added.
-        Dim fieldname As String
 
         'Suche im colle PrimaryKey, wieviele Felder gehören zum PrimaryKey
         'Dann aufsplitten auf mehrere Einträge
@@ -42,637 +39,372 @@ Partial Public Class ContentFormatter
         ' gets, since a VB Collection keeps insertion order and is indexed from 1.
         Select Case whereTypeUpper
             Case "C952"
-                fieldname = "C952_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "C952_Periode"
-                coll.Add(fieldname)
-                fieldname = "C952_PersNr"
-                coll.Add(fieldname)
-                fieldname = "C952_LfdNr"
-                coll.Add(fieldname)
+                coll.Add("C952_FirmaNr")
+                coll.Add("C952_Periode")
+                coll.Add("C952_PersNr")
+                coll.Add("C952_LfdNr")
             Case "G905"
-                fieldname = "G905_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "G905_Nr"
-                coll.Add(fieldname)
-                fieldname = "G905_Lfdnr"
-                coll.Add(fieldname)
+                coll.Add("G905_FirmaNr")
+                coll.Add("G905_Nr")
+                coll.Add("G905_Lfdnr")
             Case "P030"
-                fieldname = "P030_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "P030_Name"
-                coll.Add(fieldname)
-                fieldname = "P030_Anwendung"
-                coll.Add(fieldname)
-                fieldname = "P030_TableView"
-                coll.Add(fieldname)
+                coll.Add("P030_FirmaNr")
+                coll.Add("P030_Name")
+                coll.Add("P030_Anwendung")
+                coll.Add("P030_TableView")
             ' Unlike most lists here, this one has no FirmaNr column. The same holds for S902,
             ' S903, S906, S910, S932, S933, S990, S991, S997, SA00, SA01 and T901.
             Case "S901"
-                fieldname = "S901_Master"
-                coll.Add(fieldname)
-                fieldname = "S901_lfnr"
-                coll.Add(fieldname)
+                coll.Add("S901_Master")
+                coll.Add("S901_lfnr")
             Case "S902"
-                fieldname = "S902_BenGruppe"
-                coll.Add(fieldname)
-                fieldname = "S902_Program"
-                coll.Add(fieldname)
+                coll.Add("S902_BenGruppe")
+                coll.Add("S902_Program")
             Case "S903"
-                fieldname = "S903_ID"
-                coll.Add(fieldname)
-                fieldname = "S903_Sprachkn"
-                coll.Add(fieldname)
+                coll.Add("S903_ID")
+                coll.Add("S903_Sprachkn")
             Case "S906"
-                fieldname = "S906_NR"
-                coll.Add(fieldname)
+                coll.Add("S906_NR")
             Case "S910"
-                fieldname = "S910_NR"
-                coll.Add(fieldname)
+                coll.Add("S910_NR")
             Case "S932"
-                fieldname = "S932_LandId"
-                coll.Add(fieldname)
-                fieldname = "S932_BundId"
-                coll.Add(fieldname)
+                coll.Add("S932_LandId")
+                coll.Add("S932_BundId")
             Case "S933"
-                fieldname = "S933_Id"
-                coll.Add(fieldname)
+                coll.Add("S933_Id")
             Case "S935"
-                fieldname = "S935_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S935_Nr"
-                coll.Add(fieldname)
+                coll.Add("S935_FirmaNr")
+                coll.Add("S935_Nr")
             Case "S990"
-                fieldname = "S990_HelpNr"
-                coll.Add(fieldname)
-                fieldname = "S990_Sprachkz"
-                coll.Add(fieldname)
+                coll.Add("S990_HelpNr")
+                coll.Add("S990_Sprachkz")
             Case "S991"
-                fieldname = "S991_TabId"
-                coll.Add(fieldname)
-                fieldname = "S991_Kennzeichen"
-                coll.Add(fieldname)
+                coll.Add("S991_TabId")
+                coll.Add("S991_Kennzeichen")
             Case "S992"
-                fieldname = "S992_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S992_Nr"
-                coll.Add(fieldname)
+                coll.Add("S992_FirmaNr")
+                coll.Add("S992_Nr")
             Case "S993"
-                fieldname = "S993_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S993_Nr"
-                coll.Add(fieldname)
-                fieldname = "S993_Terminal"
-                coll.Add(fieldname)
+                coll.Add("S993_FirmaNr")
+                coll.Add("S993_Nr")
+                coll.Add("S993_Terminal")
             Case "S994"
-                fieldname = "S994_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S994_BenId"
-                coll.Add(fieldname)
-                fieldname = "S994_Kst"
-                coll.Add(fieldname)
+                coll.Add("S994_FirmaNr")
+                coll.Add("S994_BenId")
+                coll.Add("S994_Kst")
             Case "S995"
-                fieldname = "S995_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S995_BenId"
-                coll.Add(fieldname)
-                fieldname = "S995_Client"
-                coll.Add(fieldname)
-                fieldname = "S995_Datum"
-                coll.Add(fieldname)
+                coll.Add("S995_FirmaNr")
+                coll.Add("S995_BenId")
+                coll.Add("S995_Client")
+                coll.Add("S995_Datum")
 
             Case "S996"
-                fieldname = "S996_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S996_Nr"
-                coll.Add(fieldname)
+                coll.Add("S996_FirmaNr")
+                coll.Add("S996_Nr")
             Case "S997"
-                fieldname = "S997_Ben"
-                coll.Add(fieldname)
-                fieldname = "S997_Anwendung"
-                coll.Add(fieldname)
-                fieldname = "S997_TableView"
-                coll.Add(fieldname)
-                fieldname = "S997_Typ"
-                coll.Add(fieldname)
+                coll.Add("S997_Ben")
+                coll.Add("S997_Anwendung")
+                coll.Add("S997_TableView")
+                coll.Add("S997_Typ")
             Case "S998"
-                fieldname = "S998_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S998_Nr"
-                coll.Add(fieldname)
+                coll.Add("S998_FirmaNr")
+                coll.Add("S998_Nr")
             Case "S999"
-                fieldname = "S999_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "S999_BenID"
-                coll.Add(fieldname)
+                coll.Add("S999_FirmaNr")
+                coll.Add("S999_BenID")
             Case "SA00"
-                fieldname = "SA00_Nr"
-                coll.Add(fieldname)
+                coll.Add("SA00_Nr")
             Case "SA01"
-                fieldname = "SA01_Nr"
-                coll.Add(fieldname)
+                coll.Add("SA01_Nr")
             Case "T065"
-                fieldname = "T065_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T065_ID"
-                coll.Add(fieldname)
+                coll.Add("T065_FirmaNr")
+                coll.Add("T065_ID")
             Case "T900"
-                fieldname = "T900_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T900_FieldName"
-                coll.Add(fieldname)
+                coll.Add("T900_FirmaNr")
+                coll.Add("T900_FieldName")
             Case "T901"
-                fieldname = "T901_Nr"
-                coll.Add(fieldname)
+                coll.Add("T901_Nr")
             Case "T902"
-                fieldname = "T902_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T902_Nr"
-                coll.Add(fieldname)
+                coll.Add("T902_FirmaNr")
+                coll.Add("T902_Nr")
             Case "T903"
-                fieldname = "T903_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T903_Nr"
-                coll.Add(fieldname)
+                coll.Add("T903_FirmaNr")
+                coll.Add("T903_Nr")
             Case "T904"
-                fieldname = "T904_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T904_Nr"
-                coll.Add(fieldname)
+                coll.Add("T904_FirmaNr")
+                coll.Add("T904_Nr")
             Case "T905"
-                fieldname = "T905_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T905_Nr"
-                coll.Add(fieldname)
+                coll.Add("T905_FirmaNr")
+                coll.Add("T905_Nr")
             Case "T910"
-                fieldname = "T910_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T910_Nr"
-                coll.Add(fieldname)
+                coll.Add("T910_FirmaNr")
+                coll.Add("T910_Nr")
             Case "T911"
-                fieldname = "T911_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T911_Nr"
-                coll.Add(fieldname)
+                coll.Add("T911_FirmaNr")
+                coll.Add("T911_Nr")
             Case "T913"
-                fieldname = "T913_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T913_Nr"
-                coll.Add(fieldname)
+                coll.Add("T913_FirmaNr")
+                coll.Add("T913_Nr")
             Case "T914"
-                fieldname = "T914_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T914_Nr"
-                coll.Add(fieldname)
+                coll.Add("T914_FirmaNr")
+                coll.Add("T914_Nr")
             Case "T915"
-                fieldname = "T915_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T915_Zeitart"
-                coll.Add(fieldname)
-                fieldname = "T915_Arg"
-                coll.Add(fieldname)
+                coll.Add("T915_FirmaNr")
+                coll.Add("T915_Zeitart")
+                coll.Add("T915_Arg")
             Case "T916"
-                fieldname = "T916_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T916_Nr"
-                coll.Add(fieldname)
+                coll.Add("T916_FirmaNr")
+                coll.Add("T916_Nr")
             Case "T917"
-                fieldname = "T917_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T917_Nr"
-                coll.Add(fieldname)
-                fieldname = "T917_GueltigAb"
-                coll.Add(fieldname)
+                coll.Add("T917_FirmaNr")
+                coll.Add("T917_Nr")
+                coll.Add("T917_GueltigAb")
             Case "T918"
-                fieldname = "T918_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T918_Nr"
-                coll.Add(fieldname)
-                fieldname = "T918_GueltigAb"
-                coll.Add(fieldname)
-                fieldname = "T918_LfdNr"
-                coll.Add(fieldname)
+                coll.Add("T918_FirmaNr")
+                coll.Add("T918_Nr")
+                coll.Add("T918_GueltigAb")
+                coll.Add("T918_LfdNr")
             Case "T919"
-                fieldname = "T919_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T919_SFolge"
-                coll.Add(fieldname)
-                fieldname = "T919_Satzart"
-                coll.Add(fieldname)
-                fieldname = "T919_SatzartNext"
-                coll.Add(fieldname)
-                fieldname = "T919_Time"
-                coll.Add(fieldname)
+                coll.Add("T919_FirmaNr")
+                coll.Add("T919_SFolge")
+                coll.Add("T919_Satzart")
+                coll.Add("T919_SatzartNext")
+                coll.Add("T919_Time")
             Case "T920"
-                fieldname = "T920_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T920_Nr"
-                coll.Add(fieldname)
-                fieldname = "T920_GueltigAb"
-                coll.Add(fieldname)
+                coll.Add("T920_FirmaNr")
+                coll.Add("T920_Nr")
+                coll.Add("T920_GueltigAb")
             Case "T921"
-                fieldname = "T921_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T921_Nr"
-                coll.Add(fieldname)
-                fieldname = "T921_TagesGruppe"
-                coll.Add(fieldname)
-                fieldname = "T921_GueltigAb"
-                coll.Add(fieldname)
-                fieldname = "T921_Schicht"
-                coll.Add(fieldname)
+                coll.Add("T921_FirmaNr")
+                coll.Add("T921_Nr")
+                coll.Add("T921_TagesGruppe")
+                coll.Add("T921_GueltigAb")
+                coll.Add("T921_Schicht")
             Case "T922"
-                fieldname = "T922_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T922_Nr"
-                coll.Add(fieldname)
+                coll.Add("T922_FirmaNr")
+                coll.Add("T922_Nr")
             Case "T923"
-                fieldname = "T923_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T923_Nr"
-                coll.Add(fieldname)
+                coll.Add("T923_FirmaNr")
+                coll.Add("T923_Nr")
             Case "T924"
-                fieldname = "T924_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T924_RundGrp"
-                coll.Add(fieldname)
-                fieldname = "T924_Snaechste"
-                coll.Add(fieldname)
-                fieldname = "T924_Sakt"
-                coll.Add(fieldname)
-                fieldname = "T924_Sfolge"
-                coll.Add(fieldname)
+                coll.Add("T924_FirmaNr")
+                coll.Add("T924_RundGrp")
+                coll.Add("T924_Snaechste")
+                coll.Add("T924_Sakt")
+                coll.Add("T924_Sfolge")
             Case "T925"
-                fieldname = "T925_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T925_Nr"
-                coll.Add(fieldname)
+                coll.Add("T925_FirmaNr")
+                coll.Add("T925_Nr")
             Case "T926"
-                fieldname = "T926_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T926_Nr"
-                coll.Add(fieldname)
+                coll.Add("T926_FirmaNr")
+                coll.Add("T926_Nr")
             Case "T927"
-                fieldname = "T927_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T927_Nr"
-                coll.Add(fieldname)
-                fieldname = "T927_LAZusch"
-                coll.Add(fieldname)
-                fieldname = "T927_Kst"
-                coll.Add(fieldname)
-                fieldname = "T927_LfNr"
-                coll.Add(fieldname)
+                coll.Add("T927_FirmaNr")
+                coll.Add("T927_Nr")
+                coll.Add("T927_LAZusch")
+                coll.Add("T927_Kst")
+                coll.Add("T927_LfNr")
             Case "T928"
-                fieldname = "T928_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T928_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T928_Kst"
-                coll.Add(fieldname)
-                fieldname = "T928_Zeitart"
-                coll.Add(fieldname)
+                coll.Add("T928_FirmaNr")
+                coll.Add("T928_PersNr")
+                coll.Add("T928_Kst")
+                coll.Add("T928_Zeitart")
             Case "T930"
-                fieldname = "T930_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T930_GRNr"
-                coll.Add(fieldname)
+                coll.Add("T930_FirmaNr")
+                coll.Add("T930_GRNr")
             Case "T931"
-                fieldname = "T931_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T931_GRNR"
-                coll.Add(fieldname)
-                fieldname = "T931_AbDat"
-                coll.Add(fieldname)
-                fieldname = "T931_GRNRAbh"
-                coll.Add(fieldname)
+                coll.Add("T931_FirmaNr")
+                coll.Add("T931_GRNR")
+                coll.Add("T931_AbDat")
+                coll.Add("T931_GRNRAbh")
             Case "T939"
-                fieldname = "T939_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T939_Datum"
-                coll.Add(fieldname)
-                fieldname = "T939_PersNr"
-                coll.Add(fieldname)
+                coll.Add("T939_FirmaNr")
+                coll.Add("T939_Datum")
+                coll.Add("T939_PersNr")
             Case "T940"
-                fieldname = "T940_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T940_KalID"
-                coll.Add(fieldname)
-                fieldname = "T940_Datum"
-                coll.Add(fieldname)
+                coll.Add("T940_FirmaNr")
+                coll.Add("T940_KalID")
+                coll.Add("T940_Datum")
             Case "T941"
-                fieldname = "T941_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T941_Nr"
-                coll.Add(fieldname)
+                coll.Add("T941_FirmaNr")
+                coll.Add("T941_Nr")
             Case "T942"
-                fieldname = "T942_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T942_Nr"
-                coll.Add(fieldname)
-                fieldname = "T942_Datum"
-                coll.Add(fieldname)
+                coll.Add("T942_FirmaNr")
+                coll.Add("T942_Nr")
+                coll.Add("T942_Datum")
             Case "T943"
-                fieldname = "T943_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T943_Nr"
-                coll.Add(fieldname)
+                coll.Add("T943_FirmaNr")
+                coll.Add("T943_Nr")
             Case "T944"
-                fieldname = "T944_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T944_Nr"
-                coll.Add(fieldname)
-                fieldname = "T944_Datum"
-                coll.Add(fieldname)
-                fieldname = "T944_LfdNr"
-                coll.Add(fieldname)
+                coll.Add("T944_FirmaNr")
+                coll.Add("T944_Nr")
+                coll.Add("T944_Datum")
+                coll.Add("T944_LfdNr")
             Case "T945"
-                fieldname = "T945_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T945_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T945_LAKonto"
-                coll.Add(fieldname)
-                fieldname = "T945_Datum"
-                coll.Add(fieldname)
-                fieldname = "T945_Lohnart"
-                coll.Add(fieldname)
+                coll.Add("T945_FirmaNr")
+                coll.Add("T945_PersNr")
+                coll.Add("T945_LAKonto")
+                coll.Add("T945_Datum")
+                coll.Add("T945_Lohnart")
             Case "T946"
-                fieldname = "T946_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T946_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T946_Datum"
-                coll.Add(fieldname)
-                fieldname = "T946_Ulart"
-                coll.Add(fieldname)
-                fieldname = "T946_Kategorie"
-                coll.Add(fieldname)
+                coll.Add("T946_FirmaNr")
+                coll.Add("T946_PersNr")
+                coll.Add("T946_Datum")
+                coll.Add("T946_Ulart")
+                coll.Add("T946_Kategorie")
             Case "T947"
-                fieldname = "T947_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T947_Nr"
-                coll.Add(fieldname)
+                coll.Add("T947_FirmaNr")
+                coll.Add("T947_Nr")
             Case "T948"
-                fieldname = "T948_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T948_Nr"
-                coll.Add(fieldname)
+                coll.Add("T948_FirmaNr")
+                coll.Add("T948_Nr")
             Case "T949"
-                fieldname = "T949_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T949_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T949_Periode"
-                coll.Add(fieldname)
+                coll.Add("T949_FirmaNr")
+                coll.Add("T949_PersNr")
+                coll.Add("T949_Periode")
             ' Example: "t950" with no primary key found gives Count 4, with item 1 "T950_FirmaNr",
             ' item 2 "T950_DatumTS", item 3 "T950_PersNr" and item 4 "T950_Satzart".
             Case "T950"
-                fieldname = "T950_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T950_DatumTS"
-                coll.Add(fieldname)
-                fieldname = "T950_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T950_Satzart"
-                coll.Add(fieldname)
+                coll.Add("T950_FirmaNr")
+                coll.Add("T950_DatumTS")
+                coll.Add("T950_PersNr")
+                coll.Add("T950_Satzart")
             Case "T951"
-                fieldname = "T951_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T951_DatumTS"
-                coll.Add(fieldname)
-                fieldname = "T951_PersNr"
-                coll.Add(fieldname)
+                coll.Add("T951_FirmaNr")
+                coll.Add("T951_DatumTS")
+                coll.Add("T951_PersNr")
             Case "T952"
-                fieldname = "T952_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T952_KalID"
-                coll.Add(fieldname)
-                fieldname = "T952_PerioID"
-                coll.Add(fieldname)
-                fieldname = "T952_PersNR"
-                coll.Add(fieldname)
-                fieldname = "T952_Zeitart"
-                coll.Add(fieldname)
+                coll.Add("T952_FirmaNr")
+                coll.Add("T952_KalID")
+                coll.Add("T952_PerioID")
+                coll.Add("T952_PersNR")
+                coll.Add("T952_Zeitart")
             Case "T953"
-                fieldname = "T953_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T953_Nr"
-                coll.Add(fieldname)
+                coll.Add("T953_FirmaNr")
+                coll.Add("T953_Nr")
             Case "T954"
-                fieldname = "T954_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T954_Nr"
-                coll.Add(fieldname)
+                coll.Add("T954_FirmaNr")
+                coll.Add("T954_Nr")
             Case "T957"
-                fieldname = "T957_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T957_Nr"
-                coll.Add(fieldname)
-                fieldname = "T957_Datum"
-                coll.Add(fieldname)
+                coll.Add("T957_FirmaNr")
+                coll.Add("T957_Nr")
+                coll.Add("T957_Datum")
             Case "T966"
-                fieldname = "T966_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T966_Nr"
-                coll.Add(fieldname)
+                coll.Add("T966_FirmaNr")
+                coll.Add("T966_Nr")
             Case "T967"
-                fieldname = "T967_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T967_Nr"
-                coll.Add(fieldname)
+                coll.Add("T967_FirmaNr")
+                coll.Add("T967_Nr")
             Case "T986"
-                fieldname = "T986_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T986_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T986_Jahr"
-                coll.Add(fieldname)
+                coll.Add("T986_FirmaNr")
+                coll.Add("T986_PersNr")
+                coll.Add("T986_Jahr")
             Case "T990"
-                fieldname = "T990_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T990_Nr"
-                coll.Add(fieldname)
+                coll.Add("T990_FirmaNr")
+                coll.Add("T990_Nr")
             Case "T991"
-                fieldname = "T991_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "T991_PersNr"
-                coll.Add(fieldname)
-                fieldname = "T991_ZM"
-                coll.Add(fieldname)
+                coll.Add("T991_FirmaNr")
+                coll.Add("T991_PersNr")
+                coll.Add("T991_ZM")
             Case "TA01"
-                fieldname = "TA01_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA01_KD_AufNR"
-                coll.Add(fieldname)
+                coll.Add("TA01_FirmaNr")
+                coll.Add("TA01_KD_AufNR")
             Case "TA05"
-                fieldname = "TA05_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA05_FA_NR"
-                coll.Add(fieldname)
+                coll.Add("TA05_FirmaNr")
+                coll.Add("TA05_FA_NR")
             Case "TA06"
-                fieldname = "TA06_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA06_FA_NR"
-                coll.Add(fieldname)
-                fieldname = "TA06_FA_AGNr"
-                coll.Add(fieldname)
-                fieldname = "TA06_FA_Sort"
-                coll.Add(fieldname)
+                coll.Add("TA06_FirmaNr")
+                coll.Add("TA06_FA_NR")
+                coll.Add("TA06_FA_AGNr")
+                coll.Add("TA06_FA_Sort")
             Case "TA07"
-                fieldname = "TA07_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA07_BelegNr"
-                coll.Add(fieldname)
+                coll.Add("TA07_FirmaNr")
+                coll.Add("TA07_BelegNr")
             Case "TA20"
-                fieldname = "TA20_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA20_NR"
-                coll.Add(fieldname)
+                coll.Add("TA20_FirmaNr")
+                coll.Add("TA20_NR")
             Case "TA21"
-                fieldname = "TA21_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA21_NR"
-                coll.Add(fieldname)
+                coll.Add("TA21_FirmaNr")
+                coll.Add("TA21_NR")
             Case "TA22"
-                fieldname = "TA22_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA22_NR"
-                coll.Add(fieldname)
+                coll.Add("TA22_FirmaNr")
+                coll.Add("TA22_NR")
             Case "TA25"
-                fieldname = "TA25_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA25_AuArt"
-                coll.Add(fieldname)
-                fieldname = "TA25_EntlForm"
-                coll.Add(fieldname)
+                coll.Add("TA25_FirmaNr")
+                coll.Add("TA25_AuArt")
+                coll.Add("TA25_EntlForm")
             Case "TA27"
-                fieldname = "TA27_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA27_Nr"
-                coll.Add(fieldname)
+                coll.Add("TA27_FirmaNr")
+                coll.Add("TA27_Nr")
             Case "TA40"
-                fieldname = "TA40_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA40_Datum"
-                coll.Add(fieldname)
-                fieldname = "TA40_Schicht"
-                coll.Add(fieldname)
-                fieldname = "TA40_ArbMasch"
-                coll.Add(fieldname)
-                fieldname = "TA40_Nr"
-                coll.Add(fieldname)
-                fieldname = "TA40_Typ"
-                coll.Add(fieldname)
+                coll.Add("TA40_FirmaNr")
+                coll.Add("TA40_Datum")
+                coll.Add("TA40_Schicht")
+                coll.Add("TA40_ArbMasch")
+                coll.Add("TA40_Nr")
+                coll.Add("TA40_Typ")
             Case "TA50"
-                fieldname = "TA50_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA50_DatumTS"
-                coll.Add(fieldname)
-                fieldname = "TA50_BelegNr"
-                coll.Add(fieldname)
+                coll.Add("TA50_FirmaNr")
+                coll.Add("TA50_DatumTS")
+                coll.Add("TA50_BelegNr")
             Case "TA51"
-                fieldname = "TA51_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA51_AnfangTS"
-                coll.Add(fieldname)
-                fieldname = "TA51_PersNr"
-                coll.Add(fieldname)
-                fieldname = "TA51_BelegNr"
-                coll.Add(fieldname)
+                coll.Add("TA51_FirmaNr")
+                coll.Add("TA51_AnfangTS")
+                coll.Add("TA51_PersNr")
+                coll.Add("TA51_BelegNr")
             Case "TA52"
-                fieldname = "TA52_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA52_Datum"
-                coll.Add(fieldname)
-                fieldname = "TA52_PersNr"
-                coll.Add(fieldname)
+                coll.Add("TA52_FirmaNr")
+                coll.Add("TA52_Datum")
+                coll.Add("TA52_PersNr")
             Case "TA60"
-                fieldname = "TA60_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA60_Kst"
-                coll.Add(fieldname)
-                fieldname = "TA60_PersNr"
-                coll.Add(fieldname)
-                fieldname = "TA60_Datum"
-                coll.Add(fieldname)
-                fieldname = "TA60_EFG"
-                coll.Add(fieldname)
+                coll.Add("TA60_FirmaNr")
+                coll.Add("TA60_Kst")
+                coll.Add("TA60_PersNr")
+                coll.Add("TA60_Datum")
+                coll.Add("TA60_EFG")
             Case "TA61"
-                fieldname = "TA61_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA61_Kst"
-                coll.Add(fieldname)
-                fieldname = "TA61_PersNr"
-                coll.Add(fieldname)
-                fieldname = "TA61_Datum"
-                coll.Add(fieldname)
+                coll.Add("TA61_FirmaNr")
+                coll.Add("TA61_Kst")
+                coll.Add("TA61_PersNr")
+                coll.Add("TA61_Datum")
             Case "TA62"
-                fieldname = "TA62_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA62_Gruppe"
-                coll.Add(fieldname)
-                fieldname = "TA62_Datum"
-                coll.Add(fieldname)
+                coll.Add("TA62_FirmaNr")
+                coll.Add("TA62_Gruppe")
+                coll.Add("TA62_Datum")
             Case "TA63"
-                fieldname = "TA63_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA63_Kst"
-                coll.Add(fieldname)
-                fieldname = "TA63_Datum"
-                coll.Add(fieldname)
+                coll.Add("TA63_FirmaNr")
+                coll.Add("TA63_Kst")
+                coll.Add("TA63_Datum")
             Case "TA64"
-                fieldname = "TA64_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA64_Gruppe"
-                coll.Add(fieldname)
-                fieldname = "TA64_Datum"
-                coll.Add(fieldname)
+                coll.Add("TA64_FirmaNr")
+                coll.Add("TA64_Gruppe")
+                coll.Add("TA64_Datum")
             Case "TA65"
-                fieldname = "TA65_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA65_Nr"
-                coll.Add(fieldname)
+                coll.Add("TA65_FirmaNr")
+                coll.Add("TA65_Nr")
             Case "TA66"
-                fieldname = "TA66_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA66_Kst"
-                coll.Add(fieldname)
-                fieldname = "TA66_GueltigAb"
-                coll.Add(fieldname)
-                fieldname = "TA66_Lfdnr"
-                coll.Add(fieldname)
+                coll.Add("TA66_FirmaNr")
+                coll.Add("TA66_Kst")
+                coll.Add("TA66_GueltigAb")
+                coll.Add("TA66_Lfdnr")
             Case "TA70"
-                fieldname = "TA70_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA70_Periode"
-                coll.Add(fieldname)
-                fieldname = "TA70_PersNr"
-                coll.Add(fieldname)
-                fieldname = "TA70_Kst"
-                coll.Add(fieldname)
+                coll.Add("TA70_FirmaNr")
+                coll.Add("TA70_Periode")
+                coll.Add("TA70_PersNr")
+                coll.Add("TA70_Kst")
             Case "TA80"
-                fieldname = "TA80_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "TA80_NR"
-                coll.Add(fieldname)
+                coll.Add("TA80_FirmaNr")
+                coll.Add("TA80_NR")
             Case "U901"
-                fieldname = "U901_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "U901_Nr"
-                coll.Add(fieldname)
+                coll.Add("U901_FirmaNr")
+                coll.Add("U901_Nr")
             Case "U910"
-                fieldname = "U910_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "U910_Nr"
-                coll.Add(fieldname)
+                coll.Add("U910_FirmaNr")
+                coll.Add("U910_Nr")
             Case "U952"
-                fieldname = "U952_FirmaNr"
-                coll.Add(fieldname)
-                fieldname = "U952_Datum"
-                coll.Add(fieldname)
-                fieldname = "U952_PersNr"
-                coll.Add(fieldname)
+                coll.Add("U952_FirmaNr")
+                coll.Add("U952_Datum")
+                coll.Add("U952_PersNr")
         End Select
 
         ' Reached with a filled list for a known code, or with Count 0 for an unknown one. The
