@@ -40,7 +40,7 @@ Partial Public Class TimeRecordData
         '******************************************
         Dim b As System.Boolean = True
         Dim dbCmd As System.Data.IDbCommand = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim NowTxt As String = ""
         Dim ADatumTes As String
 
@@ -55,79 +55,79 @@ Partial Public Class TimeRecordData
         Dim iGenehmig As Integer = 0
         If AGenehmigung = True Then iGenehmig = 1
 
-        dbName = "Insert into T944_Tagestypen ("
-        dbName = dbName & " T944_FirmaNr"
-        dbName = dbName & ",T944_Nr"
-        dbName = dbName & ",T944_Datum"
-        dbName = dbName & ",T944_LfdNr"
-        dbName = dbName & ",T944_Bez"
-        dbName = dbName & ",T944_Lohnart"
-        dbName = dbName & ",T944_KontoKn"
-        dbName = dbName & ",T944_IstzeitKn"
-        dbName = dbName & ",T944_Typ"
-        dbName = dbName & ",T944_UlKonto"
-        dbName = dbName & ",T944_DauerVon"
-        dbName = dbName & ",T944_DauerBis"
-        dbName = dbName & ",T944_ZeitVon"
-        dbName = dbName & ",T944_ZeitBis"
+        sSql = "Insert into T944_Tagestypen ("
+        sSql = sSql & " T944_FirmaNr"
+        sSql = sSql & ",T944_Nr"
+        sSql = sSql & ",T944_Datum"
+        sSql = sSql & ",T944_LfdNr"
+        sSql = sSql & ",T944_Bez"
+        sSql = sSql & ",T944_Lohnart"
+        sSql = sSql & ",T944_KontoKn"
+        sSql = sSql & ",T944_IstzeitKn"
+        sSql = sSql & ",T944_Typ"
+        sSql = sSql & ",T944_UlKonto"
+        sSql = sSql & ",T944_DauerVon"
+        sSql = sSql & ",T944_DauerBis"
+        sSql = sSql & ",T944_ZeitVon"
+        sSql = sSql & ",T944_ZeitBis"
 
-        dbName = dbName & ",T944_Genehmigung"
-        dbName = dbName & ",T944_Aktiv"
-        dbName = dbName & ",T944_Aenderung"  'neu
-        dbName = dbName & ",T944_Anlage"  'neu
-        dbName = dbName & ",T944_User"
-        dbName = dbName & " ) Values ("
-        dbName = dbName & "'" & SystemConfig.G_Comp.Nr & "'"
-        dbName = dbName & "," & APersNr.ToString
-        dbName = dbName & ",'" & ADatumTes & "'"
-        dbName = dbName & "," & ALfdNr.ToString
-        dbName = dbName & ",'" & SqlText(ABez) & "'"
-        dbName = dbName & ",'" & SqlText(ALohnart) & "'"
-        dbName = dbName & ",'" & SqlText(AKontoKn) & "'"
-        dbName = dbName & ",'" & SqlText(AIstZeitKn) & "'"
-        dbName = dbName & ",'" & SqlText(ATyp) & "'"
-        dbName = dbName & ",'" & SqlText(AUlKonto) & "'"
+        sSql = sSql & ",T944_Genehmigung"
+        sSql = sSql & ",T944_Aktiv"
+        sSql = sSql & ",T944_Aenderung"  'neu
+        sSql = sSql & ",T944_Anlage"  'neu
+        sSql = sSql & ",T944_User"
+        sSql = sSql & " ) Values ("
+        sSql = sSql & "'" & SystemConfig.G_Comp.Nr & "'"
+        sSql = sSql & "," & APersNr.ToString
+        sSql = sSql & ",'" & ADatumTes & "'"
+        sSql = sSql & "," & ALfdNr.ToString
+        sSql = sSql & ",'" & SqlText(ABez) & "'"
+        sSql = sSql & ",'" & SqlText(ALohnart) & "'"
+        sSql = sSql & ",'" & SqlText(AKontoKn) & "'"
+        sSql = sSql & ",'" & SqlText(AIstZeitKn) & "'"
+        sSql = sSql & ",'" & SqlText(ATyp) & "'"
+        sSql = sSql & ",'" & SqlText(AUlKonto) & "'"
         ' Double.ToString follows the current culture. With a comma as decimal separator, 7.5
         ' gives "7,5", which the value list would read as two values, so the comma becomes a dot.
-        dbName = dbName & "," & Replace(ADauerVon.ToString, ",", ".")
-        dbName = dbName & "," & Replace(ADauerBis.ToString, ",", ".")
+        sSql = sSql & "," & Replace(ADauerVon.ToString, ",", ".")
+        sSql = sSql & "," & Replace(ADauerBis.ToString, ",", ".")
         ' A missing time and "00:00:00" are both stored as NULL, so a time of exactly midnight is
         ' never written.
         If AZeitVon IsNot DBNull.Value Then
             If AZeitVon = "00:00:00" Then
-                dbName = dbName & ",NULL"
+                sSql = sSql & ",NULL"
             Else
-                dbName = dbName & ",'" & SqlText(AZeitVon) & "'"
+                sSql = sSql & ",'" & SqlText(AZeitVon) & "'"
             End If
         Else
-            dbName = dbName & ",NULL"
+            sSql = sSql & ",NULL"
         End If
         If AZeitBis IsNot DBNull.Value Then
             If AZeitBis = "00:00:00" Then
-                dbName = dbName & ",NULL"
+                sSql = sSql & ",NULL"
             Else
-                dbName = dbName & ",'" & SqlText(AZeitBis) & "'"
+                sSql = sSql & ",'" & SqlText(AZeitBis) & "'"
             End If
         Else
-            dbName = dbName & ",NULL"
+            sSql = sSql & ",NULL"
         End If
-        dbName = dbName & "," & iGenehmig.ToString
-        dbName = dbName & "," & iAktiv.ToString
+        sSql = sSql & "," & iGenehmig.ToString
+        sSql = sSql & "," & iAktiv.ToString
         ' Change and creation stamps get the same moment on insert. Updates rewrite only
         ' T944_Aenderung, which keeps the creation stamp.
-        dbName = dbName & ",'" & NowTxt & "'"
-        dbName = dbName & ",'" & NowTxt & "'"
-        dbName = dbName & ",'" & SystemConfig.G_User.UserId & "'"
-        dbName = dbName & ")"
+        sSql = sSql & ",'" & NowTxt & "'"
+        sSql = sSql & ",'" & NowTxt & "'"
+        sSql = sSql & ",'" & SystemConfig.G_User.UserId & "'"
+        sSql = sSql & ")"
 
         Try
             dbCmd = SysVar.DBCon.CreateCommand
-            dbCmd.CommandText = dbName
+            dbCmd.CommandText = sSql
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
             ' A failed insert is logged, with the full statement text, and gives False; it is not
             ' rethrown.
-            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Insert  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
+            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Insert  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & sSql)
             b = False
         End Try
         If dbCmd IsNot Nothing Then dbCmd.Dispose()
@@ -160,7 +160,7 @@ Partial Public Class TimeRecordData
         '******************************************
         Dim b As System.Boolean = True
         Dim dbCmd As System.Data.IDbCommand = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim NowTxt As String = ""
         Dim ADatumTes As String
 
@@ -174,51 +174,51 @@ Partial Public Class TimeRecordData
         Dim iGenehmig As Integer = 0
         If AGenehmigung = True Then iGenehmig = 1
 
-        dbName = "Update T944_Tagestypen Set "
-        dbName = dbName & " T944_Bez = '" & SqlText(ABez) & "'"
-        dbName = dbName & ",T944_Lfdnr = " & ALfdNr.ToString
-        dbName = dbName & ",T944_Lohnart= '" & SqlText(ALohnart) & "'"
-        dbName = dbName & ",T944_KontoKn= '" & SqlText(AKontoKn) & "'"
-        dbName = dbName & ",T944_IstzeitKn= '" & SqlText(AIstZeitKn) & "'"
-        dbName = dbName & ",T944_Typ= '" & SqlText(ATyp) & "'"
-        dbName = dbName & ",T944_UlKonto= '" & SqlText(AUlKonto) & "'"
-        dbName = dbName & ",T944_DauerVon = " & Replace(ADauerVon.ToString, ",", ".")
-        dbName = dbName & ",T944_DauerBis= " & Replace(ADauerBis.ToString, ",", ".")
+        sSql = "Update T944_Tagestypen Set "
+        sSql = sSql & " T944_Bez = '" & SqlText(ABez) & "'"
+        sSql = sSql & ",T944_Lfdnr = " & ALfdNr.ToString
+        sSql = sSql & ",T944_Lohnart= '" & SqlText(ALohnart) & "'"
+        sSql = sSql & ",T944_KontoKn= '" & SqlText(AKontoKn) & "'"
+        sSql = sSql & ",T944_IstzeitKn= '" & SqlText(AIstZeitKn) & "'"
+        sSql = sSql & ",T944_Typ= '" & SqlText(ATyp) & "'"
+        sSql = sSql & ",T944_UlKonto= '" & SqlText(AUlKonto) & "'"
+        sSql = sSql & ",T944_DauerVon = " & Replace(ADauerVon.ToString, ",", ".")
+        sSql = sSql & ",T944_DauerBis= " & Replace(ADauerBis.ToString, ",", ".")
         If AZeitVon IsNot DBNull.Value Then
             If AZeitVon = "00:00:00" Then
-                dbName = dbName & ",T944_ZeitVon= NULL"
+                sSql = sSql & ",T944_ZeitVon= NULL"
             Else
-                dbName = dbName & ",T944_ZeitVon= '" & SqlText(AZeitVon) & "'"
+                sSql = sSql & ",T944_ZeitVon= '" & SqlText(AZeitVon) & "'"
             End If
         Else
-            dbName = dbName & ",T944_ZeitVon= NULL"
+            sSql = sSql & ",T944_ZeitVon= NULL"
         End If
         If AZeitBis IsNot DBNull.Value Then
             If AZeitBis = "00:00:00" Then
-                dbName = dbName & ",T944_ZeitBis= NULL"
+                sSql = sSql & ",T944_ZeitBis= NULL"
             Else
-                dbName = dbName & ",T944_ZeitBis= '" & SqlText(AZeitBis) & "'"
+                sSql = sSql & ",T944_ZeitBis= '" & SqlText(AZeitBis) & "'"
             End If
         Else
-            dbName = dbName & ",T944_ZeitBis= NULL"
+            sSql = sSql & ",T944_ZeitBis= NULL"
         End If
-        dbName = dbName & ",T944_Genehmigung = " & iGenehmig.ToString
-        dbName = dbName & ",T944_Aktiv = " & iAktiv.ToString
-        dbName = dbName & ",T944_Aenderung= '" & NowTxt & "'"
-        dbName = dbName & ",T944_User= '" & SystemConfig.G_User.UserId & "'"
-        dbName = dbName & " where "
-        dbName = dbName & " T944_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
-        dbName = dbName & " and T944_Nr = " & APersNr.ToString
-        dbName = dbName & " and T944_Datum = '" & ADatumTes & "'"
+        sSql = sSql & ",T944_Genehmigung = " & iGenehmig.ToString
+        sSql = sSql & ",T944_Aktiv = " & iAktiv.ToString
+        sSql = sSql & ",T944_Aenderung= '" & NowTxt & "'"
+        sSql = sSql & ",T944_User= '" & SystemConfig.G_User.UserId & "'"
+        sSql = sSql & " where "
+        sSql = sSql & " T944_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
+        sSql = sSql & " and T944_Nr = " & APersNr.ToString
+        sSql = sSql & " and T944_Datum = '" & ADatumTes & "'"
         ' The row is found by its previous number AOldLfdnNr, while the Set clause may give it the
         ' new ALfdNr.
-        dbName = dbName & " and T944_LfdNr = " & AOldLfdnNr.ToString
+        sSql = sSql & " and T944_LfdNr = " & AOldLfdnNr.ToString
         Try
             dbCmd = SysVar.DBCon.CreateCommand
-            dbCmd.CommandText = dbName
+            dbCmd.CommandText = sSql
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
-            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Update  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & dbName)
+            RaiseEvent OnLog("ks001.T944Insert", "IztErrLog", Now.ToString & "  --  Fehler bei ks001.T944Update  Nr>" & APersNr.ToString & " Tag: " & ADatumTes & "  " & sSql)
             b = False
         End Try
         If dbCmd IsNot Nothing Then dbCmd.Dispose()
@@ -230,7 +230,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function T944Del(ByVal APersNr As Long, ByVal ADatum As Date, ByVal ALfdNr As Integer) As Boolean
         Dim dbCmd As System.Data.IDbCommand = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim ADatumTes As String
         Dim Ret As Boolean = True
 
@@ -240,13 +240,13 @@ Partial Public Class TimeRecordData
         dbCmd = SysVar.DBCon.CreateCommand
 
         Try
-            dbName = "Delete T944_Tagestypen where "
-            dbName = dbName & " T944_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
-            dbName = dbName & " and T944_Nr = " & APersNr.ToString
-            dbName = dbName & " and T944_Datum = '" & ADatumTes & "'"
-            dbName = dbName & " and T944_LfdNr = " & ALfdNr.ToString
+            sSql = "Delete T944_Tagestypen where "
+            sSql = sSql & " T944_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
+            sSql = sSql & " and T944_Nr = " & APersNr.ToString
+            sSql = sSql & " and T944_Datum = '" & ADatumTes & "'"
+            sSql = sSql & " and T944_LfdNr = " & ALfdNr.ToString
 
-            dbCmd.CommandText = dbName
+            dbCmd.CommandText = sSql
             dbCmd.ExecuteNonQuery()
 
         Catch ex As Exception
@@ -266,7 +266,7 @@ Partial Public Class TimeRecordData
                                   ByVal AGlTyp As String, _
                                   ByVal AVorgang As String) As Boolean
         Dim dbCmd As System.Data.IDbCommand = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim ADatumTes As String
         Dim Ret As Boolean = True
         Dim myGlTyp As String = AGlTyp
@@ -286,25 +286,25 @@ Partial Public Class TimeRecordData
         dbCmd = SysVar.DBCon.CreateCommand
 
         Try
-            dbName = "Delete T945_Gleitzeitkonto where "
-            dbName = dbName & " T945_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "
-            dbName = dbName & " and T945_PersNr = " & APersNr.ToString
+            sSql = "Delete T945_Gleitzeitkonto where "
+            sSql = sSql & " T945_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "
+            sSql = sSql & " and T945_PersNr = " & APersNr.ToString
 
             'bei delOutDays nicht vorhanden
             If AGlTyp.Length > 0 Then
                 ' This filter is added only for a non-empty AGlTyp. Without it, every account's
                 ' rows with this Vorgang for that person and day are deleted.
-                dbName = dbName & " and T945_LAKonto = '" & SqlText(myGlTyp) & "'"
+                sSql = sSql & " and T945_LAKonto = '" & SqlText(myGlTyp) & "'"
             End If
 
-            dbName = dbName & " and T945_Vorgang = '" & SqlText(AVorgang) & "'"
+            sSql = sSql & " and T945_Vorgang = '" & SqlText(AVorgang) & "'"
             ' Compares only the date part, as text in SQL Server style 104 (dd.mm.yyyy), so any
             ' time stored in T945_Datum is ignored. It matches only while format 5 produces the
             ' same text.
-            dbName = dbName & " and Convert(nvarchar(10),T945_Datum,104) = '" & ADatumTes & "'"
+            sSql = sSql & " and Convert(nvarchar(10),T945_Datum,104) = '" & ADatumTes & "'"
 
 
-            dbCmd.CommandText = dbName
+            dbCmd.CommandText = sSql
             dbCmd.ExecuteNonQuery()
 
         Catch ex As Exception
@@ -319,17 +319,17 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function T947Get(ByRef AGlMinMax As String) As DataRow
         Dim dataRow As System.Data.DataRow = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim drow As DataRow = Nothing
 
-        dbName = "Select * from T947_GleitMinMax where "
-        dbName = dbName & " T947_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
-        dbName = dbName & " T947_Nr = '" & SqlText(AGlMinMax) & "'"
+        sSql = "Select * from T947_GleitMinMax where "
+        sSql = sSql & " T947_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
+        sSql = sSql & " T947_Nr = '" & SqlText(AGlMinMax) & "'"
 
-        ds = ContentFormatter.GetDataSql("T947_GleitMinMax", dbName, Da, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T947_GleitMinMax", sSql, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T947_GleitMinMax")
             If myTabl IsNot Nothing Then
@@ -348,17 +348,17 @@ Partial Public Class TimeRecordData
     Public Shared Function T948Get(ByRef AGlStdGehalt As String) As System.Data.DataRow
 
         Dim dataRow As System.Data.DataRow = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
         Dim drow As DataRow = Nothing
 
-        dbName = "Select * from T948_GleitStdGehalt where "
-        dbName = dbName & " T948_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
-        dbName = dbName & " T948_Nr = '" & SqlText(AGlStdGehalt) & "'"
+        sSql = "Select * from T948_GleitStdGehalt where "
+        sSql = sSql & " T948_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and "
+        sSql = sSql & " T948_Nr = '" & SqlText(AGlStdGehalt) & "'"
 
-        ds = ContentFormatter.GetDataSql("T948_GleitStdGehalt", dbName, Da, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T948_GleitStdGehalt", sSql, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T948_GleitStdGehalt")
             If myTabl IsNot Nothing Then
@@ -376,7 +376,7 @@ Partial Public Class TimeRecordData
                                  ByVal ARaz As Double) As Boolean
 
         Dim ret As Boolean = True
-        Dim dbName As String
+        Dim sSql As String
         Dim Da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dTable As DataTable = Nothing
@@ -386,36 +386,36 @@ Partial Public Class TimeRecordData
 
         NowTxt = DaltetecHelper.GetDate(3, Now, SysVar.G_SepDate, SysVar.G_SepTime, True)
 
-        dbName = "Insert into T949_RegelAz( "
-        dbName = dbName & " T949_FirmaNr"
-        dbName = dbName & ",T949_PersNr"
-        dbName = dbName & ",T949_Periode"
-        dbName = dbName & ",T949_RegelAz"
-        dbName = dbName & ",T949_AE"
-        dbName = dbName & ",T949_Aenderung"  'neu
-        dbName = dbName & ",T949_Anlage"  'neu
-        dbName = dbName & ",T949_User"
-        dbName = dbName & ") Values ( "
-        dbName = dbName & "'" & SystemConfig.G_Comp.Nr & "'"
-        dbName = dbName & "," & APersNr.ToString
-        dbName = dbName & ",'" & SqlText(APeriode) & "'"
-        dbName = dbName & "," & Replace(ARaz.ToString, ",", ".")
+        sSql = "Insert into T949_RegelAz( "
+        sSql = sSql & " T949_FirmaNr"
+        sSql = sSql & ",T949_PersNr"
+        sSql = sSql & ",T949_Periode"
+        sSql = sSql & ",T949_RegelAz"
+        sSql = sSql & ",T949_AE"
+        sSql = sSql & ",T949_Aenderung"  'neu
+        sSql = sSql & ",T949_Anlage"  'neu
+        sSql = sSql & ",T949_User"
+        sSql = sSql & ") Values ( "
+        sSql = sSql & "'" & SystemConfig.G_Comp.Nr & "'"
+        sSql = sSql & "," & APersNr.ToString
+        sSql = sSql & ",'" & SqlText(APeriode) & "'"
+        sSql = sSql & "," & Replace(ARaz.ToString, ",", ".")
         ' T949_AE is always written as an empty string.
-        dbName = dbName & ",'" & "" & "'"
-        dbName = dbName & ",'" & NowTxt & "' "
-        dbName = dbName & ",'" & NowTxt & "' "
-        dbName = dbName & ",'" & SystemConfig.G_User.UserId & "'"
-        dbName = dbName & ");"
+        sSql = sSql & ",'" & "" & "'"
+        sSql = sSql & ",'" & NowTxt & "' "
+        sSql = sSql & ",'" & NowTxt & "' "
+        sSql = sSql & ",'" & SystemConfig.G_User.UserId & "'"
+        sSql = sSql & ");"
 
         Try
             dbCmd = SysVar.DBCon.CreateCommand
-            dbCmd.CommandText = dbName
+            dbCmd.CommandText = sSql
             dbCmd.ExecuteNonQuery()
         Catch ex As Exception
             ret = False
             ' The failed statement is handed to the message store under "_Msg1" before the error
             ' event is raised.
-            SystemConfig.GCLV_Msg.Put(dbName, "_Msg1")
+            SystemConfig.GCLV_Msg.Put(sSql, "_Msg1")
             RaiseEvent OnErrorMsg("ks001.T949Insert", ex, "ks001.T949Insert", "MSG0029", "", "", Nothing)
         End Try
 
@@ -435,22 +435,22 @@ Partial Public Class TimeRecordData
         Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim NowTxt As String = DaltetecHelper.GetDate(3, ADatumTS, SysVar.G_SepDate, SysVar.G_SepTime, True)
         Dim NowTag As String = DaltetecHelper.GetDate(5, ADatumTS, SysVar.G_SepDate, SysVar.G_SepTime, True)
 
-        dbName = ""
-        dbName &= " Select top (1) * from dbo.TA50_FAErfassung"
-        dbName &= " where TA50_Persnr =" & APersnr.ToString & " "
-        dbName &= " and TA50_BelegNr ='" & SqlText(ABelegNr) & "' "
+        sSql = ""
+        sSql &= " Select top (1) * from dbo.TA50_FAErfassung"
+        sSql &= " where TA50_Persnr =" & APersnr.ToString & " "
+        sSql &= " and TA50_BelegNr ='" & SqlText(ABelegNr) & "' "
         ' Strictly earlier, so a record at exactly ADatumTS is not returned. The workday compared
         ' is the calendar date of ADatumTS.
-        dbName &= " and TA50_DatumTS < '" & NowTxt & "' "
-        dbName &= " and TA50_TagId = '" & NowTag & "' "
-        dbName &= " and TA50_firmaNR='" & SystemConfig.G_Comp.Nr & "' "
-        dbName &= " order by TA50_DatumTS desc"
+        sSql &= " and TA50_DatumTS < '" & NowTxt & "' "
+        sSql &= " and TA50_TagId = '" & NowTag & "' "
+        sSql &= " and TA50_firmaNR='" & SystemConfig.G_Comp.Nr & "' "
+        sSql &= " order by TA50_DatumTS desc"
 
-        ds = ContentFormatter.GetDataSql("TA50_FAErfassung", dbName, Da, ASqlCmd, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA50_FAErfassung", sSql, Da, ASqlCmd, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("TA50_FAErfassung")
             If myTabl IsNot Nothing Then
@@ -478,7 +478,7 @@ Partial Public Class TimeRecordData
         ' Daten des PersNr,TagId, SatzArt[K,G] lesen
         '******************************************
         Dim Ret As Boolean = False
-        Dim dbName As String
+        Dim sSql As String
         Dim Da As Object = Nothing
         Dim ds As System.Data.DataSet = Nothing
         Dim myTabl As System.Data.DataTable = Nothing
@@ -491,15 +491,15 @@ Partial Public Class TimeRecordData
         AIstZeit = 0.0
         ' Total of recorded plus correction time, leaving out kind "N". A SUM over no rows is NULL
         ' in SQL, and so is the whole total if every T951_KorZeit is NULL.
-        dbName = " Select (sum(T951_IstZeit) + sum(T951_KorZeit) ) as IstZeit"
-        dbName = dbName & " from dbo.T951_Buchungsdaten"
-        dbName = dbName & " where "
-        dbName = dbName & " T951_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
-        dbName = dbName & " and T951_PersNr = " & APersNr.ToString
-        dbName = dbName & " and T951_TagId = '" & ATagIdTxt & "'"
-        dbName = dbName & " and T951_Satzart <>'N'"
+        sSql = " Select (sum(T951_IstZeit) + sum(T951_KorZeit) ) as IstZeit"
+        sSql = sSql & " from dbo.T951_Buchungsdaten"
+        sSql = sSql & " where "
+        sSql = sSql & " T951_FirmaNr = '" & SystemConfig.G_Comp.Nr & "'"
+        sSql = sSql & " and T951_PersNr = " & APersNr.ToString
+        sSql = sSql & " and T951_TagId = '" & ATagIdTxt & "'"
+        sSql = sSql & " and T951_Satzart <>'N'"
 
-        ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, Da, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", sSql, Da, Nothing, "", Nothing)
         If ds IsNot Nothing Then
             myTabl = ds.Tables("T951_Buchungsdaten")
             If myTabl IsNot Nothing Then
@@ -693,24 +693,24 @@ Partial Public Class TimeRecordData
         Dim Da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dTable As DataTable = Nothing
-        Dim dbName As String
+        Dim sSql As String
         Dim ATagIdTxt As String
 
         Try
             'convert Tag
             ATagIdTxt = DaltetecHelper.GetDate(5, ATagId, SysVar.G_SepDate, SysVar.G_SepTime, True)
-            dbName = ""
-            dbName &= " Select top (1) T951_Firmanr,T951_PersNr,T951_DatumTS,T951_TagId,T951_Arbist,T951_Kst,T951_Taetigkeit"
-            dbName &= ",T951_Zeitart,T951_Satzart,T951_Schicht,T951_Herkunft "
-            dbName &= " from dbo.T951_Buchungsdaten"
-            dbName &= " where t951_Persnr =" & CStr(P_NR) & " "
-            dbName &= " and T951_TagId = '" & ATagIdTxt & "' "
-            dbName &= " and T951_firmaNR='" & SystemConfig.G_Comp.Nr & "' "
+            sSql = ""
+            sSql &= " Select top (1) T951_Firmanr,T951_PersNr,T951_DatumTS,T951_TagId,T951_Arbist,T951_Kst,T951_Taetigkeit"
+            sSql &= ",T951_Zeitart,T951_Satzart,T951_Schicht,T951_Herkunft "
+            sSql &= " from dbo.T951_Buchungsdaten"
+            sSql &= " where t951_Persnr =" & CStr(P_NR) & " "
+            sSql &= " and T951_TagId = '" & ATagIdTxt & "' "
+            sSql &= " and T951_firmaNR='" & SystemConfig.G_Comp.Nr & "' "
             ' Latest booking of the workday by timestamp, ignoring kind "N". Returns Nothing when
             ' none exists or the query fails, and errors are reported through OnErrorMsgEvent.
-            dbName &= " and T951_Satzart <> 'N'"
-            dbName &= " order by T951_DatumTS desc"
-            ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", dbName, Da, Nothing, "", Nothing)
+            sSql &= " and T951_Satzart <> 'N'"
+            sSql &= " order by T951_DatumTS desc"
+            ds = ContentFormatter.GetDataSql("T951_Buchungsdaten", sSql, Da, Nothing, "", Nothing)
         Catch ex As Exception
             RaiseEvent OnErrorMsg("ks001.T951LastBuchungTag", ex, "ks001.T951LastBuchungTag", "", "", "", Nothing)
         End Try
