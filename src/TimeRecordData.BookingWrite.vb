@@ -169,20 +169,20 @@ Partial Public Class TimeRecordData
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim row As DataRow = Nothing
-        Dim sqlcmd, dat_T951 As String
+        Dim sSql, dat_T951 As String
         Dim isNew As Boolean = True
 
         dat_T951 = GetDate(3, ADate, G_SepDate, G_SepTime, True)
 
-        sqlcmd = "Select T951_DatumTS,T951_Satzart from T951_Buchungsdaten"
-        sqlcmd = sqlcmd & " where "
-        sqlcmd = sqlcmd & " T951_Firmanr = '" & G_Comp.Nr & "'"
-        sqlcmd = sqlcmd & " and T951_Persnr = " & APersNr.ToString
+        sSql = "Select T951_DatumTS,T951_Satzart from T951_Buchungsdaten"
+        sSql = sSql & " where "
+        sSql = sSql & " T951_Firmanr = '" & G_Comp.Nr & "'"
+        sSql = sSql & " and T951_Persnr = " & APersNr.ToString
         ' This uses the same GetDate(3) text that T951Insert writes, so the duplicate check
         ' depends on both formatting the timestamp the same way.
-        sqlcmd = sqlcmd & " and T951_datumts = '" & dat_T951 & "'"
+        sSql = sSql & " and T951_datumts = '" & dat_T951 & "'"
 
-        ds = GetDataSql("T951_Buchungsdaten", sqlcmd, dummy, ASql_T951, "", Nothing)
+        ds = GetDataSql("T951_Buchungsdaten", sSql, dummy, ASql_T951, "", Nothing)
         If ds IsNot Nothing Then
             dt = ds.Tables("T951_Buchungsdaten")
             If dt IsNot Nothing Then
@@ -214,7 +214,7 @@ Partial Public Class TimeRecordData
     Public Shared Function T951Insert(ByVal ADate As Date, ByVal ATagId As Date, ByVal APersNr As Long,
                                        ByVal ASatzArt As String, ByVal AKst As String, ByVal AArbPlatz As String, ByVal ARueckNr As String, ByVal AMengeIst As Double, ByVal AZeitart As String, ByVal AHerkunft As String, ByVal AStatus As String, ByVal ATA29Nr As String, ByRef ASql_T951 As IDbCommand) As Boolean
         Dim ret As Boolean = True
-        Dim sqlcmd As String
+        Dim sSql As String
         Dim dat_T951, dat_T951_Tagid As String
         Dim upd As Integer = 0
         Dim tmp As String
@@ -236,110 +236,110 @@ Partial Public Class TimeRecordData
 
         ' An empty Satzart is stored with T951_KGAuto = 1; any other Satzart is stored with 0.
         If ASatzArt.Length = 0 Then upd = 1
-        sqlcmd = ""
-        sqlcmd = "INSERT INTO dbo.T951_Buchungsdaten ("
-        sqlcmd = sqlcmd & "T951_FirmaNR, "
-        sqlcmd = sqlcmd & "T951_DatumTS, "
-        sqlcmd = sqlcmd & "T951_RundAnf, "
-        sqlcmd = sqlcmd & "T951_RundEnd, "
-        sqlcmd = sqlcmd & "T951_TagId,"
+        sSql = ""
+        sSql = "INSERT INTO dbo.T951_Buchungsdaten ("
+        sSql = sSql & "T951_FirmaNR, "
+        sSql = sSql & "T951_DatumTS, "
+        sSql = sSql & "T951_RundAnf, "
+        sSql = sSql & "T951_RundEnd, "
+        sSql = sSql & "T951_TagId,"
 
-        sqlcmd = sqlcmd & "T951_PersNr, "
-        sqlcmd = sqlcmd & "T951_Satzart, "
-        sqlcmd = sqlcmd & "T951_Zeitart, "
-        sqlcmd = sqlcmd & "T951_Kst, "
+        sSql = sSql & "T951_PersNr, "
+        sSql = sSql & "T951_Satzart, "
+        sSql = sSql & "T951_Zeitart, "
+        sSql = sSql & "T951_Kst, "
 
-        sqlcmd = sqlcmd & "T951_Pause, "
-        sqlcmd = sqlcmd & "T951_PauseAbw, "
-        sqlcmd = sqlcmd & "T951_IstZeit, "
-        sqlcmd = sqlcmd & "T951_KorZeit, "
+        sSql = sSql & "T951_Pause, "
+        sSql = sSql & "T951_PauseAbw, "
+        sSql = sSql & "T951_IstZeit, "
+        sSql = sSql & "T951_KorZeit, "
 
-        sqlcmd = sqlcmd & "T951_Status, "
-        sqlcmd = sqlcmd & "T951_PruefStatus, "
-        sqlcmd = sqlcmd & "T951_Herkunft, "
+        sSql = sSql & "T951_Status, "
+        sSql = sSql & "T951_PruefStatus, "
+        sSql = sSql & "T951_Herkunft, "
 
-        sqlcmd = sqlcmd & "T951_Terminal, "
+        sSql = sSql & "T951_Terminal, "
 
-        sqlcmd = sqlcmd & " T951_Bemerkung, "     '20.04.07
-        sqlcmd = sqlcmd & " T951_AE, "            '20.04.07
-        sqlcmd = sqlcmd & " T951_AEA, "           '05.10.11
-        sqlcmd = sqlcmd & " T951_AEE, "           '05.10.11
-        sqlcmd = sqlcmd & " T951_KGAuto, "        '20.04.07
-        sqlcmd = sqlcmd & " T951_ArbIst, "        '20.04.07
-        sqlcmd = sqlcmd & " T951_RueckNr, "        '20.04.07
-        sqlcmd = sqlcmd & " T951_IstMenge, "        '20.04.07
-        sqlcmd = sqlcmd & " T951_Taetigkeit, "        '20.04.07
+        sSql = sSql & " T951_Bemerkung, "     '20.04.07
+        sSql = sSql & " T951_AE, "            '20.04.07
+        sSql = sSql & " T951_AEA, "           '05.10.11
+        sSql = sSql & " T951_AEE, "           '05.10.11
+        sSql = sSql & " T951_KGAuto, "        '20.04.07
+        sSql = sSql & " T951_ArbIst, "        '20.04.07
+        sSql = sSql & " T951_RueckNr, "        '20.04.07
+        sSql = sSql & " T951_IstMenge, "        '20.04.07
+        sSql = sSql & " T951_Taetigkeit, "        '20.04.07
 
-        sqlcmd = sqlcmd & "T951_Anlage, "
-        sqlcmd = sqlcmd & "T951_Aenderung, "
-        sqlcmd = sqlcmd & "T951_User "
+        sSql = sSql & "T951_Anlage, "
+        sSql = sSql & "T951_Aenderung, "
+        sSql = sSql & "T951_User "
 
         ' VALUES is positional, so its 29 entries must keep the order and count of the column list
         ' above. AArbPlatz lands in T951_ArbIst and ATA29Nr in T951_Taetigkeit.
-        sqlcmd = sqlcmd & ") VALUES ('"
-        sqlcmd = sqlcmd & G_Comp.Nr & "', "
-        sqlcmd = sqlcmd & "'" & dat_T951 & "', "
-        sqlcmd = sqlcmd & "'" & "', "
-        sqlcmd = sqlcmd & "'" & "', "
-        sqlcmd = sqlcmd & "'" & dat_T951_Tagid & "', "
+        sSql = sSql & ") VALUES ('"
+        sSql = sSql & G_Comp.Nr & "', "
+        sSql = sSql & "'" & dat_T951 & "', "
+        sSql = sSql & "'" & "', "
+        sSql = sSql & "'" & "', "
+        sSql = sSql & "'" & dat_T951_Tagid & "', "
 
-        sqlcmd = sqlcmd & APersNr.ToString & ", "
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(ASatzArt) & "', "                 ' ASatzart
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(ATZart) & "', "                   ' Zeitart
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(AKst) & "', "                     ' Kst
+        sSql = sSql & APersNr.ToString & ", "
+        sSql = sSql & "'" & SqlLiteralText(ASatzArt) & "', "                 ' ASatzart
+        sSql = sSql & "'" & SqlLiteralText(ATZart) & "', "                   ' Zeitart
+        sSql = sSql & "'" & SqlLiteralText(AKst) & "', "                     ' Kst
 
-        sqlcmd = sqlcmd & "0, "       ' pause
-        sqlcmd = sqlcmd & "0, "       ' pausa
-        sqlcmd = sqlcmd & "0, "       ' Istzeit
-        sqlcmd = sqlcmd & "0, "       ' KorrZeit
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(AStatus) & "', "       ' Status
+        sSql = sSql & "0, "       ' pause
+        sSql = sSql & "0, "       ' pausa
+        sSql = sSql & "0, "       ' Istzeit
+        sSql = sSql & "0, "       ' KorrZeit
+        sSql = sSql & "'" & SqlLiteralText(AStatus) & "', "       ' Status
 
-        sqlcmd = sqlcmd & "'" & "', "                   ' pruefstatus
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(AHerkunft) & "', "       ' Herkunft
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(G_HostName) & "', "       ' Terminal
+        sSql = sSql & "'" & "', "                   ' pruefstatus
+        sSql = sSql & "'" & SqlLiteralText(AHerkunft) & "', "       ' Herkunft
+        sSql = sSql & "'" & SqlLiteralText(G_HostName) & "', "       ' Terminal
 
-        sqlcmd = sqlcmd & "'" & "',"
-        sqlcmd = sqlcmd & "'" & "',"
+        sSql = sSql & "'" & "',"
+        sSql = sSql & "'" & "',"
 
-        sqlcmd = sqlcmd & "0,"
-        sqlcmd = sqlcmd & "0,"
+        sSql = sSql & "0,"
+        sSql = sSql & "0,"
 
-        sqlcmd = sqlcmd & upd.ToString & ", "
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(AArbPlatz) & "', "
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(ARueckNr) & "', "
+        sSql = sSql & upd.ToString & ", "
+        sSql = sSql & "'" & SqlLiteralText(AArbPlatz) & "', "
+        sSql = sSql & "'" & SqlLiteralText(ARueckNr) & "', "
         ' Double.ToString follows the current culture. Replacing the comma gives the decimal point
         ' the SQL text needs, so 2,5 becomes 2.5.
-        sqlcmd = sqlcmd & Replace(AMengeIst.ToString, ",", ".") & ", "
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(ATA29Nr) & "', "
+        sSql = sSql & Replace(AMengeIst.ToString, ",", ".") & ", "
+        sSql = sSql & "'" & SqlLiteralText(ATA29Nr) & "', "
 
 
         ' On insert, the creation time and the change time get the same timestamp.
-        sqlcmd = sqlcmd & "'" & cKorZeit & "', "
-        sqlcmd = sqlcmd & "'" & cKorZeit & "', "          ' T951_Aenderung
-        sqlcmd = sqlcmd & "'" & SqlLiteralText(Gs_User) & "'"
-        sqlcmd = sqlcmd & ")"
-        tmp = SQLDirect(sqlcmd, "T951Insert", ASql_T951)
+        sSql = sSql & "'" & cKorZeit & "', "
+        sSql = sSql & "'" & cKorZeit & "', "          ' T951_Aenderung
+        sSql = sSql & "'" & SqlLiteralText(Gs_User) & "'"
+        sSql = sSql & ")"
+        tmp = SQLDirect(sSql, "T951Insert", ASql_T951)
         If tmp.Length > 0 Then
-            RaiseEvent OnLog("ks001.T951Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951Insert", "ErrLog", tmp & Chr(13) & sSql)
         End If
 
         ' This runs even when the insert reported an error.
-        sqlcmd = "exec KSMaster.dbo.kspr_T951_MKG "
-        sqlcmd = sqlcmd & "'" & G_Comp.Nr & "',"
-        sqlcmd = sqlcmd & "'" & dat_T951 & "',"
-        sqlcmd = sqlcmd & "'" & dat_T951_Tagid & "', "
-        sqlcmd = sqlcmd & APersNr.ToString                     ' PersNr
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AKst) & "'"
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AArbPlatz) & "'"
+        sSql = "exec KSMaster.dbo.kspr_T951_MKG "
+        sSql = sSql & "'" & G_Comp.Nr & "',"
+        sSql = sSql & "'" & dat_T951 & "',"
+        sSql = sSql & "'" & dat_T951_Tagid & "', "
+        sSql = sSql & APersNr.ToString                     ' PersNr
+        sSql = sSql & ",'" & SqlLiteralText(AKst) & "'"
+        sSql = sSql & ",'" & SqlLiteralText(AArbPlatz) & "'"
 
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ASatzArt) & "'"       ' Satzart
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ATZart) & "'"         ' Zeitart1
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(G_HostName) & "'"       ' Terminal
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AHerkunft) & "'"        ' CallTyp
+        sSql = sSql & ",'" & SqlLiteralText(ASatzArt) & "'"       ' Satzart
+        sSql = sSql & ",'" & SqlLiteralText(ATZart) & "'"         ' Zeitart1
+        sSql = sSql & ",'" & SqlLiteralText(G_HostName) & "'"       ' Terminal
+        sSql = sSql & ",'" & SqlLiteralText(AHerkunft) & "'"        ' CallTyp
 
-        tmp = SQLDirect(sqlcmd, "T951Insert-kspr_T951_MKG", ASql_T951)
+        tmp = SQLDirect(sSql, "T951Insert-kspr_T951_MKG", ASql_T951)
         If tmp.Length > 0 Then
-            RaiseEvent OnLog("ks001.T951Insert-kspr_T951_MKG - not found?", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951Insert-kspr_T951_MKG - not found?", "ErrLog", tmp & Chr(13) & sSql)
         End If
 
         Return ret
@@ -352,7 +352,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Sub T951BD1Insert(ByVal ADate As Date, ByVal ATagId As Date, ByVal APersNr As Long, ByVal ASatzArt As String,
                     ByVal AKst As String, ByVal AArbPlatz As String, ByVal ARueckNr As String, ByVal AMengeIst As Double, ByVal AZeitart As String, ByVal AHerkunft As String, ByVal AStatus As String, ByVal ATA29Nr As String, ByVal AKGAuto As Integer)
-        Dim sqlcmd As String
+        Dim sSql As String
         Dim dat_T951, dat_T951_Tagid As String
         Dim tmp As String
         Dim cKorZeit As String
@@ -371,30 +371,30 @@ Partial Public Class TimeRecordData
         dat_T951 = GetDate(3, ADate, G_SepDate, G_SepTime, True)
         dat_T951_Tagid = GetDate(5, ATagId, G_SepDate, G_SepTime, True)
 
-        sqlcmd = "exec ksmaster.dbo.kspr_T951BD1Insert "
-        sqlcmd = sqlcmd & "'" & G_Comp.Nr & "'"             ' AFirma
-        sqlcmd = sqlcmd & ",'" & dat_T951 & "'"             ' ADateTS
-        sqlcmd = sqlcmd & ",'" & dat_T951_Tagid & "'"       ' AtagId
-        sqlcmd = sqlcmd & "," & APersNr.ToString            ' APersNr
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ASatzArt) & "'"             ' ASatzArt
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ATZart) & "'"               ' AZeitart1
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AKst) & "'"                 ' AKst
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AStatus) & "'"              ' AStatus
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AHerkunft) & "'"            ' AHerkunft
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(G_HostName) & "'"           ' ATerminal
-        sqlcmd = sqlcmd & "," & AKGAuto.ToString            ' AKGAuto
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AArbPlatz) & "'"            ' AArbeitsplatz
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ARueckNr) & "'"             ' ARrueckNr
-        sqlcmd = sqlcmd & "," & Replace(AMengeIst.ToString, ",", ".")            ' AMengeIst  13.4.11
+        sSql = "exec ksmaster.dbo.kspr_T951BD1Insert "
+        sSql = sSql & "'" & G_Comp.Nr & "'"             ' AFirma
+        sSql = sSql & ",'" & dat_T951 & "'"             ' ADateTS
+        sSql = sSql & ",'" & dat_T951_Tagid & "'"       ' AtagId
+        sSql = sSql & "," & APersNr.ToString            ' APersNr
+        sSql = sSql & ",'" & SqlLiteralText(ASatzArt) & "'"             ' ASatzArt
+        sSql = sSql & ",'" & SqlLiteralText(ATZart) & "'"               ' AZeitart1
+        sSql = sSql & ",'" & SqlLiteralText(AKst) & "'"                 ' AKst
+        sSql = sSql & ",'" & SqlLiteralText(AStatus) & "'"              ' AStatus
+        sSql = sSql & ",'" & SqlLiteralText(AHerkunft) & "'"            ' AHerkunft
+        sSql = sSql & ",'" & SqlLiteralText(G_HostName) & "'"           ' ATerminal
+        sSql = sSql & "," & AKGAuto.ToString            ' AKGAuto
+        sSql = sSql & ",'" & SqlLiteralText(AArbPlatz) & "'"            ' AArbeitsplatz
+        sSql = sSql & ",'" & SqlLiteralText(ARueckNr) & "'"             ' ARrueckNr
+        sSql = sSql & "," & Replace(AMengeIst.ToString, ",", ".")            ' AMengeIst  13.4.11
 
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ATA29Nr) & "'"              ' ATA29Nr
+        sSql = sSql & ",'" & SqlLiteralText(ATA29Nr) & "'"              ' ATA29Nr
 
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(Gs_User) & "'"               ' AErfass
+        sSql = sSql & ",'" & SqlLiteralText(Gs_User) & "'"               ' AErfass
 
 
-        tmp = SQLDirect(sqlcmd, "T951BD1Insert")
+        tmp = SQLDirect(sSql, "T951BD1Insert")
         If tmp.Length > 0 Then
-            RaiseEvent OnLog("ks001.T951BD1Insert", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951BD1Insert", "ErrLog", tmp & Chr(13) & sSql)
         End If
 
 
@@ -403,7 +403,7 @@ Partial Public Class TimeRecordData
     ' 17.08.15
     Public Shared Sub T951BD1InsertN(ByVal ADate As Date, ByVal ATagId As Date, ByVal APersNr As Long, ByVal ASatzArt As String,
                    ByVal AKst As String, ByVal AArbPlatz As String, ByVal ARueckNr As String, ByVal AMengeIst As Double, ByVal AZeitart As String, ByVal AHerkunft As String, ByVal AStatus As String, ByVal ATA29Nr As String, ByVal AKGAuto As Integer, ByVal AT909Platz As String)
-        Dim sqlcmd As String
+        Dim sSql As String
         Dim dat_T951, dat_T951_Tagid As String
         Dim tmp As String
         Dim cKorZeit As String
@@ -422,30 +422,30 @@ Partial Public Class TimeRecordData
 
         ' The argument list is the same as for kspr_T951BD1Insert, with AT909Platz added before
         ' AErfass. The order must match the procedure.
-        sqlcmd = "exec ksmaster.dbo.kspr_T951BD1InsertN "
-        sqlcmd = sqlcmd & "'" & G_Comp.Nr & "'"             ' AFirma
-        sqlcmd = sqlcmd & ",'" & dat_T951 & "'"             ' ADateTS
-        sqlcmd = sqlcmd & ",'" & dat_T951_Tagid & "'"       ' AtagId
-        sqlcmd = sqlcmd & "," & APersNr.ToString            ' APersNr
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ASatzArt) & "'"             ' ASatzArt
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ATZart) & "'"               ' AZeitart1
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AKst) & "'"                 ' AKst
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AStatus) & "'"              ' AStatus
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AHerkunft) & "'"            ' AHerkunft
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(G_HostName) & "'"           ' ATerminal
-        sqlcmd = sqlcmd & "," & AKGAuto.ToString            ' AKGAuto
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AArbPlatz) & "'"            ' AArbeitsplatz
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ARueckNr) & "'"             ' ARrueckNr
-        sqlcmd = sqlcmd & "," & Replace(AMengeIst.ToString, ",", ".")            ' AMengeIst  13.4.11
+        sSql = "exec ksmaster.dbo.kspr_T951BD1InsertN "
+        sSql = sSql & "'" & G_Comp.Nr & "'"             ' AFirma
+        sSql = sSql & ",'" & dat_T951 & "'"             ' ADateTS
+        sSql = sSql & ",'" & dat_T951_Tagid & "'"       ' AtagId
+        sSql = sSql & "," & APersNr.ToString            ' APersNr
+        sSql = sSql & ",'" & SqlLiteralText(ASatzArt) & "'"             ' ASatzArt
+        sSql = sSql & ",'" & SqlLiteralText(ATZart) & "'"               ' AZeitart1
+        sSql = sSql & ",'" & SqlLiteralText(AKst) & "'"                 ' AKst
+        sSql = sSql & ",'" & SqlLiteralText(AStatus) & "'"              ' AStatus
+        sSql = sSql & ",'" & SqlLiteralText(AHerkunft) & "'"            ' AHerkunft
+        sSql = sSql & ",'" & SqlLiteralText(G_HostName) & "'"           ' ATerminal
+        sSql = sSql & "," & AKGAuto.ToString            ' AKGAuto
+        sSql = sSql & ",'" & SqlLiteralText(AArbPlatz) & "'"            ' AArbeitsplatz
+        sSql = sSql & ",'" & SqlLiteralText(ARueckNr) & "'"             ' ARrueckNr
+        sSql = sSql & "," & Replace(AMengeIst.ToString, ",", ".")            ' AMengeIst  13.4.11
 
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(ATA29Nr) & "'"              ' ATA29Nr
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(AT909Platz) & "'"           ' AT909Platz
+        sSql = sSql & ",'" & SqlLiteralText(ATA29Nr) & "'"              ' ATA29Nr
+        sSql = sSql & ",'" & SqlLiteralText(AT909Platz) & "'"           ' AT909Platz
 
-        sqlcmd = sqlcmd & ",'" & SqlLiteralText(Gs_User) & "'"               ' AErfass
+        sSql = sSql & ",'" & SqlLiteralText(Gs_User) & "'"               ' AErfass
 
-        tmp = SQLDirect(sqlcmd, "T951BD1InsertN")
+        tmp = SQLDirect(sSql, "T951BD1InsertN")
         If tmp.Length > 0 Then
-            RaiseEvent OnLog("ks001.T951BD1InsertN", "ErrLog", tmp & Chr(13) & sqlcmd)
+            RaiseEvent OnLog("ks001.T951BD1InsertN", "ErrLog", tmp & Chr(13) & sSql)
         End If
 
 
