@@ -287,7 +287,7 @@ Partial Public Class TimeRecordData
     Public Shared Function TA06GetAgNrLast(AFANr As String, APlatz As String) As String
         ' Used when the order has no steps or when the stored number is not numeric.
         Dim lRet As String = "0010"
-        Dim lSqlCmd As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDsTA06 As DataSet = Nothing
         Dim lDtTA06 As DataTable = Nothing
         Dim lDr As DataRow = Nothing
@@ -302,7 +302,7 @@ Partial Public Class TimeRecordData
         ' The ordering is on text, so the highest number is found only while all numbers have the
         ' same width.
         lSql &= " order by TA06_FA_AgNr desc "
-        lDsTA06 = ContentFormatter.GetDataSql("TA06", lSql, lSqlCmd, Nothing, "", Nothing)
+        lDsTA06 = ContentFormatter.GetDataSql("TA06", lSql, lDA, Nothing, "", Nothing)
 
         If lDsTA06 IsNot Nothing Then
             lDtTA06 = lDsTA06.Tables("TA06")
@@ -340,7 +340,7 @@ Partial Public Class TimeRecordData
 
         Dim lRet As String = ""
 
-        Dim lSqlCmd As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDsTA06 As DataSet = Nothing
         Dim lDtTA06 As DataTable = Nothing
         Dim lDrTA06 As DataRow = Nothing
@@ -354,7 +354,7 @@ Partial Public Class TimeRecordData
         ' This is a prefix match. "%" or "_" inside ABelegNr act as wildcards.
         lSql &= " and TA06_Belegnr like '" & Replace(ABelegNr, "'", "''") & "%' "
         lSql &= " order by TA06_FA_Sort desc "
-        If GetSqlRef("TA06_FAD1", lSql, lDsTA06, lSqlCmd, lCmdTA06) = True Then
+        If GetSqlRef("TA06_FAD1", lSql, lDsTA06, lDA, lCmdTA06) = True Then
             If lDsTA06 IsNot Nothing Then
                 lDtTA06 = lDsTA06.Tables("TA06_FAD1")
                 If lDtTA06 IsNot Nothing Then
@@ -642,7 +642,7 @@ Partial Public Class TimeRecordData
     Public Shared Function TA07Get(ByRef ABelegNr As String, ATyp As String) As DataRow
         Dim lRet As DataRow = Nothing
         Dim lSql As String
-        Dim lSqlCmd As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDsTA07 As DataSet = Nothing
         Dim lDtTA07 As DataTable = Nothing
         Dim lDrTA07 As DataRow = Nothing
@@ -651,7 +651,7 @@ Partial Public Class TimeRecordData
         lSql &= " TA07_FirmaNr = '" & G_Comp.Nr & "' "
         lSql &= " and  TA07_BelegNr = '" & Replace(ABelegNr, "'", "''") & "'"
         lSql &= " and  TA07_Typ = '" & Replace(ATyp, "'", "''") & "'"
-        lDsTA07 = ContentFormatter.GetDataSql("TA07_FAD1Zus", lSql, lSqlCmd, Nothing, "", Nothing)
+        lDsTA07 = ContentFormatter.GetDataSql("TA07_FAD1Zus", lSql, lDA, Nothing, "", Nothing)
         If lDsTA07 IsNot Nothing Then
             lDtTA07 = lDsTA07.Tables("TA07_FAD1Zus")
             If lDtTA07 IsNot Nothing Then

@@ -82,7 +82,7 @@ Partial Public Class TimeRecordData
     Shared Function TA51GetRefNrx(Optional ByVal ARefNr As String = "") As String
         '-------------------------------------------------------Ermittelt Referenz Nummer
         TA51GetRefNrx = ""
-        Dim xSqlCmd As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim dt As DataTable = Nothing
         Dim dr As DataRow = Nothing
@@ -106,7 +106,7 @@ Partial Public Class TimeRecordData
         sSql = sSql & " and TA51_RefNr like '" & sUser & "%' "
         sSql = sSql & " order by TA51_RefNr desc "
 
-        If GetSqlRef("TA51_FAB1", sSql, ds, xSqlCmd, Nothing) Then
+        If GetSqlRef("TA51_FAB1", sSql, ds, lDA, Nothing) Then
             If ds IsNot Nothing Then
                 dt = ds.Tables("TA51_FAB1")
                 If dt IsNot Nothing Then

@@ -15,7 +15,7 @@ Partial Public Class TimeRecordData
 		Dim sqlText As String
 		Dim tsx As String
 		Dim ertx As String
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA51 As DataTable = Nothing
 		Dim RowTA51 As DataRow = Nothing
@@ -31,7 +31,7 @@ Partial Public Class TimeRecordData
 		tsx = DaltetecHelper.GetDate(3, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
 		ertx = DaltetecHelper.GetDate(5, ADate, SysVar.G_SepDate, SysVar.G_SepTime, False)
 
-		DataS = ContentFormatter.GetDataSql("TA51_FAB1", sqlText, SqlCmd, Nothing, "", Nothing)
+		DataS = ContentFormatter.GetDataSql("TA51_FAB1", sqlText, Da, Nothing, "", Nothing)
 		If Not DataS Is Nothing Then
 			TabTA51 = DataS.Tables("TA51_FAB1")
 
@@ -50,7 +50,7 @@ Partial Public Class TimeRecordData
 						' TA51_Status is always set to "UE"; AStatus goes to TA51_Auf_Stat
 						' instead.
 						RowTA51.Item("TA51_Status") = "UE"
-						ContentFormatter.UpdateData(TabTA51, SqlCmd)
+						ContentFormatter.UpdateData(TabTA51, Da)
 					End If
 				Catch ex As Exception
 					TA51_Updatex = False
@@ -151,7 +151,7 @@ Partial Public Class TimeRecordData
 		Dim sqlText As String
 
 		Dim DataSx As DataSet = Nothing
-		Dim SqlCmdd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim TabX As DataTable
 		Dim RowX As DataRow
 		Dim PersCheck As Long = 0
@@ -164,7 +164,7 @@ Partial Public Class TimeRecordData
 		sqlText &= " exec kspr_Getcounter '" & SystemConfig.G_Comp.Nr & "','TA55_REFID', @cnt = @xcnt OUTPUT"
 		sqlText &= " select @xcnt as xret"
 
-		DataSx = ContentFormatter.GetDataSql("XY", sqlText, SqlCmdd, Nothing, "", Nothing)
+		DataSx = ContentFormatter.GetDataSql("XY", sqlText, Da, Nothing, "", Nothing)
 		If Not DataSx Is Nothing Then
 			TabX = DataSx.Tables("XY")
 			If Not TabX Is Nothing Then
@@ -264,7 +264,7 @@ Partial Public Class TimeRecordData
 		Dim sqlText As String
 
 		Dim DataSx As DataSet = Nothing
-		Dim SqlCmdd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim TabX As DataTable
 		Dim RowX As DataRow
 		Dim T951Row As DataRow = Nothing
@@ -275,7 +275,7 @@ Partial Public Class TimeRecordData
 		sqlText &= " exec kspr_Getcounter '" & SystemConfig.G_Comp.Nr & "','TA55_REFID', @cnt = @xcnt OUTPUT"
 		sqlText &= " select @xcnt as xret"
 
-		DataSx = ContentFormatter.GetDataSql("XY", sqlText, SqlCmdd, Nothing, "", Nothing)
+		DataSx = ContentFormatter.GetDataSql("XY", sqlText, Da, Nothing, "", Nothing)
 		If Not DataSx Is Nothing Then
 			TabX = DataSx.Tables("XY")
 			If Not TabX Is Nothing Then
@@ -347,7 +347,7 @@ Partial Public Class TimeRecordData
 
 		TA55GetFirstBefore = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
@@ -359,7 +359,7 @@ Partial Public Class TimeRecordData
 		sqlText &= " and TA55_Platz_Ist = '" & Replace(APlatzIst, "'", "''") & "' "
 		sqlText &= " order by TA55_DatumTS desc "
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55GetFirstBefore = TabTA55.Rows(0)
@@ -377,7 +377,7 @@ Partial Public Class TimeRecordData
 
 		TA55GetLast = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
@@ -390,7 +390,7 @@ Partial Public Class TimeRecordData
 		End If
 		sqlText &= " order by TA55_DatumTS desc "
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55GetLast = TabTA55.Rows(0)
@@ -402,7 +402,7 @@ Partial Public Class TimeRecordData
 
 		TA55GetLastOrder = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
@@ -412,7 +412,7 @@ Partial Public Class TimeRecordData
 		sqlText &= " and TA55_Platz_Ist = '" & Replace(APlatz, "'", "''") & "' "
 		sqlText &= " order by TA55_DatumTS desc "
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55GetLastOrder = TabTA55.Rows(0)
@@ -429,14 +429,14 @@ Partial Public Class TimeRecordData
 
 		TA55GetLastFA = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
 
 		sqlText = "Select * from KSMaster.dbo.kstf_TA55LastFA ( '" & SystemConfig.G_Comp.Nr & "','" & Replace(APlatz, "'", "''") & "')"
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55GetLastFA = TabTA55.Rows(0)
@@ -476,14 +476,14 @@ Partial Public Class TimeRecordData
 
 		TA55MeSumFA = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
 
 		sqlText = "Select * from KSMaster.dbo.kstf_TA55MeSumFA ( '" & SystemConfig.G_Comp.Nr & "','" & Replace(APlatz, "'", "''") & "')"
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55MeSumFA = TabTA55.Rows(0)
@@ -496,7 +496,7 @@ Partial Public Class TimeRecordData
 
 		TA55MeSumTag = Nothing
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA55 As DataTable
 		Dim sqlText As String = ""
@@ -505,7 +505,7 @@ Partial Public Class TimeRecordData
 		strx = DaltetecHelper.GetDate(5, ATagId, SysVar.G_SepDate, SysVar.G_SepTime, True)
 		sqlText = "Select * from KSMaster.dbo.kstf_TA55MeSumTag( '" & SystemConfig.G_Comp.Nr & "','" & Replace(APlatz, "'", "''") & "','" & strx & "')"
 
-		If GetSqlRef("TA55_FAB1", sqlText, DataS, SqlCmd, Nothing) Then
+		If GetSqlRef("TA55_FAB1", sqlText, DataS, Da, Nothing) Then
 			TabTA55 = DataS.Tables("TA55_FAB1")
 			If TabTA55.Rows.Count > 0 Then
 				TA55MeSumTag = TabTA55.Rows(0)
@@ -599,7 +599,7 @@ Partial Public Class TimeRecordData
 	''' </summary>
 	Public Shared Function T954GetText(ByRef AStatus As String) As String
 
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabT954 As DataTable = Nothing
 		Dim RowT954 As DataRow = Nothing
@@ -607,7 +607,7 @@ Partial Public Class TimeRecordData
 		T954GetText = ""
 
 		If T954GetText.Length = 0 Then
-			DataS = ContentFormatter.GetDataSql("T954_Status", "Select T954_Bez from T954_Status where T954_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and T954_Nr ='" & Replace(AStatus, "'", "''") & "'", SqlCmd, Nothing, "", Nothing)
+			DataS = ContentFormatter.GetDataSql("T954_Status", "Select T954_Bez from T954_Status where T954_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' and T954_Nr ='" & Replace(AStatus, "'", "''") & "'", Da, Nothing, "", Nothing)
 			Try
 				TabT954 = DataS.Tables("T954_Status")
 				RowT954 = TabT954.Rows(0)
@@ -625,8 +625,8 @@ Partial Public Class TimeRecordData
 			DataS.Dispose()
 		End If
 
-		If Not SqlCmd Is Nothing Then
-			SqlCmd.dispose()
+		If Not Da Is Nothing Then
+			Da.dispose()
 		End If
 
 	End Function
@@ -637,12 +637,12 @@ Partial Public Class TimeRecordData
 	Public Shared Function T954GetAll() As DataTable
 
 		Dim sqlText As String
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 
 		sqlText = "Select * from T954_Status"
 
-		DataS = ContentFormatter.GetDataSql("T954_Status", sqlText, SqlCmd, Nothing, "", Nothing)
+		DataS = ContentFormatter.GetDataSql("T954_Status", sqlText, Da, Nothing, "", Nothing)
 		If Not DataS Is Nothing Then
 			T954GetAll = DataS.Tables("T954_Status")
 		End If
@@ -659,7 +659,7 @@ Partial Public Class TimeRecordData
 		TA60Get = Nothing
 
 		Dim sqlText As String
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA60 As DataTable = Nothing
 		Dim strTAg = DaltetecHelper.GetDate(5, ATag, SysVar.G_SepDate, SysVar.G_SepTime, True)
@@ -676,7 +676,7 @@ Partial Public Class TimeRecordData
 			sqlText &= " and TA60_Inaktiv = " & AInaktiv.ToString
 		End If
 
-		DataS = ContentFormatter.GetDataSql(ATable, sqlText, SqlCmd, Nothing, "", Nothing)
+		DataS = ContentFormatter.GetDataSql(ATable, sqlText, Da, Nothing, "", Nothing)
 		If DataS Is Nothing Then Return Nothing
 
 		TabTA60 = DataS.Tables(ATable)
@@ -699,7 +699,7 @@ Partial Public Class TimeRecordData
 
 		Dim TA60Row As DataRow
 		Dim sqlText As String
-		Dim SqlCmd As Object = Nothing
+		Dim Da As Object = Nothing
 		Dim DataS As DataSet = Nothing
 		Dim TabTA60 As DataTable = Nothing
 		Dim strTAg, strTrans, strtimestamp As String
