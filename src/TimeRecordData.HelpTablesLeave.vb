@@ -3,7 +3,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpNr(ByVal ALang As String, ByVal AHlpNr As String,
                                                 Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -12,7 +12,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " and S990_HelpNr='" & Replace(AHlpNr, "'", "''") & "'"
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -29,7 +29,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpNrFirst(ByVal ALang As String,
                                                 Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -38,7 +38,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " order by S990_HelpNr asc "
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -55,7 +55,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpFileName(ByVal ALang As String, ByVal AHlpNr As String,
                                                 Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -64,7 +64,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " and S990_HelpNr='" & Replace(AHlpNr, "'", "''") & "'"
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -81,7 +81,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpBez(ByVal ALang As String, ByVal AHlpNr As String,
                                                 Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -90,7 +90,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " and S990_HelpNr='" & Replace(AHlpNr, "'", "''") & "'"
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -107,7 +107,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpMain(ByVal ALang As String, ByVal AHlpNr As String,
                                                 Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -117,7 +117,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " and S990_HelpNr='" & Replace(AHlpNr, "'", "''") & "'"
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -134,7 +134,7 @@ Partial Public Class TimeRecordData
     Public Shared Function S990_GetHlpDetail(ByVal ALang As String, ByVal AHlpNr As String,
                                              Optional ByVal ABenRecht As Integer = 99999) As String
         Dim Lret As String = ""
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDSHist As DataSet
         Dim lDTHist As DataTable
         Dim lDRHist As DataRow
@@ -144,7 +144,7 @@ Partial Public Class TimeRecordData
         Lsql += " where S990_Sprachkz = '" & Replace(ALang, "'", "''") & "'"
         Lsql &= " and S990_BenRecht <= " & ABenRecht.ToString
         Lsql &= " and S990_HelpNr='" & Replace(AHlpNr, "'", "''") & "'"
-        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lPar, Nothing, "", Nothing)
+        lDSHist = ContentFormatter.GetDataSql("S990_Hilfe", Lsql, lDA, Nothing, "", Nothing)
         Try
             If Not (lDSHist Is Nothing) Then
                 lDTHist = lDSHist.Tables("S990_Hilfe")
@@ -196,11 +196,11 @@ Partial Public Class TimeRecordData
         End Try
     End Function
     Public Shared Function GetDataSource(ByVal AReferenz As String) As DataTable
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim ldataset As DataSet = Nothing
         Dim lDT As DataTable = Nothing
         ldataset = ContentFormatter.GetDataSql("xy",
-                 AReferenz, lPar, Nothing, "", Nothing)
+                 AReferenz, lDA, Nothing, "", Nothing)
         If ldataset IsNot Nothing Then lDT = ldataset.Tables("xy")
         Return lDT
     End Function
@@ -208,7 +208,7 @@ Partial Public Class TimeRecordData
     Public Shared Function CheckRecordKey(ByRef ATableView As String, ByRef AClv_Keys As CollectionVars) As Boolean
         Dim lret As Boolean = False
         Dim lDS1 As DataSet
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDT1 As DataTable
         Dim Lview As String
 
@@ -223,7 +223,7 @@ Partial Public Class TimeRecordData
             lCol1.Add(AClv_Keys.GetValue(lCol.Item(i)))
         Next
         lDS1 = ContentFormatter.GetData(ATableView, "",
-                          Lview, lCol1, Nothing, lPar)
+                          Lview, lCol1, Nothing, lDA)
         If Not lDS1 Is Nothing Then
             lDT1 = lDS1.Tables(ATableView)
             If lDT1.Rows.Count > 0 Then lret = True
@@ -391,7 +391,7 @@ Partial Public Class TimeRecordData
                                    ByVal ADay As Date) As DataRow
         Dim lret As DataRow = Nothing
         Dim Lsql As String
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
@@ -402,7 +402,7 @@ Partial Public Class TimeRecordData
         Lsql &= " and T946_Datum = '" & lFromDay & "'"
         Lsql &= " and T946_Kategorie = '" & T967GetKat(LeaveCategory.ulkTarif) & "'"
         Lsql &= " and T946_UlArt = '" & T966GetArt(LeaveEntryKind.ulaGenommen) & "'"
-        lDS = ContentFormatter.GetDataSql("T946_Urlaubskonto", Lsql, lPar, Nothing, "", Nothing)
+        lDS = ContentFormatter.GetDataSql("T946_Urlaubskonto", Lsql, lDA, Nothing, "", Nothing)
         If Not lDS Is Nothing Then
             lDT = lDS.Tables("T946_Urlaubskonto")
             If Not lDT Is Nothing Then
@@ -417,7 +417,7 @@ Partial Public Class TimeRecordData
                                         ByVal ADay As Date) As DataRow
         Dim lret As DataRow = Nothing
         Dim Lsql As String
-        Dim lPar As Object = Nothing
+        Dim lDA As Object = Nothing
         Dim lDS As DataSet = Nothing
         Dim lDT As DataTable = Nothing
         Dim lFromDay As String = DaltetecHelper.GetDate(5, ADay,
@@ -458,7 +458,7 @@ Partial Public Class TimeRecordData
         Lsql &= " where "
         Lsql &= " T946_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "
         Lsql &= " and T946_PersNr = " & APersNr.ToString
-        lDS = ContentFormatter.GetDataSql("T946_Urlaubskonto", Lsql, lPar, Nothing, "", Nothing)
+        lDS = ContentFormatter.GetDataSql("T946_Urlaubskonto", Lsql, lDA, Nothing, "", Nothing)
         If Not lDS Is Nothing Then
             lDT = lDS.Tables("T946_Urlaubskonto")
             If Not lDT Is Nothing Then

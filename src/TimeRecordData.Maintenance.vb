@@ -99,7 +99,7 @@ Partial Public Class TimeRecordData
         ' January row. Returns Nothing when no row is valid yet. ADate is sent as a text literal,
         ' so it must be in a form the server reads for that column.
         Dim R1 As DataRow = Nothing
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim T7 As DataTable = Nothing
         Dim iSelStmt As String
         Dim S1 As DataSet = Nothing
@@ -120,7 +120,7 @@ Partial Public Class TimeRecordData
         iSelStmt = iSelStmt & " GROUP BY TA66_FirmaNr, TA66_ArbMasch,  TA66_GueltigAb "
         iSelStmt = iSelStmt & " order by TA66_GueltigAb desc)"
 
-        S1 = ContentFormatter.GetDataSql("TA66_EFG_Kst", iSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("TA66_EFG_Kst", iSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("TA66_EFG_Kst")
             If T7.Rows.Count > 0 Then
@@ -142,7 +142,7 @@ Partial Public Class TimeRecordData
 
         Dim AccessT As DataTable = Nothing
         Dim iSelStmt As String
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim S1 As DataSet = Nothing
 
 
@@ -154,7 +154,7 @@ Partial Public Class TimeRecordData
         iSelStmt = iSelStmt & " TA71_FirmaNr ='" & SystemConfig.G_Comp.Nr & "'"
         iSelStmt = iSelStmt & " and TA71_PersnR = " & APersNr.ToString
 
-        S1 = ContentFormatter.GetDataSql("TA71_MaPraemienGrp", iSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("TA71_MaPraemienGrp", iSelStmt, Da, Nothing, "", Nothing)
 
         ' Returns Nothing when the query fails, and an empty table when the person has no groups.
         If S1 IsNot Nothing Then
@@ -257,7 +257,7 @@ Partial Public Class TimeRecordData
         Dim T7 As DataTable
         Dim R1 As DataRow
         Dim iZ As Integer
-        Dim Par1 As Object
+        Dim Da As Object
         Dim iSelStmt As String
         Dim iSubCltTI05 As Collection
 
@@ -269,7 +269,7 @@ Partial Public Class TimeRecordData
         iSelStmt = iSelStmt & ")"
 
         Try
-            S1 = ContentFormatter.GetDataSql("TI05", iSelStmt, Par1, Nothing, "", Nothing)
+            S1 = ContentFormatter.GetDataSql("TI05", iSelStmt, Da, Nothing, "", Nothing)
 
             If S1 IsNot Nothing Then
                 T7 = S1.Tables("TI05")
@@ -329,7 +329,7 @@ Partial Public Class TimeRecordData
     ''' <param name="ATerminal"></param>
     ''' <returns></returns>
     Public Shared Function X998Export(ADate As Date, ATerminal As String) As DataTable
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim S1 As DataSet = Nothing
         Dim SN As DataTable = Nothing
         Dim R1 As DataRow = Nothing
@@ -341,7 +341,7 @@ Partial Public Class TimeRecordData
 
         sSelStmt &= " order by X998_Aenderung Desc"
 
-        If GetSqlRef("X998_ConfigTerm", sSelStmt, S1, Par1, Nothing) Then
+        If GetSqlRef("X998_ConfigTerm", sSelStmt, S1, Da, Nothing) Then
 
             SN = S1.Tables("X998_ConfigTerm")
             If SN IsNot Nothing Then
@@ -366,7 +366,7 @@ Partial Public Class TimeRecordData
         ' There is no ORDER BY, so with several rows for the terminal, which one comes back is not
         ' fixed. Returns Nothing when there is no row or the query fails.
         Dim R1 As DataRow = Nothing
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim S1 As DataSet = Nothing
         Dim SN As DataTable
         Dim sSelStmt As String = ""
@@ -375,7 +375,7 @@ Partial Public Class TimeRecordData
         sSelStmt = sSelStmt & " X998_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "
         sSelStmt = sSelStmt & " and X998_Nr = '" & SqlLiteral(ATerminal) & "' "
 
-        If GetSqlRef("X998_ConfigTerm", sSelStmt, S1, Par1, Nothing) Then
+        If GetSqlRef("X998_ConfigTerm", sSelStmt, S1, Da, Nothing) Then
 
             SN = S1.Tables("X998_ConfigTerm")
             If SN IsNot Nothing Then
@@ -398,7 +398,7 @@ Partial Public Class TimeRecordData
     ''' <param name="ATerminal"></param>
     ''' <returns></returns>
     Public Shared Function X999Export(ADate As Date, ATerminal As String) As DataTable
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim S1 As DataSet = Nothing
         Dim SN As DataTable = Nothing
         Dim R1 As DataRow = Nothing
@@ -410,7 +410,7 @@ Partial Public Class TimeRecordData
 
         sSelStmt &= " order by X999_Aenderung Desc"
 
-        If GetSqlRef("X999_COMPort", sSelStmt, S1, Par1, Nothing) Then
+        If GetSqlRef("X999_COMPort", sSelStmt, S1, Da, Nothing) Then
 
             SN = S1.Tables("X999_COMPort")
             If SN IsNot Nothing Then
@@ -431,7 +431,7 @@ Partial Public Class TimeRecordData
 
     Public Shared Function X999Get(ATerminal As String, APortName As String) As DataRow
         Dim R1 As DataRow = Nothing
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim S1 As DataSet = Nothing
         Dim SN As DataTable
         Dim sSelStmt As String = ""
@@ -441,7 +441,7 @@ Partial Public Class TimeRecordData
         sSelStmt = sSelStmt & " and X999_Nr = '" & SqlLiteral(ATerminal) & "' "
         sSelStmt = sSelStmt & " and X999_PortName = '" & SqlLiteral(APortName) & "' "
 
-        If GetSqlRef("X999_COMPort", sSelStmt, S1, Par1, Nothing) Then
+        If GetSqlRef("X999_COMPort", sSelStmt, S1, Da, Nothing) Then
 
             SN = S1.Tables("X999_COMPort")
             If SN IsNot Nothing Then
@@ -528,7 +528,7 @@ Partial Public Class TimeRecordData
     ''' </summary>
     Public Shared Function SVCntMsgGet(ABen As String) As Boolean
         Dim iRet As Boolean = False
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim sSelStmt As String = ""
         Dim S1 As DataSet
         Dim T7 As DataTable = Nothing
@@ -546,7 +546,7 @@ Partial Public Class TimeRecordData
         sSelStmt = "Select * from SVER_Version"
         sSelStmt = sSelStmt & " where SVER_NAME = '" & SqlLiteral(BenKz) & "'"
 
-        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("SVER")
             If T7 IsNot Nothing Then
@@ -596,7 +596,7 @@ Partial Public Class TimeRecordData
     ''' with current 7 is written as "7,1"; "7,3" is left as it is within 30 days.
     ''' </summary>
     Public Shared Sub SVCntMsgWrite(ABen As String)
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim sSelStmt As String = ""
         Dim S1 As DataSet
         Dim T7 As DataTable
@@ -616,7 +616,7 @@ Partial Public Class TimeRecordData
         sSelStmt = "Select * from SVER_Version"
         sSelStmt = sSelStmt & " where SVER_NAME = '" & SqlLiteral(BenKz) & "'"
 
-        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("SVER")
             If T7 IsNot Nothing Then
@@ -677,13 +677,13 @@ Partial Public Class TimeRecordData
         Dim T7 As DataTable
         Dim R1 As DataRow
         Dim sSelStmt As String
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
 
         sSelStmt = "Select * from SVER_Version"
         sSelStmt = sSelStmt & " where SVER_NAME = 'DB'"
 
 
-        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("SVER")
             If T7 IsNot Nothing Then
@@ -705,13 +705,13 @@ Partial Public Class TimeRecordData
         Dim T7 As DataTable
         Dim R1 As DataRow
         Dim sSelStmt As String
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
 
         sSelStmt = "Select * from SVER_Version"
         sSelStmt = sSelStmt & " where SVER_NAME = 'KUNDENKN'"
 
 
-        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("SVER")
             If T7 IsNot Nothing Then
@@ -735,13 +735,13 @@ Partial Public Class TimeRecordData
         Dim T7 As DataTable
         Dim R1 As DataRow
         Dim sSelStmt As String
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
 
         sSelStmt = "Select * from SVER_Version"
         sSelStmt = sSelStmt & " where SVER_NAME = 'PARAMS'"
 
 
-        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("SVER", sSelStmt, Da, Nothing, "", Nothing)
         If S1 IsNot Nothing Then
             T7 = S1.Tables("SVER")
             If T7 IsNot Nothing Then
@@ -865,7 +865,7 @@ Partial Public Class TimeRecordData
         Dim T7 As DataTable
         Dim R1 As DataRow
         Dim iSQLSel As String
-        Dim Par1 As Object = Nothing
+        Dim Da As Object = Nothing
         Dim sDat As String
         Dim ii As Integer
         Dim lNr As Double
@@ -876,7 +876,7 @@ Partial Public Class TimeRecordData
                   "from S933_Feiertage " &
                   "WHERE S933_BundKz = '" & SqlLiteral(ACountry) & "'"
 
-        S1 = ContentFormatter.GetDataSql("S933_Feiertage", iSQLSel, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("S933_Feiertage", iSQLSel, Da, Nothing, "", Nothing)
         Try
             T7 = S1.Tables("S933_Feiertage")
             For ii = 0 To T7.Rows.Count - 1
@@ -928,7 +928,7 @@ Partial Public Class TimeRecordData
         Dim S1 As DataSet
         Dim T7 As DataTable
         Dim iSelStmt As String
-        Dim Par1 = Nothing
+        Dim Da = Nothing
         Dim RetRow As DataRow = Nothing
 
 
@@ -939,7 +939,7 @@ Partial Public Class TimeRecordData
         iSelStmt = iSelStmt & " and S990_HelpNr='" & SqlLiteral(AHlpNr) & "'"
 
 
-        S1 = ContentFormatter.GetDataSql("S990_Hilfe", iSelStmt, Par1, Nothing, "", Nothing)
+        S1 = ContentFormatter.GetDataSql("S990_Hilfe", iSelStmt, Da, Nothing, "", Nothing)
         Try
             If S1 IsNot Nothing Then
                 T7 = S1.Tables("S990_Hilfe")
