@@ -341,7 +341,7 @@ Partial Public Class TimeRecordData
         Dim ds As DataSet = Nothing
         Dim tab As DataTable = Nothing
         Dim row As DataRow = Nothing
-        Dim obj As Object = Nothing
+        Dim Da As Object = Nothing
 
         sSql = "Select * from TA06_FAD1 where "
         sSql = sSql & " TA06_FirmaNr = '" & SystemConfig.G_Comp.Nr & "' "
@@ -351,7 +351,7 @@ Partial Public Class TimeRecordData
 
         ' A local object is passed as the adapter argument, so whatever GetDataSql places there is
         ' discarded.
-        ds = ContentFormatter.GetDataSql("TA06_FAD1", sSql, obj, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA06_FAD1", sSql, Da, Nothing, "", Nothing)
 
         If ds IsNot Nothing Then
             tab = ds.Tables("TA06_FAD1")
@@ -368,7 +368,7 @@ Partial Public Class TimeRecordData
     Public Shared Function GetFaStatusRows(ByRef AFANr As String, Optional ByVal ASrcStatus As Collection = Nothing) As DataTable
         Dim rc As DataTable = Nothing
         Dim sSql As String
-        Dim obj As Object = Nothing
+        Dim Da As Object = Nothing
         Dim ds As DataSet = Nothing
         Dim tab As DataTable = Nothing
 
@@ -398,7 +398,7 @@ Partial Public Class TimeRecordData
 
         ' The joined rows are stored under the table name TA06_FAD1, and callers must look them up
         ' by that name.
-        ds = ContentFormatter.GetDataSql("TA06_FAD1", sSql, obj, Nothing, "", Nothing)
+        ds = ContentFormatter.GetDataSql("TA06_FAD1", sSql, Da, Nothing, "", Nothing)
 
         If ds IsNot Nothing Then
             rc = ds.Tables("TA06_FAD1")
